@@ -1,0 +1,10 @@
+namespace AgilityDataManagement.Enums
+{
+    public enum AutomationType
+    {
+        Manual,
+        Hidden,
+        Automatic,
+        Url
+    }
+}

@@ -1,0 +1,9 @@
+using System;
+
+namespace AgilityDataManagement.Interfaces
+{
+    public interface IExpirable
+    {
+        DateTime LastSavedDay { get; set; }
+    }
+}

@@ -1,0 +1,10 @@
+using Newtonsoft.Json;
+
+namespace AgilityDataManagement.Models.Machine
+{
+    public class CompanySettings
+    {
+
+
+    }
+}

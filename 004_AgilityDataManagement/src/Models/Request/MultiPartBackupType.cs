@@ -1,0 +1,10 @@
+using System.Net.Http;
+
+namespace AgilityDataManagement.Models.Request
+{
+    public enum MultiPartBackupType
+    {
+        String,
+        ByteArrayContent
+    }
+}

@@ -1,0 +1,62 @@
+using System;
+using AgilityDataManagement.Enums;
+using Newtonsoft.Json;
+using Newtonsoft.Json.Linq;
+
+namespace AgilityDataManagement.Serializers
+{
+    public class CustomAutomationTypeSerializer : JsonConverter
+    {
+        public override void WriteJson(JsonWriter writer, object value, JsonSerializer serializer)
+        {
+            var caseSwitch = (AutomationType)Enum.Parse(typeof(AutomationType), value.ToString());
+            string bool_value;
+            switch (caseSwitch)
+            {
+                case AutomationType.Automatic:
+                    bool_value = "SERVICE";
+                    break;
+
+                case AutomationType.Url:
+                    bool_value = "WEB URL";
+                    break;
+
+                case AutomationType.Hidden:
+                    bool_value = "HIDDEN";
+                    break;
+                default:
+                    bool_value = "Manual";
+                    break;
+            }
+
+            ((JValue)JToken.FromObject(bool_value)).WriteTo(writer);
+        }
+
+        public override object ReadJson(JsonReader reader, Type objectType, object existingValue, JsonSerializer serializer)
+        {
+            if (reader.TokenType == JsonToken.String)
+            {
+                return
+                    reader.Value.ToString().Equals("SERVICE", StringComparison.CurrentCultureIgnoreCase)
+                    ? AutomationType.Automatic :
+                    reader.Value.ToString().Equals("HIDDEN", StringComparison.CurrentCultureIgnoreCase)
+                    ? AutomationType.Hidden :
+                    reader.Value.ToString().Equals("WEB URL", StringComparison.CurrentCultureIgnoreCase)
+                    ? AutomationType.Url
+                    : AutomationType.Manual;
+            }
+
+            return serializer.Deserialize(reader, objectType);
+        }
+
+        /// <summary>
+        ///     Can Convert method.
+        /// </summary>
+        /// <returns>true.</returns>
+        /// <param name="objectType">Object type.</param>
+        public override bool CanConvert(Type objectType)
+        {
+            return true;
+        }
+    }
+}

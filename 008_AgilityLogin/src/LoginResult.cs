@@ -1,0 +1,9 @@
+namespace AgilityLogin;
+
+public enum LoginResult
+{
+    Success,
+    EmailPasswordWrong,
+    CannotConnect,
+    InternalError
+}

@@ -1,0 +1,5 @@
+using System.Windows;
+
+public sealed partial class StartupApplication : Application
+{
+}

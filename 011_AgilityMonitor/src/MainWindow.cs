@@ -1,0 +1,69 @@
+using System;
+using System.CodeDom.Compiler;
+using System.ComponentModel;
+using System.Diagnostics;
+using System.Windows;
+using System.Windows.Markup;
+using Newtonsoft.Json;
+
+public sealed class MainWindow : Window, IComponentConnector
+{
+	public MainWindow()
+	{
+		this.InitializeComponent();
+		MonitorSettings settings = this.LoadSettings();
+		if (settings == null)
+		{
+			return;
+		}
+		new SystemMonitor(settings).Run();
+	}
+
+	private MonitorSettings LoadSettings()
+	{
+		string text = string.Empty;
+		bool flag = false;
+		foreach (string text2 in Environment.GetCommandLineArgs())
+		{
+			if (flag)
+			{
+				text = text2;
+				break;
+			}
+			if (text2 == StringTable.Get(664353376))
+			{
+				flag = true;
+			}
+		}
+		if (flag)
+		{
+			return JsonConvert.DeserializeObject<MonitorSettings>(text);
+		}
+		MessageBox.Show(StringTable.Get(664353391), StringTable.Get(664353341), MessageBoxButton.OK, MessageBoxImage.Hand);
+		Application.Current.Shutdown();
+		return null;
+	}
+
+	[GeneratedCode("PresentationBuildTasks", "4.0.0.0")]
+	[DebuggerNonUserCode]
+	public void InitializeComponent()
+	{
+		if (this.contentLoaded)
+		{
+			return;
+		}
+		this.contentLoaded = true;
+		Uri uri = new Uri(StringTable.Get(664353497), UriKind.Relative);
+		Application.LoadComponent(this, uri);
+	}
+
+	[GeneratedCode("PresentationBuildTasks", "4.0.0.0")]
+	[EditorBrowsable(EditorBrowsableState.Never)]
+	[DebuggerNonUserCode]
+	void IComponentConnector.Connect(int connectionId, object target)
+	{
+		this.contentLoaded = true;
+	}
+
+	private bool contentLoaded;
+}

@@ -1,0 +1,6 @@
+public enum MetricKind
+{
+	Ram = 0,
+	Cpu = 1,
+	Disk = 2
+}

@@ -1,0 +1,37 @@
+Public NotInheritable Class OptionsDialog
+
+    Private Sub SecondButton_Click(sender As Object, e As EventArgs) Handles SecondButton.Click
+
+    End Sub
+
+    Private Sub ConfigureButton_Click(sender As Object, e As EventArgs) Handles ConfigureButton.Click
+
+        MyModule.Forms.MainWindow.CaptureMode = 1
+        MyModule.Forms.MainWindow.AnimationMode = 1
+        Dim x = MyModule.Forms.MainWindow.CaptureDialog.ShowDialog()
+
+        ' A cancelled capture keeps this window open, with both modes left at 1.
+        If x <> DialogResult.OK Then Exit Sub
+
+        Me.DialogResult = DialogResult.OK
+        Me.Close()
+
+    End Sub
+
+    Private Sub OkButton_Click(sender As Object, e As EventArgs) Handles OkButton.Click
+        Me.DialogResult = DialogResult.OK
+        Me.Close()
+    End Sub
+
+    Private Sub FirstButton_Click(sender As Object, e As EventArgs) Handles FirstButton.Click
+
+    End Sub
+
+    ''' <summary>
+    ''' Also runs when the designer checks the box, so building this form already sets the flag to
+    ''' True.
+    ''' </summary>
+    Private Sub EnableCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles EnableCheckBox.CheckedChanged
+        MyModule.Forms.MainWindow.CheckSnippetBeforeProceed = Me.EnableCheckBox.Checked
+    End Sub
+End Class

@@ -1,0 +1,598 @@
+Imports System.IO
+
+Partial Public Class OptionsForm
+    Inherits Form
+
+#Region "Init"
+    Public Sub LoadSettings()
+        _isBusy = False
+        Dim my = SettingsAccessor.Settings
+        ' Allgemein 
+        WaitTimeUpDown.Value = my.waittime
+        CopyClipboardCheckBox.Checked = my.copyclipboard
+        FreehandSmoothCheckBox.Checked = my.fhglatt
+        FreehandPreviewCheckBox.Checked = my.fhvorschau
+        FileFormatComboBox.SelectedIndex = my.fileformat - 1
+        SmoothingUpDown.Value = my.malglatt
+        AutoSaveCheckBox.Checked = my.autosave
+        Try
+            Dim path = my.autofile
+            Dim folder = path.Substring(0, path.LastIndexOf("\") + 1)
+            Dim code = path.Substring(path.LastIndexOf("-") + 1)
+            Dim codes = New String() {"jmm", "jjj", "ttm", "mmt", "jjm", "mmj"}
+            AutoSaveFolderTextBox.Text = folder
+            AutoSaveDateComboBox.SelectedIndex = Array.IndexOf(codes, code) + 1
+            Dim fileName = path.Replace(folder, String.Empty).Replace(code, String.Empty)
+            Dim pos = fileName.IndexOf(":")
+            If pos = -1 Then pos = 0
+            FilePrefixTextBox.Text = fileName.Substring(0, pos)
+            FileSuffixTextBox.Text = fileName.Substring(pos + 3)
+        Catch
+        End Try
+        NoTaskCheckBox.Checked = my.notask
+        ShowDateCheckBox.Checked = my.showdt
+        DateColorPanel1.BackColor = my.datecol1
+        DateColorPanel2.BackColor = my.datecol2
+        DateTransparencyUpDown.Value = my.datetransp
+        Dim rb As RadioButton = FifthOptionRadio
+        Select Case my.datepos
+            Case 0
+                rb = FourthOptionRadio
+            Case 1
+                rb = ThirdOptionRadio
+            Case 2
+                rb = SecondOptionRadio
+            Case 3
+                rb = FirstOptionRadio
+        End Select
+        rb.Checked = True
+        PrimaryComboBox.SelectedIndex = my.dateformat
+        ShowErrorCheckBox.Checked = my.showerror
+        VersionErrorCheckBox.Checked = my.versionerror
+        NoMessageVersionTextBox.Text = my.nomsgver
+        RubberQualityComboBox.SelectedIndex = my.standardrubberq - 1
+        TitleTextBox.Text = my.varmsg
+        UpdateOnlineState(my.online)
+        ' Erweitert 
+        SecondaryComboBox.SelectedIndex = my.viewmode
+        LanguageComboBox.SelectedIndex = my.printbutton
+        SizeComboBox.SelectedIndex = my.sprintbutton
+        OneScreenCheckBox.Checked = my.onescreen
+        OneScreenCheckBox.Enabled = Screen.AllScreens.Length > 1
+        VisibleCheckBox.Checked = my.zoomsmall
+        TertiaryComboBox.SelectedIndex = my.prevmode
+        Dim str = my.standarddir
+        AutoStartCheckBox.Checked = str <> "%D"
+        PathTextBox.Text = CStr(IIf(str = "%D", "Bilder", str))
+        ConfirmCheckBox.Checked = my.showmglass
+        ShowTipsCheckBox.Checked = my.fhshowrand
+        LimitUpDown.Value = my.fhrand
+        ReadOnlyCheckBox.Checked = my.strgglass
+        ShowSizeComboBox.SelectedIndex = my.showsize
+        PreviewPanel.BackColor = my.fhbackground
+        _isBusy = True
+    End Sub
+
+#End Region
+
+    Private Sub OnOkButtonClick(ByVal sender As Object, ByVal e As EventArgs)
+        SaveSettings()
+        Me.Close()
+    End Sub
+
+#Region "Einstellungen speichern"
+
+    Public Sub UpdateOnlineState(ByVal online As Boolean)
+
+        MarkChanged()
+
+        If online Then
+            OnlineFileButton.Image = ImageResources.GetBitmapResource20()
+            OnlineFileButton.Text = "Online-Datei"
+            _isClosing = True
+            MainToolTip.SetToolTip(OnlineFileButton, "Klicken um die Sicherungskopie zu überschreiben.")
+        Else
+            OnlineFileButton.Image = ImageResources.GetBitmapResource19()
+            OnlineFileButton.Text = "Lokale Datei"
+            _isClosing = False
+            MainToolTip.SetToolTip(OnlineFileButton, "Klicken um eine Sicherungskopie zu erstellen und die Online-Datei zu überschreiben.")
+        End If
+
+    End Sub
+
+    Public Sub SaveSettings()
+        ' Allgmein 
+        With SettingsAccessor.Settings
+
+            .copyclipboard = CopyClipboardCheckBox.Checked
+
+            .waittime = CInt(WaitTimeUpDown.Value)
+
+            .fhvorschau = FreehandPreviewCheckBox.Checked
+            .fhglatt = FreehandSmoothCheckBox.Checked
+            .fileformat = FileFormatComboBox.SelectedIndex + 1
+
+            .malglatt = CInt(SmoothingUpDown.Value)
+
+            .autosave = AutoSaveCheckBox.Checked
+            .autofile = AutoSaveFolderTextBox.Text + FilePrefixTextBox.Text + ":" + FileSuffixTextBox.Text + AutoSaveDateComboBox.SelectedItem.ToString
+
+            .notask = NoTaskCheckBox.Checked
+
+            .showdt = ShowDateCheckBox.Checked
+
+            .versionerror = VersionErrorCheckBox.Checked
+            .showerror = ShowErrorCheckBox.Checked
+
+            Dim nv = NoMessageVersionTextBox.Text.Replace(","c, "."c)
+            If nv.Length = 7 Then
+                .nomsgver = nv
+            End If
+
+            .standardrubberq = RubberQualityComboBox.SelectedIndex + 1
+            .varmsg = TitleTextBox.Text
+
+            .online = _isClosing
+
+            .datecol1 = DateColorPanel1.BackColor
+            .datecol2 = DateColorPanel2.BackColor
+            .datetransp = CInt(DateTransparencyUpDown.Value)
+
+            .datepos = If(FourthOptionRadio.Checked, 0, If(ThirdOptionRadio.Checked, 1, If(SecondOptionRadio.Checked, 2, If(FirstOptionRadio.Checked, 3, 4))))
+            .dateformat = PrimaryComboBox.SelectedIndex
+
+            ' Erweiterte Einstellungen 
+            .viewmode = SecondaryComboBox.SelectedIndex
+            .printbutton = LanguageComboBox.SelectedIndex
+            .sprintbutton = SizeComboBox.SelectedIndex
+            PrintScreenHook.SetEnabled(LanguageComboBox.SelectedIndex > 0 Or SizeComboBox.SelectedIndex > 0)
+
+            .zoomsmall = VisibleCheckBox.Checked
+            .onescreen = OneScreenCheckBox.Checked
+
+            .prevmode = TertiaryComboBox.SelectedIndex
+
+            .standarddir = CStr(IIf(AutoStartCheckBox.Checked, PathTextBox.Text, "%D"))
+
+            .showmglass = ConfirmCheckBox.Checked
+
+            .fhshowrand = ShowTipsCheckBox.Checked
+            .fhrand = CInt(LimitUpDown.Value)
+
+            .strgglass = ReadOnlyCheckBox.Checked
+            .showsize = ShowSizeComboBox.SelectedIndex
+            .fhbackground = PreviewPanel.BackColor
+
+            .Save()
+            _isReady = True
+            CancelButton.Enabled = False
+        End With
+    End Sub
+
+    Public Sub ReloadSettings()
+        LoadSettings()
+        CancelButton.Enabled = False
+        _isReady = True
+    End Sub
+
+#End Region
+
+#Region "Fehlermessages - und abfragen"
+
+    Private Sub MarkChanged()
+        If Not _isBusy Then Exit Sub
+        _isReady = False
+        CancelButton.Enabled = True
+    End Sub
+
+    Private Overloads Sub OnFormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
+
+        If Not _isReady Then
+            Select Case MsgBox("Achtung Änderungen wurden nicht gespeichert, jetzt speichern?", vbOKCancel Or vbAbortRetryIgnore Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "Warnung")
+                Case MsgBoxResult.Yes
+                Case MsgBoxResult.No
+                    Call SaveSettings()
+                Case Else
+                    e.Cancel = True
+            End Select
+        End If
+
+        ' Immer Ausführen, falls Optionen geschlossen werden 
+        If Not e.Cancel And MyModule.Forms.SettingsWindow.Visible Then
+            MyModule.Forms.SettingsWindow.Location = _lastLocation
+            MyModule.Forms.SettingsWindow.Text = "Einstellungen" & IIf(_isClosing, String.Empty, ": Wichtig! Nicht-Online-Datei!!!")
+        End If
+
+    End Sub
+
+    Private Sub OnCancelButtonClick(ByVal sender As Object, ByVal e As EventArgs)
+        Me.Close()
+    End Sub
+
+    Private Sub OnHelpButtonClick(ByVal sender As Object, ByVal e As EventArgs)
+        Help.ShowHelp(Me, MainHelpProvider.HelpNamespace)
+    End Sub
+
+    Private Sub OnFileRenameLinkClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs)
+        If Not _isClosing Then
+            If MsgBox("Soll die Online-Datei überschrieben werden? Es wird eine Sicherungskopie erstellt!", MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "   ""Online-Datei"" nicht verändern?") <> MsgBoxResult.Yes Then Exit Sub
+        End If
+
+        ' Button 
+        FileLinkLabel.Text = "Dateiverknüpfung wird ge&ändert..."
+        FileLinkLabel.Refresh()
+        MyModule.Forms.SettingsWindow.TopMost = False
+
+        Dim backupPath = UpdateManager.ActiveFilePath.Replace(".oldsav", ".oldsavb")
+
+        Try
+
+            Dim oldLength = New FileInfo(UpdateManager.ActiveFilePath).Length
+            File.Move(UpdateManager.ActiveFilePath, backupPath) ' Sicherungskopie erstellen 
+
+            If UpdateManager.EnsureDataFile(True) Then
+                Dim newLength = New FileInfo(UpdateManager.ActiveFilePath).Length
+                File.Delete(backupPath)
+                MsgBox("Die Datei-Verknüpfung liegt nun unter" + If(oldLength = newLength, "und weisst auf die selbe Originaldatei, kein unterschied wurde erkannt.", "aber der Inhalt der Datei ist im Unterschied zur Sicherung anders!"), MsgBoxStyle.Information)
+            Else
+                File.Move(backupPath, UpdateManager.ActiveFilePath) ' Ein Fehler ist aufgetreten! 
+                MsgBox("Beim Erstellen einer neuen Datei-Verknüpfung ist ein Fehler aufgetreten!" + vbNewLine +
+                       "Die Datei wurde auf den ursprünglichen Pfad wiederhergestellt.",
+                       MsgBoxStyle.Critical)
+            End If
+
+            MsgBox("Die Verknüpfungsdatei wurde erstellt:" + vbNewLine + UpdateManager.ActiveFilePath, MsgBoxStyle.Information)
+
+        Catch
+            MsgBox("   . Die alte Datei wurde nicht verschoben bzw. der Ziel-Pfad konnte nicht erstellt werden." _
+                   + vbNewLine + "Der Dateisystem scheint beschädigt oder schreibgeschützt zu sein. Ein versehentliches Löschen ist unwahrscheinlich." _
+                   + vbNewLine + "- Wenn deine Maschine schnell herunter gefahren ist, wurde keine neue Datei erstellt " _
+                   + vbNewLine + "  und die alte Datei wird nur verfälschte Daten enthalten!", MsgBoxStyle.Critical)
+            If File.Exists(UpdateManager.ActiveFilePath) Then
+                MsgBox("   . Die Verknüpfungsdatei bleibt im richtigen Pfad (siehe ""Datei-Verknüpfungen"") bestehen:" + vbNewLine + UpdateManager.ActiveFilePath, MsgBoxStyle.Information)
+            Else
+                MsgBox("Die Verknüpfungsdatei fehlt im richtigen Pfad (siehe ""Datei-Verknüpfungen"") vermutlich komplett!", MsgBoxStyle.Exclamation)
+            End If
+        End Try
+
+        ' Datei zur Dokumentation  
+        MainHelpProvider.HelpNamespace = UpdateManager.ActiveFilePath
+        ' Button 
+        FileLinkLabel.Text = "  &ändern..."
+        MyModule.Forms.SettingsWindow.TopMost = True
+    End Sub
+
+    Private Sub OnAutosaveChanged(ByVal sender As Object, ByVal e As EventArgs)
+        AutoSaveGroup.Enabled = AutoSaveCheckBox.Checked Or NoTaskCheckBox.Checked
+        MarkChanged()
+    End Sub
+
+    Private Sub OnBrowseFolderClick(ByVal sender As Object, ByVal e As EventArgs)
+
+        If FolderDialog.ShowDialog = DialogResult.OK Then
+            AutoSaveFolderTextBox.Text = FolderDialog.SelectedPath + CStr(IIf(FolderDialog.SelectedPath.EndsWith("\"), String.Empty, "\"))
+            If PathTextBox.Enabled And PathTextBox.Text = "Bilder" Then PathTextBox.Text = AutoSaveFolderTextBox.Text
+        End If
+
+    End Sub
+
+    Private Sub OnTextBoxLeave(ByVal sender As TextBox, ByVal e As EventArgs)
+        sender.Text = sender.Text.Replace("-", String.Empty).Replace(":", "-").Replace("*", "-")
+        MarkChanged()
+    End Sub
+
+    Private Sub OnAnimationTick(ByVal sender As Object, ByVal e As EventArgs)
+        Select Case _animationElapsed
+            Case 0 ' Start 
+                _autoSave = Me.Width < _collapsedWidth + 30
+                _lastTickCount = Environment.TickCount
+                _animationStep = 1
+            Case Is >= 45
+                _animationStep = 4
+            Case Is >= 30
+                _animationStep = 3
+            Case Is >= 20
+                _animationStep = 2
+            Case Else
+                _animationStep = 1
+        End Select
+
+        If _autoSave Then
+            If _expandedWidth - Me.Width + _animationStep <= 50 Then ' Verlangsamen 
+                _animationStep -= 4 - CInt((_expandedWidth - Me.Width + _animationStep) / 15)
+                If _animationStep = 0 Then _animationStep = 1
+            End If
+            If Me.Width + _animationStep >= _expandedWidth Then ' Fertig 
+                AnimationTimer.Enabled = False
+                Me.Width = _expandedWidth
+                _animationElapsed = -1
+                ExpandButton.Text = "Optionen anzeigen"
+            Else
+                Me.Width += _animationStep
+            End If
+        Else
+            If Me.Width - _animationStep - _collapsedWidth <= 50 Then ' Verlangsamen 
+                _animationStep -= 4 - CInt((Me.Width - _animationStep - _collapsedWidth) / 15)
+                If _animationStep = 0 Then _animationStep = 1
+            End If
+            If Me.Width - _animationStep <= _collapsedWidth Then ' Fertig 
+                AnimationTimer.Enabled = False
+                Me.Width = _collapsedWidth
+                _animationElapsed = -1
+                ExpandButton.Text = "Alle Optionen anzeigen"
+            Else
+                Me.Width -= _animationStep
+            End If
+        End If
+
+        Dim u = CInt((Environment.TickCount - _lastTickCount) / 5)
+        If u <= 0 Then u = 1
+
+        If _animationElapsed = -1 Then
+            _animationElapsed = 0
+        Else
+            _animationElapsed += u
+        End If
+
+        _lastTickCount = Environment.TickCount
+
+    End Sub
+
+    Private Sub OnCollapseButtonEnabled(ByVal sender As Object, ByVal e As EventArgs)
+        AnimationTimer.Enabled = True
+    End Sub
+
+    Private Sub OnOnlineToggleClick(ByVal sender As Object, ByVal e As EventArgs)
+        If _isClosing Then
+            If MsgBox("Lokale Datei wählen und eine Sicherungskopie der Online-Datei erstellen?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Wirklich lokale Datei verwenden?") <> MsgBoxResult.Yes Then Exit Sub
+        End If
+        UpdateOnlineState(Not _isClosing)
+    End Sub
+
+    Private Sub OnShowDateChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+        If ShowDateCheckBox.Checked Then
+            DateGroup.Enabled = True
+            If Me.Width = _collapsedWidth And _isBusy Then ExpandButton.PerformClick()
+        Else
+            DateGroup.Enabled = False
+        End If
+    End Sub
+
+    Private Sub OnColorLinkClicked(ByVal sender As LinkLabel, ByVal e As LinkLabelLinkClickedEventArgs)
+
+        Dim p = CType(IIf(sender.Name = DateColorLink1.Name, DateColorPanel1, DateColorPanel2), Panel)
+
+        ColorPicker.Color = p.BackColor
+        If ColorPicker.ShowDialog <> DialogResult.OK Then Exit Sub
+
+        If ColorPicker.Color = p.BackColor Then Exit Sub
+
+        Call MarkChanged()
+
+        p.BackColor = ColorPicker.Color
+
+    End Sub
+
+    Private Sub OnStandardDirToggled(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+        PathTextBox.Enabled = AutoStartCheckBox.Checked
+
+        With PathTextBox
+            If AutoStartCheckBox.Checked Then
+                .Tag = .Text
+                .Text = "Bilder"
+            Else
+                .Text = CStr(If(.Tag <> String.Empty, .Tag, "Bilder"))
+            End If
+        End With
+
+    End Sub
+
+    Private Sub OnStandardDirBrowseClick(ByVal sender As Object, ByVal e As EventArgs)
+        If FolderDialog.ShowDialog = DialogResult.OK Then
+            PathTextBox.Text = FolderDialog.SelectedPath + CStr(IIf(FolderDialog.SelectedPath.EndsWith("\"), String.Empty, "\"))
+        End If
+    End Sub
+
+    Private Sub OnCloseRequested(ByVal sender As Object, ByVal e As EventArgs)
+        If Not _isReady Then
+            Select Case MsgBox("Einstellungen wurden noch nicht gespeichert, jetzt speichern?", vbOKCancel Or vbAbortRetryIgnore Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "Nicht gespeichert")
+                Case MsgBoxResult.Yes
+                    Call SaveSettings()
+                Case MsgBoxResult.No
+                    Call ReloadSettings()
+                Case Else
+                    Exit Sub
+            End Select
+        End If
+        MyModule.Forms.MainWindow.Show()
+        Me.Enabled = False
+    End Sub
+
+    Private Sub OnQuitClick(ByVal sender As Object, ByVal e As EventArgs)
+        Call SaveSettings()
+    End Sub
+
+    Private Sub OnResetLinkClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs)
+        If MsgBox("Diese AutoSicherung laden?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Wiederherstellung bestätigen") <> MsgBoxResult.Yes Then Exit Sub
+        With SettingsAccessor.Settings
+            .Reset()
+            If e.Button <> MouseButtons.Middle Then
+                .firststartmessage = False
+                .firststart = False
+            End If
+            .Save()
+        End With
+        Call ReloadSettings()
+    End Sub
+
+    Private Sub OnShowAboutClick(ByVal sender As Object, ByVal e As EventArgs)
+        MyModule.Forms.AboutWindow.Show()
+    End Sub
+
+    Private Sub OnBackgroundColorClick(ByVal sender As Object, ByVal e As EventArgs)
+        ColorPicker.Color = PreviewPanel.BackColor
+        If ColorPicker.ShowDialog <> DialogResult.OK Then Exit Sub
+        PreviewPanel.BackColor = ColorPicker.Color
+        MarkChanged()
+    End Sub
+
+    Private Sub OnPlaceholderClick(ByVal sender As Object, ByVal e As EventArgs)
+    End Sub
+
+    Private Sub OnWaitTimeChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnClipboardChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnFileFormatChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnAutoSaveOptionChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnRubberChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnViewModeChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnPrintButtonChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnMalglattTextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        OnTextBoxLeave(CType(sender, TextBox), e)
+    End Sub
+
+    Private Sub OnFileNameTextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        OnTextBoxLeave(CType(sender, TextBox), e)
+    End Sub
+
+    Private Sub OnDateFormatChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnDateTransparencyChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnDatePositionChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnShowErrorChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnVersionErrorChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnDateColorLinkClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs)
+        OnColorLinkClicked(CType(sender, LinkLabel), e)
+    End Sub
+
+    Private Sub OnBackgroundColorLinkClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs)
+        OnColorLinkClicked(CType(sender, LinkLabel), e)
+    End Sub
+
+    Private Sub OnZoomChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnScreenChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Overloads Sub OnSizeChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnMagnifierChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnRandomChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnBackgroundChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnStandardDirChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnFormatChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnPreviewModeChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnSaveModeChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnTooltipChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnHelpTextChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnAboutChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnStartupChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnPrefixChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnSuffixChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnTimerChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnDelayChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnAlignmentChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnSpacingChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnThemeChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+    Private Sub OnLanguageChanged(ByVal sender As Object, ByVal e As EventArgs)
+        MarkChanged()
+    End Sub
+
+#End Region
+
+End Class

@@ -1,0 +1,110 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Public NotInheritable Class OptionsForm
+    Inherits System.Windows.Forms.Form
+
+    'Required by the Windows Form Designer
+    Private _components As System.ComponentModel.IContainer
+
+    Private _delayInput As System.Windows.Forms.NumericUpDown
+    Private _delayLabel As System.Windows.Forms.Label
+    Private _autoStartCheck As System.Windows.Forms.CheckBox
+    Private _helpProvider As System.Windows.Forms.HelpProvider
+    Private _resetLink As System.Windows.Forms.LinkLabel
+    Private _generalGroup As GroupBox
+    Private _enableLogCheck As System.Windows.Forms.CheckBox
+    Private _hintTips As ToolTip
+    Private _showHiddenCheck As CheckBox
+    Private _languageGroup As System.Windows.Forms.GroupBox
+    Private _languageCombo As System.Windows.Forms.ComboBox
+    Private _languageLabel As System.Windows.Forms.Label
+    Private _themeGroup As System.Windows.Forms.GroupBox
+    Private _opacityInput As System.Windows.Forms.NumericUpDown
+    Private _opacityLabel As System.Windows.Forms.Label
+    Private _colorPanel As System.Windows.Forms.Panel
+    Private _fontCombo As System.Windows.Forms.ComboBox
+    Private _folderText As System.Windows.Forms.TextBox
+    Private _folderLabel As System.Windows.Forms.Label
+    Private _sizeLabel As System.Windows.Forms.Label
+    Private _prefixText As System.Windows.Forms.TextBox
+    Private _minimizeCheck As System.Windows.Forms.CheckBox
+    Private _userText As System.Windows.Forms.TextBox
+    Private _userLabel As System.Windows.Forms.Label
+    Private _folderDialog As FolderBrowserDialog
+    Private _updateCheck As CheckBox
+    Private _notifyCheck As CheckBox
+    Private _browseButton As Button
+    Private _buttonPanel As Panel
+    Private _proxyGroup As System.Windows.Forms.GroupBox
+    Private _proxyEnabledCheck As System.Windows.Forms.CheckBox
+    Private _portMaskBox As System.Windows.Forms.MaskedTextBox
+    Private _secureCheck As System.Windows.Forms.CheckBox
+    Private _portLabel As System.Windows.Forms.Label
+    Private _refreshTimer As System.Windows.Forms.Timer
+    Private _hostLabel As System.Windows.Forms.Label
+    Private _hostCombo As ComboBox
+    Private _testButton As Button
+    Private _logGroup As GroupBox
+    Private _logPanel As Panel
+    Private _docsLink As LinkLabel
+    Private _supportLink As LinkLabel
+    Private _colorPicker As ColorDialog
+    Private _colorLabel As Label
+    Private _scaleLabel As Label
+    Private _scaleInput As NumericUpDown
+    Private _modeTwoRadio As RadioButton
+    Private _modeThreeRadio As RadioButton
+    Private _modeCombo As ComboBox
+    Private _intervalCombo As ComboBox
+    Private _intervalLabel As Label
+    Private _nameText As TextBox
+    Private _titleLabel2 As Label
+    Private _dayLabel As Label
+    Private _dayCombo As ComboBox
+    Private _commentText As TextBox
+    Private _okButton2 As Button
+    Private _forumLink As LinkLabel
+    Private _releaseLink As LinkLabel
+    Private _applyButton2 As Button
+    Private _importCombo As ComboBox
+    Private _importCheck As CheckBox
+    Private _queueLabel As Label
+    Private _advancedGroup2 As GroupBox
+    Private _backoffLabel As Label
+    Private _backoffCheck As CheckBox
+    Private _backoffCombo As System.Windows.Forms.ComboBox
+    Private _footerPanel As Panel
+    Private _copyrightLabel As Label
+    Private _encodingCombo As ComboBox
+
+    Private _isReady As Boolean = True
+    Private _isBusy As Boolean = False
+    Private _isClosing As Boolean
+    Private _lastLocation As System.Drawing.Point
+    Private _collapsedWidth As Int32
+    Private _expandedWidth As Int32
+    Private _autoSave As Boolean = True
+    Private _animationElapsed As Int32
+    Private _animationStep As Int32
+    Private _maxItems As Int32
+    Private _lastTickCount As Int32
+
+#Region "Constructor/Deconstructor"
+
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso _components IsNot Nothing Then
+                _components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+#End Region
+
+End Class

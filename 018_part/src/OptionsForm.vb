@@ -1,0 +1,66 @@
+Partial Public NotInheritable Class OptionsForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents HeaderLabel As Label
+    Friend WithEvents ContentPanel As Panel
+    Friend WithEvents FirstOptionRadio As RadioButton
+    Friend WithEvents SecondOptionRadio As RadioButton
+    Friend WithEvents ThirdOptionRadio As RadioButton
+    Friend WithEvents FourthOptionRadio As RadioButton
+    Friend WithEvents FifthOptionRadio As RadioButton
+    Friend WithEvents PrimaryComboBox As ComboBox
+    Friend WithEvents OptionsGroup As GroupBox
+    Friend WithEvents PrimaryLabel As Label
+    Friend WithEvents SecondaryComboBox As ComboBox
+    Friend WithEvents SecondaryLabel As Label
+    Friend WithEvents TitleTextBox As TextBox
+    Friend WithEvents EnableCheckBox As CheckBox
+    Friend WithEvents VisibleCheckBox As CheckBox
+    Friend WithEvents TitleLabel As Label
+    Friend WithEvents DescriptionLabel As Label
+    Friend WithEvents TertiaryComboBox As ComboBox
+    Friend WithEvents PathTextBox As TextBox
+    Friend WithEvents AutoStartCheckBox As CheckBox
+    Friend WithEvents OkButton As Button
+    Friend WithEvents CancelButton As Button
+    Friend WithEvents HelpLinkLabel As LinkLabel
+    Friend WithEvents SupportLinkLabel As LinkLabel
+    Friend WithEvents ApplyButton As Button
+    Friend WithEvents ExportLabel As Label
+    Friend WithEvents HintLabel As Label
+    Friend WithEvents LanguageComboBox As ComboBox
+    Friend WithEvents ShowTipsCheckBox As CheckBox
+    Friend WithEvents ValueLabel As Label
+    Friend WithEvents LimitUpDown As NumericUpDown
+    Friend WithEvents AdvancedGroup As GroupBox
+    Friend WithEvents NoteLabel As Label
+    Friend WithEvents ReadOnlyCheckBox As CheckBox
+    Friend WithEvents WarningLabel As Label
+    Friend WithEvents ConfirmCheckBox As CheckBox
+    Friend WithEvents ThemeComboBox As ComboBox
+    Friend WithEvents PreviewPanel As Panel
+    Friend WithEvents FirstCaptionLabel As Label
+    Friend WithEvents SecondCaptionLabel As Label
+    Friend WithEvents ThirdCaptionLabel As Label
+    Friend WithEvents SizeComboBox As ComboBox
+
+    Private Sub OnFormLoad(sender As Object, e As EventArgs) Handles Me.FormClosing, MyBase.Load
+        _collapsedWidth = 531
+        ' Read before the width is reduced on the next line, so this keeps the designed full
+        ' width; reading it afterwards would also give 531.
+        _expandedWidth = Me.Width
+
+        Me.Width = _collapsedWidth
+        ' The old location is saved only when the main window is visible; otherwise _lastLocation
+        ' keeps its default of (0, 0).
+        If MyModule.AppWindows.MainWindow.Visible Then
+            _lastLocation = MyModule.AppWindows.MainWindow.Location
+            ' Moves the main capture window to 10 pixels from the top-left screen corner.
+            MyModule.AppWindows.MainWindow.Location = New Point(10, 10)
+        End If
+        ' Help is pointed at whatever file UpdateManager reports as active when the dialog loads.
+        OptionsHelpProvider.HelpNamespace = UpdateManager.ActiveFilePath
+        LoadSettings()
+    End Sub
+
+End Class

@@ -1,0 +1,129 @@
+Public Class PenSettingsForm
+
+    Dim loading As Boolean = False
+
+    Private Sub PenSettingsForm_Load(sender As Object, e As EventArgs) Handles Me.Load
+
+        ContextHelp.HelpNamespace = UpdateManager.ActiveFilePath
+
+        ThicknessInput.Value = SettingsAccessor.Settings.penthi
+        TransparencyInput.Value = SettingsAccessor.Settings.transp
+        PenColorDialog.Color = SettingsAccessor.Settings.pencol
+        ColorSwatch.BackColor = PenColorDialog.Color
+        SizeInput.Value = MyModule.Forms.EditorForm.arlength * 2
+
+        loading = True
+
+        If MyModule.Forms.EditorForm.write Then
+            StyleOneRadio.Checked = True
+        ElseIf MyModule.Forms.EditorForm.arrow Then
+            StyleTwoRadio.Checked = True
+        ElseIf MyModule.Forms.EditorForm.eraser Then
+            StyleThreeRadio.Checked = True
+        Else
+            DefaultStyleRadio.Checked = True
+        End If
+
+        Select Case MyModule.Forms.EditorForm.arpos
+            Case 0
+                CapFlatRadio.Checked = True
+            Case 1
+                CapRoundRadio.Checked = True
+            Case 2
+                CapNoneRadio.Checked = True
+        End Select
+
+        NoteTextBox.Font = SettingsAccessor.Settings.txtfont
+        NoteTextBox.ForeColor = SettingsAccessor.Settings.txtcol
+        NoteTextBox.Text = IIf(MyModule.Forms.EditorForm.txt = String.Empty, "Yazı Metni", MyModule.Forms.EditorForm.txt)
+
+        TextFontDialog.Font = NoteTextBox.Font
+        TextFontDialog.Color = NoteTextBox.ForeColor
+
+    End Sub
+
+    Private Sub panelPenColor_Click(sender As Object, e As MouseEventArgs) Handles ColorSwatch.Click
+        PenColorDialog.ShowDialog()
+        ColorSwatch.BackColor = PenColorDialog.Color
+        SettingsAccessor.Settings.pencol = PenColorDialog.Color
+    End Sub
+
+    Private Sub PenThickNum(sender As Object, e As EventArgs) Handles ThicknessInput.ValueChanged
+        If Not loading Then Exit Sub
+        SettingsAccessor.Settings.penthi = ThicknessInput.Value
+    End Sub
+
+    Private Sub PenTransNum(sender As Object, e As EventArgs) Handles TransparencyInput.ValueChanged
+        If Not loading Then Exit Sub
+        SettingsAccessor.Settings.transp = TransparencyInput.Value
+    End Sub
+
+    Private Sub CloseButtonPress(sender As Object, e As EventArgs) Handles InsertButton.Click
+        If NoteTextBox.Focused Then
+            NoteTextBox.Text += Environment.NewLine
+            Height += NoteTextBox.Font.Height
+            NoteTextBox.SelectionStart = NoteTextBox.TextLength
+            NoteTextBox.ScrollToCaret()
+        Else
+            Close()
+        End If
+    End Sub
+
+    Private Sub RadioCheckChanged(sender As Object, e As EventArgs) Handles DefaultStyleRadio.CheckedChanged, StyleOneRadio.CheckedChanged, StyleTwoRadio.CheckedChanged
+
+        MyModule.Forms.EditorForm.write = StyleOneRadio.Checked
+
+        MyModule.Forms.EditorForm.arrow = StyleTwoRadio.Checked
+        MyModule.Forms.EditorForm.eraser = StyleThreeRadio.Checked
+        MyModule.Forms.EditorForm.stream = DefaultStyleRadio.Checked
+        CapOptionsPanel.Visible = StyleTwoRadio.Checked
+
+    End Sub
+
+    Private Sub FontButton_Click(sender As Object, e As EventArgs) Handles FontButton.Click
+        TextFontDialog.ShowDialog()
+        NoteTextBox.Font = TextFontDialog.Font
+        NoteTextBox.ForeColor = TextFontDialog.Color
+        SettingsAccessor.Settings.txtcol = TextFontDialog.Color
+        SettingsAccessor.Settings.txtfont = TextFontDialog.Font
+    End Sub
+
+    Private Sub RadioArrowCheckChanged(sender As RadioButton, e As EventArgs) Handles CapFlatRadio.CheckedChanged, CapRoundRadio.CheckedChanged, CapNoneRadio.CheckedChanged
+        MyModule.Forms.EditorForm.arpos = CInt(sender.Tag)
+        SizePanel.Visible = sender.Tag <> 2
+
+    End Sub
+
+    Private Sub ArrowLengthNum(sender As Object, e As EventArgs) Handles SizeInput.ValueChanged
+        If Not loading Then Exit Sub
+        MyModule.Forms.EditorForm.arlength = SizeInput.Value / 2
+    End Sub
+
+    Private Sub TextBoxYaz_Click(ByVal sender As TextBox, ByVal e As EventArgs) Handles NoteTextBox.Click
+        InsertButton.Focus()
+        sender.Focus()
+
+        If sender.Text = "Yazı Metni" Then
+            sender.Text = String.Empty
+        End If
+    End Sub
+
+    Private Sub TextBoxEnter_KeyUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles NoteTextBox.KeyUp
+        StyleOneRadio.Checked = True
+        MyModule.Forms.EditorForm.txt = NoteTextBox.Text
+    End Sub
+
+    Dim allowDblClk As Boolean = True
+
+    Private Sub TextBoxMouseLeave(ByVal sender As TextBox, ByVal e As EventArgs) Handles NoteTextBox.MouseLeave
+        allowDblClk = True
+    End Sub
+
+    Private Sub TextBoxMouseUp(ByVal sender As TextBox, ByVal e As System.Windows.Forms.MouseEventArgs) Handles NoteTextBox.MouseUp
+        If allowDblClk And sender.SelectionLength = 0 Then
+            sender.SelectAll()
+        End If
+        allowDblClk = False
+    End Sub
+
+End Class

@@ -1,0 +1,26 @@
+Public NotInheritable Class WindowSizeDialog
+    Private m_Initialized As Boolean = False
+
+
+    Private Sub SizeOption_ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles WidthUpDown.ValueChanged, HeightUpDown.ValueChanged
+        PreviewPanel.Width = CInt(WidthUpDown.Value)
+        PreviewPanel.Height = CInt(HeightUpDown.Value)
+
+        If m_Initialized Then
+            MyModule.Forms.MainWindow.SideSize = CInt(HeightUpDown.Value)
+            MyModule.Forms.MainWindow.TopBottomSize = CInt(WidthUpDown.Value)
+        End If
+        Height = CInt(116 + HeightUpDown.Value)
+    End Sub
+
+    Private Sub CornerOptionsDialog_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+        WidthUpDown.Value = MyModule.Forms.MainWindow.TopBottomSize
+        HeightUpDown.Value = MyModule.Forms.MainWindow.SideSize
+
+        m_Initialized = True
+    End Sub
+
+    Private Sub HandleOk(ByVal sender As Object, ByVal e As EventArgs) Handles CloseButton.Click
+        Close()
+    End Sub
+End Class

@@ -1,0 +1,9 @@
+namespace AgilityTransversal.Cryptograpy
+{
+    public interface ICryptography
+    {
+        string Encrypt(string plainText, string password = "");
+
+        string Decrypt(string cipherText, string password = "");
+    }
+}

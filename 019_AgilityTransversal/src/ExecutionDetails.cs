@@ -1,0 +1,12 @@
+using System.Runtime.InteropServices;
+
+namespace AgilityTransversal
+{
+    [StructLayout(LayoutKind.Explicit)]
+    public struct ExecutionDetails
+    {
+        [MarshalAs(UnmanagedType.LPStr)]
+        [FieldOffset(3)]
+        public string AutomationName;
+    }
+}

@@ -1,0 +1,80 @@
+using AgilityFramework;
+using AgilityFramework.Utility;
+using AgilityLog;
+using App;
+using System;
+using System.Diagnostics;
+
+public sealed class AppUpdater
+{
+    readonly string _filesPath = ConstantsUtility.BaseDirectoryLocation + @"AgilityLog\";
+    readonly Log _log = new Log(Log.AgilityApplication.StandaloneUpdater, false, ConstantsUtility.BaseDirectoryLocation, "Updater");
+
+    public void RunUpdate(MainWindow updateWindow)
+    {
+        try
+        {
+            UpdateInstaller updater = new UpdateInstaller(updateWindow);
+            System.Diagnostics.Process.Start(_filesPath + "AgilityClassInstaller.exe");
+
+            //Pipe client
+            PipeManager.PipeClient pipeMenu = SingletonHelper<PipeManager.PipeClient>.Instance;
+
+            System.Threading.Thread.Sleep(5000);
+
+            //Define arguments
+            pipeMenu.Args.Clear();
+            pipeMenu.Args.Add(PipeManager.PipeArguments.ApplicationNameValue, "AgilityMenu");
+            pipeMenu.Args.Add(PipeManager.PipeArguments.ActionValue, "preferencesstart");
+
+            //Pipe
+            pipeMenu.Send(PipeManager.PipeServerName.ServerMenuAgility, 5000);
+
+            _log.LogInfo("Preferences", "Client menu response", pipeMenu.GetResponseServer().Trim());
+
+            updater.DeleteInstallArtifacts();
+        }
+        catch (Exception exception)
+        {
+            _log.LogMyEvent("Updater", nameof(RunUpdate), exception);
+            _log.LogError("Updater", nameof(RunUpdate), "Preferences related issues");
+        }
+    }
+
+    public void ResetAgility()
+    {
+        PipeManager.PipeClient pipeMenu;
+        string[] lstProcesses = { "AgilityClient", "AgilityClassInstaller", "AgilityClassManagerService", "AgilityClassManagerServicePrincipal" };
+
+        foreach (string szProcess in lstProcesses)
+        {
+            foreach (Process process in Process.GetProcessesByName(szProcess))
+            {
+                try
+                {
+                    _log.LogInfo("Updater", "Preferences", $"The {szProcess} application is closing!");
+                    process.Kill();
+                }
+                catch
+                {
+                    //Do Nothing
+                }
+            }
+        }
+
+        System.Threading.Thread.Sleep(5000);
+        //Pipe client
+        pipeMenu = SingletonHelper<PipeManager.PipeClient>.Instance;
+
+        //Define arguments
+        pipeMenu.Args.Clear();
+        pipeMenu.Args.Add(PipeManager.PipeArguments.ApplicationNameValue, "AgilityMenu");
+        pipeMenu.Args.Add(PipeManager.PipeArguments.ActionValue, "preferencesclose");
+
+        //Pipe
+        pipeMenu.Send(PipeManager.PipeServerName.ServerMenuAgility, 5000);
+
+        System.Threading.Thread.Sleep(5000);
+        _log.LogInfo("Preferences", "Client menu close response", pipeMenu.GetResponseServer().Trim());
+    }
+}

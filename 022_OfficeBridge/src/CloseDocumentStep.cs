@@ -1,0 +1,69 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+
+internal sealed class CloseDocumentStep : AgilityFramework.PipeManager.PipeProcessStep
+{
+    #region Atributos
+    private string pipeRequest;
+    private string pipeAction;
+    private string pipeParameter;
+    private string pipeMethod;
+    private OfficeSession qLibreOffice;
+    #endregion
+
+    public CloseDocumentStep()
+    {
+        this.qLibreOffice = null;
+    }
+
+    #region Metodos
+    public override void ExecuteProcess(Dictionary<string, string> pipeValues)
+    {
+
+        try
+        {
+            if(pipeValues == null || pipeValues.Count() == 0)
+                throw new ArgumentNullException("Error technic, pipeValues can not be null o empty.");
+
+
+            this.pipeRequest    = pipeValues["command"];
+            this.pipeAction     = pipeValues["action"];
+            this.pipeParameter  = pipeValues["parameter"];
+            this.pipeMethod     = pipeValues["method"];
+
+            this.qLibreOffice = AgilityFramework.SingletonHelper<OfficeSession>.Instance;
+
+            if(!string.IsNullOrWhiteSpace(this.pipeRequest))
+                this.qLibreOffice.OpenDocument(this.pipeRequest, false);
+
+
+            if(this.pipeAction.ToLower() == "selected")
+            {
+                this.qLibreOffice.SaveDocument(String.Empty, String.Empty);
+            }
+
+
+            if(this.pipeParameter.ToLower() == "selected")
+            {
+                this.qLibreOffice.CloseDocument();
+            }
+
+            if(this.pipeMethod.ToLower() == "selected")
+            {
+                this.qLibreOffice.TerminateOffice();
+            }
+
+
+            this.IsSuccess = true;
+
+        }
+        catch (Exception ex)
+        {
+            this.Log += ex.Message.ToString();
+        }
+    }
+
+
+    #endregion
+}

@@ -1,0 +1,99 @@
+using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.Linq;
+using System.Threading.Tasks;
+using System.Windows;
+
+namespace OfficeBridge
+{
+    /// <summary>
+    /// Lógica de interacción para MainWindow.xaml
+    /// </summary>
+    public sealed partial class MainWindow : Window
+    {
+        PipeCommand _acciones;
+        AgilityFramework.PipeManager.PipeServer server;
+        private string processName;
+
+        #region Constructor
+        public MainWindow()
+        {
+            CheckProcessOwner();
+            Watch();
+            InitializeComponent();
+            _acciones = AgilityFramework.SingletonHelper<PipeCommand>.Instance;
+            server = new AgilityFramework.PipeManager.PipeServer(AgilityFramework.PipeManager.PipeServerName.ServerOpenOfficeWriter);
+            server.PipeAction += new AgilityFramework.PipeManager.DelegateAction(AsyncCallbackAction);
+            server.Listen();
+        }
+        #endregion
+
+        #region Private Methods
+        private void AsyncCallbackAction(Dictionary<string, string> actions)
+        {
+            AgilityFramework.PipeManager.PipeProcessStep pipe = null;
+            try
+            {
+                pipe = PipeCommand.commands.Where(x => x.commandName == actions["action"]).FirstOrDefault().step;
+                if (pipe != null)
+                    this.Dispatcher.Invoke(new Action(() => pipe.ExecuteProcess(actions)));
+                else
+                    return;
+            }
+            catch (Exception ex)
+            {
+                pipe.IsSuccess = false;
+                pipe.Log += ex.Message.ToString();
+            }
+            finally
+            {
+
+                Dictionary<string, string> toJson = new Dictionary<string, string>();
+
+
+                toJson.Add("Success",      pipe.IsSuccess.ToString());
+                toJson.Add("Response",     pipe.DataResponse.ToString());
+                toJson.Add("Errors",       pipe.Log.ToString());
+
+                pipe.JsonResponse = Newtonsoft.Json.JsonConvert.SerializeObject(toJson);
+
+                server.Response(pipe.JsonResponse);
+            }
+
+
+        }
+
+
+        private void CheckProcessOwner()
+        {
+            string[] args = Environment.GetCommandLineArgs();
+
+            if (args.Length < 2 || !args[1].ToLower().StartsWith("server"))
+                Environment.Exit(0);
+
+            this.processName = args[1].ToLower();
+        }
+
+        private async void Watch()
+        {
+            await Task.Run(new Func<Task>(WatchProcessOwner));
+        }
+
+        private Task WatchProcessOwner()
+        {
+            while (true)
+            {
+                if (ProcessHelper.CloseProcessOwner(Process.GetProcessesByName(this.processName.Substring(0, this.processName.LastIndexOf('.')))) == false)
+                {
+                    Environment.Exit(0);
+                }
+
+                System.Threading.Thread.Sleep(TimeSpan.FromSeconds(5));
+            }
+        }
+        #endregion
+
+        public delegate void ResponseCallback(string response);
+    }
+}

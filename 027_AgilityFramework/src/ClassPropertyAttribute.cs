@@ -1,0 +1,25 @@
+using System;
+
+namespace AgilityFramework {
+    public class ClassPropertyAttribute : Attribute {
+        #region global var
+
+        private string AliasField;
+
+        public ClassPropertyAttribute() { }
+
+        #endregion
+
+        #region global properties
+
+        public string Alias {
+            get {
+                var alias = AliasField;
+                return alias;
+            }
+            set => AliasField = value;
+        }
+
+        #endregion
+    }
+}

@@ -1,0 +1,348 @@
+using System;
+using System.Collections.Generic;
+using System.Collections.Specialized;
+using System.Linq;
+using System.Xml;
+using System.Xml.Serialization;
+
+namespace AgilityFramework
+{
+    /// <summary>
+    /// Two-way map between AliasId and text name. dictionary1 and dictionary2 always hold the same
+    /// pairs in opposite directions, so each name belongs to one alias and each alias to one name.
+    /// Every change goes through Add, Remove or Clear so both stay in step and listeners are told.
+    /// </summary>
+    public class DoubleDictionary : IDictionary<AliasId, string>,
+        IDictionary<string, AliasId>, IXmlSerializable, INotifyCollectionChanged
+    {
+        private Dictionary<AliasId, string> dictionary1;
+        private Dictionary<string, AliasId> dictionary2;
+
+        public DoubleDictionary()
+        {
+            this.dictionary1 = new Dictionary<AliasId, string>();
+            this.dictionary2 = new Dictionary<string, AliasId>();
+        }
+
+        public List<KeyValuePair<AliasId, string>> DictionaryList
+        {
+            get
+            {
+                List<KeyValuePair<AliasId, string>> items = dictionary1.ToList();
+                return items;
+            }
+            // Clear raises one Reset, then each pair raises its own Add. A null list leaves the
+            // map empty. A duplicate in the list throws partway, and the pairs added before it
+            // stay.
+            set
+            {
+                ((ICollection<KeyValuePair<AliasId, string>>)this).Clear();
+                List<KeyValuePair<AliasId, string>> list = (value);
+                if (list is null) return;
+                foreach (KeyValuePair<AliasId, string> pair in list)
+                {
+                    Add(pair);
+                }
+            }
+        }
+
+        IEnumerator<KeyValuePair<string, AliasId>> IEnumerable<KeyValuePair<string, AliasId>>.GetEnumerator()
+        {
+            IEnumerator<KeyValuePair<string, AliasId>> items = dictionary2.GetEnumerator();
+            return items;
+        }
+
+        IEnumerator<KeyValuePair<AliasId, string>> IEnumerable<KeyValuePair<AliasId, string>>.GetEnumerator()
+        {
+            IEnumerator<KeyValuePair<AliasId, string>> items = dictionary1.GetEnumerator();
+            return items;
+        }
+
+        /// <summary>
+        /// Non-generic enumeration yields alias-to-name pairs.
+        /// </summary>
+        System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator()
+        {
+            return dictionary1.GetEnumerator();
+        }
+        public void Add(KeyValuePair<AliasId, string> item)
+        {
+            // A null alias or an empty or whitespace name is dropped silently; nothing is stored
+            // and no event is raised.
+            if (string.IsNullOrWhiteSpace(item.Value) || item.Key == null) return;
+            // Both sides are checked before either is written, so a duplicate on either side
+            // throws with neither dictionary changed.
+            if (dictionary1.ContainsKey(item.Key) || dictionary2.ContainsKey(item.Value)) throw new ArgumentException($"The dictionary already contains an entry with the key '{item.Key}' or '{item.Value}'.");
+                dictionary1.Add(item.Key, item.Value);
+                dictionary2.Add(item.Value, item.Key);
+
+
+            if (CollectionChanged != null)
+                CollectionChanged(this, new NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Add, item));
+        }
+        public void Add(KeyValuePair<string, AliasId> item)
+        {
+            (this as ICollection<KeyValuePair<AliasId, string>>).Add(new KeyValuePair<AliasId, string>(item.Value, item.Key));
+        }
+        public void Clear()
+        {
+            (this as ICollection<KeyValuePair<AliasId, string>>).Clear();
+        }
+        void ICollection<KeyValuePair<AliasId, string>>.Clear()
+        {
+
+            this.dictionary1.Clear();
+            this.dictionary2.Clear();
+
+            if (CollectionChanged != null)
+                CollectionChanged(this, new NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Reset));
+        }
+        public bool Contains(KeyValuePair<string, AliasId> item)
+        {
+            // True when either the name or the alias is present. The two do not need to be paired
+            // with each other.
+            if (string.IsNullOrWhiteSpace(item.Key) || item.Value == null) { return false; }
+            if (dictionary1.ContainsKey(item.Value) || dictionary2.ContainsKey(item.Key))
+            {
+                return true;
+            }
+            else
+            {
+                return false;
+            }
+        }
+        public bool Contains(KeyValuePair<AliasId, string> item)
+        {
+            if (string.IsNullOrWhiteSpace(item.Value) || item.Key == null) return false;
+            return (this as ICollection<KeyValuePair<string, AliasId>>).Contains(new KeyValuePair<string, AliasId>(item.Value, item.Key));
+        }
+        public void CopyTo(KeyValuePair<string, AliasId>[] array, int arrayIndex)
+        {
+            ((ICollection<KeyValuePair<string, AliasId>>)this.dictionary2).CopyTo(array, arrayIndex);
+        }
+        public void CopyTo(KeyValuePair<AliasId, string>[] array, int arrayIndex)
+        {
+            ((ICollection<KeyValuePair<AliasId, string>>)this.dictionary1).CopyTo(array, arrayIndex);
+        }
+        int ICollection<KeyValuePair<string, AliasId>>.Count
+        {
+            get { return this.dictionary2.Count; }
+        }
+        int ICollection<KeyValuePair<AliasId, string>>.Count
+        {
+            get { return this.dictionary1.Count; }
+        }
+        bool ICollection<KeyValuePair<string, AliasId>>.IsReadOnly
+        {
+            get { return false; }
+        }
+        bool ICollection<KeyValuePair<AliasId, string>>.IsReadOnly
+        {
+            get { return false; }
+        }
+        public bool Remove(KeyValuePair<string, AliasId> item)
+        {
+            return Remove(item.Key);
+        }
+
+        public bool Remove(KeyValuePair<AliasId, string> item)
+        {
+            return Remove(item.Key);
+        }
+
+        public bool ContainsKey(AliasId key)
+        {
+            return this.dictionary1.ContainsKey(key) || this.dictionary2.ContainsValue(key);
+        }
+
+        public bool ContainsKey(string key)
+        {
+            return this.dictionary2.ContainsKey(key) || this.dictionary1.ContainsValue(key);
+        }
+        public void Add(AliasId key, string value)
+        {
+            Add(new KeyValuePair<AliasId, string>(key, value));
+        }
+        public void Add(string key, AliasId value)
+        {
+            Add(new KeyValuePair<AliasId, string>(value, key));
+        }
+        public bool Remove(AliasId key)
+        {
+            string value;
+            if (!this.dictionary1.TryGetValue(key, out value) || string.IsNullOrWhiteSpace(value)) return false;
+
+            this.dictionary1.Remove(key);
+            this.dictionary2.Remove(value);
+
+            // The event always carries the pair alias-first, whichever side was removed.
+            if (CollectionChanged != null)
+                CollectionChanged(this, new NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Remove, new KeyValuePair<AliasId, string>(key, value)));
+            return true;
+        }
+
+        public bool Remove(string key)
+        {
+            AliasId a;
+            // The name is looked up first, so a null key throws from TryGetValue before the
+            // whitespace test is reached.
+            if (!this.dictionary2.TryGetValue(key, out a) || string.IsNullOrWhiteSpace(key)) return false;
+
+            this.dictionary2.Remove(key);
+            this.dictionary1.Remove(a);
+
+            if (CollectionChanged != null)
+                CollectionChanged(this, new NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Remove, new KeyValuePair<AliasId, string>(a, key)));
+
+            return true;
+        }
+        public bool TryGetValue(AliasId key, out string value)
+        {
+            return this.dictionary1.TryGetValue(key, out value);
+        }
+
+        public bool TryGetValue(string key, out AliasId value)
+        {
+            return this.dictionary2.TryGetValue(key, out value);
+        }
+        string IDictionary<AliasId, string>.this[AliasId key]
+        {
+            get
+            {
+                string item1 = (this.dictionary1[key]);
+                return item1;
+            }
+            // Remove then Add: the old pair for this alias goes first so its name is free again.
+            // If the new name already belongs to another alias, Add throws once the old pair is
+            // already gone. A whitespace value only removes.
+            set
+            {
+                Remove(key);
+                Add(key, value);
+            }
+        }
+        AliasId IDictionary<string, AliasId>.this[string key]
+        {
+            get
+            {
+                AliasId item2 = (this.dictionary2[key]);
+                return item2;
+            }
+            // Same order as the alias indexer. The old pair for this name is removed before the
+            // new alias is added, so the alias must not already be paired with another name.
+            set
+            {
+                Remove(key);
+                Add(key, value);
+            }
+        }
+
+        ICollection<AliasId> IDictionary<AliasId, string>.Keys
+        {
+            get
+            {
+                ICollection<AliasId> keys = this.dictionary1.Keys;
+                return keys;
+            }
+        }
+
+
+        ICollection<string> IDictionary<AliasId, string>.Values
+        {
+            get
+            {
+                ICollection<string> values = this.dictionary1.Values;
+                return values;
+            }
+        }
+
+        ICollection<string> IDictionary<string, AliasId>.Keys
+        {
+            get
+            {
+                ICollection<string> keys = this.dictionary2.Keys;
+                return keys;
+            }
+        }
+
+        ICollection<AliasId> IDictionary<string, AliasId>.Values
+        {
+            get
+            {
+                ICollection<AliasId> values = this.dictionary2.Values;
+                return values;
+            }
+        }
+
+
+        // XML serialization and deserialization methods
+        protected virtual string ItemTagName { get { return "item"; } }
+        protected virtual string KeyTagName { get { return "key"; } }
+        protected virtual string ValueTagName { get { return "value"; } }
+
+        public System.Xml.Schema.XmlSchema GetSchema()
+        {
+            return null;
+        }
+
+        /// <summary>
+        /// Pairs are added to what is already stored, with no clear first. A name or alias that is
+        /// already present makes Add throw partway through the read.
+        /// </summary>
+        public void ReadXml(XmlReader reader)
+        {
+            XmlSerializer keySerializer = new XmlSerializer(typeof(AliasId));
+            XmlSerializer valueSerializer = new XmlSerializer(typeof(string));
+
+            // The flag is read before Read moves past the wrapper element. An empty element such
+            // as <x/> has no end tag to consume.
+            bool wasEmpty = reader.IsEmptyElement;
+            reader.Read();
+            if (wasEmpty)
+                return;
+
+            while (reader.NodeType != System.Xml.XmlNodeType.EndElement)
+            {
+                reader.ReadStartElement(ItemTagName);
+                reader.ReadStartElement(KeyTagName);
+                AliasId key = (AliasId)keySerializer.Deserialize(reader);
+                reader.ReadEndElement();
+                reader.ReadStartElement(ValueTagName);
+                string value = (string)valueSerializer.Deserialize(reader);
+                reader.ReadEndElement();
+                Add(key, value);
+                reader.ReadEndElement();
+                // Skips whitespace between items, so the loop test sees the wrapper's end tag and
+                // not a text node.
+                reader.MoveToContent();
+            }
+            // Consumes the wrapper's end tag, leaving the reader just after this object's element.
+            reader.ReadEndElement();
+        }
+
+        /// <summary>
+        /// Writes only the items. The caller has already opened the wrapper element, and ReadXml
+        /// consumes it again. Items come out in dictionary1 key order.
+        /// </summary>
+        public void WriteXml(XmlWriter writer)
+        {
+            XmlSerializer keySerializer = new XmlSerializer(typeof(AliasId));
+            XmlSerializer valueSerializer = new XmlSerializer(typeof(string));
+
+            foreach (AliasId key in ((IDictionary<AliasId, string>)this).Keys)
+            {
+                writer.WriteStartElement(ItemTagName);
+                writer.WriteStartElement(KeyTagName);
+                keySerializer.Serialize(writer, key);
+                writer.WriteEndElement();
+                writer.WriteStartElement(ValueTagName);
+                string value = ((IDictionary<AliasId, string>)this)[key];
+                valueSerializer.Serialize(writer, value);
+                writer.WriteEndElement();
+                writer.WriteEndElement();
+            }
+        }
+
+        public event NotifyCollectionChangedEventHandler CollectionChanged;
+    }
+}
