@@ -1,0 +1,77 @@
+using System;
+using System.IO;
+using System.Security.Cryptography;
+using System.Text;
+
+namespace AgilityTransversal.Cryptograpy
+{
+    /// <summary>
+    /// AES crypter with the given cipher mode, block size, key size and padding. The key is the
+    /// SHA-256 hash of the key text cut to the key size; a fresh IV is written in front of every cipher text.
+    /// </summary>
+    public class GenericAesCrypter : ICryptography
+    {
+        private readonly string key;
+        private readonly CipherMode mode;
+        private readonly int blockSize;
+        private readonly int keySize;
+        private readonly PaddingMode padding;
+
+        public GenericAesCrypter(string key, CipherMode mode, int blockSize, int keySize, PaddingMode padding)
+        {
+            this.key = key;
+            this.mode = mode;
+            this.blockSize = blockSize;
+            this.keySize = keySize;
+            this.padding = padding;
+        }
+
+        public string Encrypt(string plainText, string password = "")
+        {
+            using (Aes aes = CreateAes(password))
+            using (var output = new MemoryStream())
+            {
+                aes.GenerateIV();
+                output.Write(aes.IV, 0, aes.IV.Length);
+                using (var crypto = new CryptoStream(output, aes.CreateEncryptor(), CryptoStreamMode.Write))
+                {
+                    byte[] data = Encoding.UTF8.GetBytes(plainText);
+                    crypto.Write(data, 0, data.Length);
+                }
+                return Convert.ToBase64String(output.ToArray());
+            }
+        }
+
+        public string Decrypt(string cipherText, string password = "")
+        {
+            byte[] data = Convert.FromBase64String(cipherText);
+            using (Aes aes = CreateAes(password))
+            using (var output = new MemoryStream())
+            {
+                byte[] iv = new byte[blockSize / 8];
+                Array.Copy(data, iv, iv.Length);
+                aes.IV = iv;
+                using (var crypto = new CryptoStream(output, aes.CreateDecryptor(), CryptoStreamMode.Write))
+                    crypto.Write(data, iv.Length, data.Length - iv.Length);
+                return Encoding.UTF8.GetString(output.ToArray());
+            }
+        }
+
+        private Aes CreateAes(string password)
+        {
+            Aes aes = Aes.Create();
+            aes.Mode = mode;
+            aes.BlockSize = blockSize;
+            aes.KeySize = keySize;
+            aes.Padding = padding;
+            using (var sha = SHA256.Create())
+            {
+                byte[] hash = sha.ComputeHash(Encoding.UTF8.GetBytes(string.IsNullOrEmpty(password) ? key : password));
+                byte[] keyBytes = new byte[keySize / 8];
+                Array.Copy(hash, keyBytes, Math.Min(hash.Length, keyBytes.Length));
+                aes.Key = keyBytes;
+            }
+            return aes;
+        }
+    }
+}
