@@ -2,7 +2,7 @@ using System;
 using System.IO;
 using System.Text;
 using AgilityDataManagement.Models;
-using AgilityTransversal.Cryptograpy.ServiceEncryption;
+using static AgilityTransversal.Cryptograpy.ServiceEncryption;
 using Newtonsoft.Json;
 
 namespace AgilityDataManagement

@@ -6,7 +6,7 @@ namespace AgilityFramework
 {
     public class AliasedPropertyInfo
     {
-        public delegate void AliasUpdatedDelegate(object sender, EventArgs e, AliasId oldAliasId, AliasId newAliasId);
+        public delegate void AliasUpdatedDelegate(object sender, System.EventArgs e, AliasId oldAliasId, AliasId newAliasId);
 
         public event AliasUpdatedDelegate AliasUpdatedEventhandler;
 
@@ -51,7 +51,7 @@ namespace AgilityFramework
         private AliasId aliasId;
         private FilteredPropertyInfo filteredPropertyInfo;
 
-        private void AliasUpdated(object sender, EventArgs e, AliasId oldAliasId, AliasId newAliasId)
+        private void AliasUpdated(object sender, System.EventArgs e, AliasId oldAliasId, AliasId newAliasId)
         {
             if (AliasUpdatedEventhandler != null)
             {

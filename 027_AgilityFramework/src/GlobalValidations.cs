@@ -89,7 +89,7 @@ namespace AgilityFramework {
                         DateTime.Now.Date)
                         installedAutomation =
                             ConstantsUtility.MenuDataManagement.AgilityConfiguration.MachineSettings
-                                .GetAutomation(automationName) != null;
+                                .GetAutomation(automationName, 0) != null;
 
                     return installedAutomation;
                 }

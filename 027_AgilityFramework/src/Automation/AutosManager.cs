@@ -16,7 +16,7 @@ using AgilityFramework.EventArgs;
 using AgilityFramework.Persistence;
 using AgilityFramework.Utility;
 using AgilityLog;
-using AgilityTransversal.Cryptograpy.ServiceEncryption;
+using static AgilityTransversal.Cryptograpy.ServiceEncryption;
 
 namespace AgilityFramework.Automation
 {
@@ -152,7 +152,7 @@ namespace AgilityFramework.Automation
 
                 short.TryParse(grupo.GetAttribute("Cid") ?? string.Empty, out var cid);
 
-                CompanyId = groupId.ToString();
+                CompanyId = cid.ToString();
 
                 _groups.Add(new Group(groupId, idGroup, grupo.GetAttribute("Name"), cid));
 
@@ -859,8 +859,8 @@ namespace AgilityFramework.Automation
             else
             {
                 version = fileInfo.Extension == ".exe" || fileInfo.Extension == ".dll"
-                    ? GetDataVersion(version, path, ref agilityRun)
-                    : GetDataVersion(version, path);
+                    ? GetDataVersion(version, path)
+                    : GetDataVersion(version, path, ref agilityRun);
             }
 
             auto.AgilityRun = agilityRun;
@@ -942,10 +942,10 @@ namespace AgilityFramework.Automation
 
             var itemsToReturn = new List<Tuple<string, string>>();
 
-            var items = readText.TrimEnd(';').Split(';');
+            var items = readText.Split(new[] { "\r\n" }, StringSplitOptions.RemoveEmptyEntries);
 
-            if (items.Length > 1)
-                itemsToReturn.AddRange(items.Select(item => item.Split('|')).Select(newitems => new Tuple<string, string>(newitems[0], newitems[1])));
+            if (items.Length > 0)
+                itemsToReturn.AddRange(items.Select(item => item.Split('|')).Select(newitems => new Tuple<string, string>(MenuAgilityEncryption.Decrypt(newitems[0], EncryptionKey), MenuAgilityEncryption.Decrypt(newitems[1], EncryptionKey))));
 
             return itemsToReturn;
         }
@@ -957,8 +957,8 @@ namespace AgilityFramework.Automation
                 var doc = new XmlDocument();
                 doc.Load(path);
 
-                value = doc.SelectSingleNode("//Filename") != null ? doc.SelectSingleNode("//Filename").Value : "1.00.000";
-                agilityRun = doc.SelectSingleNode("//RunFile") != null ? doc.SelectSingleNode("//RunFile").Value : string.Empty;
+                value = doc.SelectSingleNode("//Filename") != null ? doc.SelectSingleNode("//Filename").InnerText : "1.00.000";
+                agilityRun = doc.SelectSingleNode("//RunFile") != null ? doc.SelectSingleNode("//RunFile").InnerText : string.Empty;
 
                 return value;
             }
@@ -976,7 +976,7 @@ namespace AgilityFramework.Automation
             var xml = new XmlDocument();
             xml.Load(path);
 
-            var filename = xml.SelectSingleNode("//RunFile") != null ? xml.SelectSingleNode("//RunFile").Value : string.Empty;
+            var filename = xml.SelectSingleNode("//RunFile") != null ? xml.SelectSingleNode("//RunFile").InnerText : string.Empty;
             return filename;
         }
 
@@ -1073,7 +1073,7 @@ namespace AgilityFramework.Automation
                 return ValidBkFiles(auto.FullName, auto.Version);
             }
 
-            data = fileInfo.Extension == ".exe" ? GetDataVersion(data, path, ref agilityRun) : GetDataVersion(data, path);
+            data = fileInfo.Extension == ".exe" ? GetDataVersion(data, path) : GetDataVersion(data, path, ref agilityRun);
             return GetVersionNumber(data) == auto.Version;
         }
 

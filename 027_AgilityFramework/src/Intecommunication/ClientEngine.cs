@@ -3,7 +3,7 @@ using System.IO;
 using AgilityFramework.EventArgs;
 using AgilityFramework.Utility;
 using AgilityLog;
-using AgilityTransversal.Cryptograpy.ServiceEncryption;
+using static AgilityTransversal.Cryptograpy.ServiceEncryption;
 using Newtonsoft.Json;
 
 namespace AgilityFramework.Intecommunication

@@ -127,13 +127,13 @@ namespace AgilityFramework.PipeManager
             {
                 this.Args.Clear();
                 byte[] buffer = new byte[PipeServer.BufferLength];
-                this._stream.Read(buffer, 0, buffer.Length);
+                int length = this._stream.Read(buffer, 0, buffer.Length);
                 this._stream.Flush();
                 this._stream.Close();
                 this._stream.Dispose();
                 this._stream = null;
 
-                response = Encoding.UTF8.GetString(buffer, 0, buffer.Length);
+                response = Encoding.UTF8.GetString(buffer, 0, length);
             }
             catch (Exception e)
             {

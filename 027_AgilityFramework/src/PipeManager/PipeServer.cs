@@ -29,6 +29,7 @@ namespace AgilityFramework.PipeManager
 
         public PipeServer(string pipeName)
         {
+            this._pipeName = pipeName;
             try
             {
                 this._args = new Dictionary<string, string>();
@@ -46,10 +47,10 @@ namespace AgilityFramework.PipeManager
                     identity: WindowsIdentity.GetCurrent().Owner,
                     rights: PipeAccessRights.FullControl,
                     type: AccessControlType.Allow));
-                this._pipeName = pipeName;
             }
             catch (Exception e)
             {
+                this._pipeSecurity = null;
                 Log.StaticError("Agility-> Method-> Pipe-> PipeServer", "Error", e.Message, string.Empty);
             }
         }
@@ -69,8 +70,8 @@ namespace AgilityFramework.PipeManager
                 this._stream.EndWaitForConnection(iar);
                 this._args.Clear();
                 byte[] buffer = new byte[BufferLength];
-                this._stream.Read(buffer, 0, BufferLength);
-                var str = Encoding.UTF8.GetString(buffer, 0, buffer.Length);
+                int length = this._stream.Read(buffer, 0, BufferLength);
+                var str = Encoding.UTF8.GetString(buffer, 0, length);
                 this._args = JsonConvert.DeserializeObject<Dictionary<string, string>>(str);
                 this.PipeAction?.Invoke(this._args);
             }

@@ -1,0 +1,7 @@
+namespace AgilityFramework {
+    /// <summary>
+    /// Kind of an aliased step property.
+    /// </summary>
+    public enum PropertieType {
+    }
+}
