@@ -175,7 +175,7 @@ namespace AgilityFramework
                     continue;
 
                 var instanceValue = propertyInfo.GetValue(processStep, null);
-                var var = Variables.FirstOrDefault(x => x?.Name?.Equals(alias) == true);
+                var var = Variables.FirstOrDefault(x => x?.Name?.Equals(alias.StartsWith(Constants.SigGlobalVarible) ? alias.Substring(1) : alias) == true);
 
                 if (!ValidateTypeVariable(var, instanceValue, out string value, out string type))
                 {

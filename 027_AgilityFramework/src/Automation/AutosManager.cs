@@ -166,7 +166,7 @@ namespace AgilityFramework.Automation
                     names[1] = file.Extension?.Substring(1); //Extension
 
                     var autoType = node["Type"]?.InnerText.ToLower() ?? string.Empty;
-                    var url = node["Url"]?.InnerText.ToLower() ?? string.Empty;
+                    var url = node["Url"]?.InnerText ?? string.Empty;
                     var key = node["Key"]?.InnerText ?? string.Empty;
                     var version = node["Version"]?.InnerText.ToUpper() ?? string.Empty;
                     var controlRoomId = node["ControlRoomId"]?.InnerText ?? "0";
