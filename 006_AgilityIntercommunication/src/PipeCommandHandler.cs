@@ -160,7 +160,18 @@ public sealed class PipeCommandHandler : IDisposable
         {
             ExitRequested?.Invoke(this, EventArgs.Empty);
         }
-        else if (command == StringResolver.Decode(-896874859))
+        else if (!HandleServiceCommand(command))
+        {
+            throw new NotSupportedException();
+        }
+    }
+
+    /// <summary>
+    /// Runs the two execute commands that hand the service over; false when the command is neither.
+    /// </summary>
+    public static bool HandleServiceCommand(string command)
+    {
+        if (command == StringResolver.Decode(-896874859))
         {
             if (File.Exists(ConstantsUtility.BaseDirectoryLocation + StringResolver.Decode(-896874778)))
             {
@@ -183,7 +194,8 @@ public sealed class PipeCommandHandler : IDisposable
         }
         else
         {
-            throw new NotSupportedException();
+            return false;
         }
+        return true;
     }
 }

@@ -18,7 +18,6 @@ public sealed class MonitorApp : Application
 	public static void Main()
 	{
 		MonitorApp app = new MonitorApp();
-		app.ConfigureStartupUri();
-		app.Run();
+		app.Run(new AgilityMonitor.MainWindow());
 	}
 }

@@ -7,7 +7,7 @@ namespace AgilityPipeServer
     {
         private readonly AgilityLog.Log Log;
         private readonly AgilityFramework.AgilityConnection Connection;
-        private readonly AgilityFramework.Automation.AutosManager Autos;
+        public AgilityFramework.Automation.AutosManager Autos;
 
         public FunctionPipeServer(AgilityLog.Log log, AgilityFramework.AgilityConnection connection, AgilityFramework.Automation.AutosManager autos)
         {

@@ -51,8 +51,10 @@ namespace AgilityPipeServer
                 {
                     try
                     {
-                        var pipeSecurity = new PipeSecurity();
-                
+                        // Pipe ACLs exist on Windows only; elsewhere the pipe is built without one.
+                        var pipeSecurity = Environment.OSVersion.Platform == PlatformID.Win32NT ? new PipeSecurity() : null;
+                        if (pipeSecurity != null)
+                        {
                         // Authenticated users may call methods; plain Builtin users get read only.
                         pipeSecurity.SetAccessRule(
                             new PipeAccessRule(
@@ -73,6 +75,7 @@ namespace AgilityPipeServer
                         // The process owner keeps full control so the server can recreate and
                         // manage its own pipe instance.
                         pipeSecurity.SetAccessRule(new PipeAccessRule(WindowsIdentity.GetCurrent().Owner, PipeAccessRights.FullControl, AccessControlType.Allow));
+                        }
                         
                         // Create a pipe for the server to listen on
                         var pipeStream = new NamedPipeServerStream(NamePipe, PipeDirection.InOut, 1,

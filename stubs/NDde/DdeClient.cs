@@ -30,6 +30,15 @@ namespace NDde.Client
             _conversation = new DdeConversation(_topic);
         }
 
+        public void Execute(string command, int timeout)
+        {
+            if (_conversation == null)
+                throw new InvalidOperationException("The client is not connected.");
+
+            if (_server.Execute(_conversation, command) != ExecuteResult.Processed)
+                throw new InvalidOperationException("The server did not process the command.");
+        }
+
         public byte[] Request(string item, int format, int timeout)
         {
             if (_conversation == null)

@@ -62,6 +62,11 @@ namespace NDde.Server
             return null;
         }
 
+        internal ExecuteResult Execute(DdeConversation conversation, string command)
+        {
+            return OnExecute(conversation, command);
+        }
+
         internal RequestResult Request(DdeConversation conversation, string item, int format)
         {
             return OnRequest(conversation, item, format);

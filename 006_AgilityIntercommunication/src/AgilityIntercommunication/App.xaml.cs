@@ -1,5 +1,6 @@
 using System;
 using System.Diagnostics;
+using System.Linq;
 using System.Threading;
 
 namespace AgilityIntercommunication
@@ -8,6 +9,13 @@ namespace AgilityIntercommunication
     {
         public App()
         {
+            // Started by the service hand-over command: waits for the service to end, without the single-instance check.
+            if ( Environment.GetCommandLineArgs().Contains(StringResolver.Decode(-896876530)) )
+            {
+                while ( Process.GetProcessesByName(StringResolver.Decode(-896876519)).Length != 0 ) Thread.Sleep(100);
+                return;
+            }
+
             // createdNew is false when another process already created this named mutex.
             Mutex mutex = new Mutex(true, "AgilityIntercommunication", out var createdNew);
             if (!createdNew)

@@ -28,14 +28,15 @@ namespace AgilityIntercommunication
             log.LogStart();
 
             Directory.SetCurrentDirectory(AppDomain.CurrentDomain.BaseDirectory);
-            GetTree(out string proxyUrl);
-            CreateEngine(proxyUrl);
+            if ( GetTree(out string proxyUrl) ) CreateEngine(proxyUrl);
         }
 
-        private void GetTree(out string proxyUrl)
+        private bool GetTree(out string proxyUrl)
         {
             AgilityConnection = new AgilityConnection(AgilityConnection.GetProxyConfiguration(out proxyUrl), AgilityConnection.GetConnectionAddresses(), false);
-            if ( !AgilityConnection.GetMachineConfiguration() ) Close();
+            if ( AgilityConnection.GetMachineConfiguration() ) return true;
+            Close();
+            return false;
         }
 
         private void CreateEngine(string proxyUrl)

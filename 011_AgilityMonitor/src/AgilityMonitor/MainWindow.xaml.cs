@@ -18,6 +18,17 @@ namespace AgilityMonitor
         public int CpuMinLevel { get; set; }
 
         public int CpuMaxLevel { get; set; }
+
+        /// <summary>
+        /// Reads the levels as AutosManager writes them, "ramWarning;ramDanger;cpuWarning;cpuDanger";
+        /// any other text is read as JSON.
+        /// </summary>
+        public static MonitorArguments Parse(string text)
+        {
+            var levels = text.Split(';');
+            if (levels.Length != 4) return JsonConvert.DeserializeObject<MonitorArguments>(text);
+            return new MonitorArguments { RamMinLevel = int.Parse(levels[0]), RamMaxLevel = int.Parse(levels[1]), CpuMinLevel = int.Parse(levels[2]), CpuMaxLevel = int.Parse(levels[3]) };
+        }
     }
 
     /// <summary>
@@ -29,14 +40,15 @@ namespace AgilityMonitor
         {
             InitializeComponent();
 
-            var checker = new PerformanceChecker(GetArguments());
+            var arguments = GetArguments();
+            if (arguments == null) return;
+            var checker = new PerformanceChecker(arguments);
             checker.RunChecker();
         }
 
         /// <summary>
-        /// Only the token right after "--args" is read, and it must be a JSON object. When the flag
-        /// is absent the user is told, shutdown is requested and null is returned, which the
-        /// constructor still receives.
+        /// Only the token right after "--args" is read (see <see cref="MonitorArguments.Parse"/>). When the flag
+        /// is absent the user is told, shutdown is requested and null is returned.
         /// </summary>
         private MonitorArguments? GetArguments()
         {
@@ -62,7 +74,7 @@ namespace AgilityMonitor
 
             if (existArgs)
             {
-                return JsonConvert.DeserializeObject<MonitorArguments>(args);
+                return MonitorArguments.Parse(args);
             }
 
             MessageBox.Show(

@@ -25,6 +25,7 @@ namespace AgilityFramework.PipeManager
         private readonly string _pipeName;
         private PipeSecurity _pipeSecurity;
         private NamedPipeServerStream _stream;
+        private bool _disposed;
         #endregion
 
         public PipeServer(string pipeName)
@@ -116,12 +117,14 @@ namespace AgilityFramework.PipeManager
             }
             finally
             {
-                this.Listen();
+                // A disposed server does not listen again when its pending wait ends.
+                if (!this._disposed) this.Listen();
             }
         }
 
         public void Dispose()
         {
+            this._disposed = true;
             if (this._pipeSecurity != null)
             {
                 GC.SuppressFinalize(this._pipeSecurity);

@@ -4,11 +4,14 @@ using System.IO;
 using AgilityFramework;
 using AgilityFramework.Automation;
 using AgilityFramework.EventArgs;
+using AgilityFramework.PipeManager;
 using AgilityFramework.Utility;
 using AgilityIntercommunication.Services;
 using Newtonsoft.Json;
 using static AgilityTransversal.Cryptograpy.ServiceEncryption;
 using AgilityLog;
+using AgilityPipeServer;
+using FuntionsPipeInterface;
 
 namespace AgilityIntercommunication.Application
 {
@@ -25,6 +28,8 @@ namespace AgilityIntercommunication.Application
         private AutosManager autos;
         private readonly string proxyUrl;
         private readonly AgilityConnection connection;
+        private readonly FunctionPipeServer functionPipeServer;
+        private readonly ServerPipe2<IFunctionPipeServer> functionPipe;
 
         /// <summary>Password Salt.</summary>
         private readonly string passwordSalt = $"<PASSWORD_SALT>{ConstantsUtility.MachineName}";
@@ -39,6 +44,8 @@ namespace AgilityIntercommunication.Application
             this.proxyUrl = proxyUrl;
             this.connection = connection;
             this.Log = log;
+            functionPipeServer = new FunctionPipeServer(Log, connection, autos);
+            functionPipe = new ServerPipe2<IFunctionPipeServer>(PipeServerName.ServerMenuAgility + ".MessageServer", Log, functionPipeServer);
         }
 
         /// <summary>
@@ -64,6 +71,7 @@ namespace AgilityIntercommunication.Application
             }
 
             DdeManager.VarList.OnAddKey += VarListOnAddKey;
+            functionPipe.StartListenAsync();
             engineStarted = true;
             Log.LogTrace("Start Engine", "Starting Engine", "Engine started success");
         }
@@ -85,6 +93,7 @@ namespace AgilityIntercommunication.Application
             
             DdeServer.Dispose();
             PipeServer.Dispose();
+            functionPipe.StopListenAsync();
             engineStarted = false;
             Log.LogTrace("Start Engine", "Starting Engine", "Engine stopped");
         }
@@ -94,6 +103,8 @@ namespace AgilityIntercommunication.Application
             Log.LogTrace("Engine", "Verify Connection", "Updating Automation List");
             connection.GetMachineConfiguration();
             autos = new AutosManager(string.Empty, connection.AgilityDataManagement.AgilityConfiguration.MachineSettings.GetAllAutomations(), connection);
+            DdeServer.autosManager = autos;
+            functionPipeServer.Autos = autos;
             Log.LogTrace("Engine", "Verify Connection", "Automation List Updated");
         }
 
@@ -121,7 +132,7 @@ namespace AgilityIntercommunication.Application
                     }
 
                     Log.LogTrace("ThirdParty", "Instance Detected", $"Instance id {instance.Value}");
-                    File.WriteAllText($"{instance.Key}\\Agility.action", text);
+                    File.WriteAllText(string.Format(ConstantsUtility.IntercommunicationActionPath, instance.Key), text);
                 }
             }
             catch ( Exception exception )
@@ -140,7 +151,7 @@ namespace AgilityIntercommunication.Application
                 if ( !Directory.Exists(dataIniLocation) ) Directory.CreateDirectory(dataIniLocation);
                 var fileContent = "[SHARED]";
                 foreach ( var data in DdeManager.VarList )
-                    fileContent += $"{Environment.NewLine}{data.Key}={data.Value.AesEncrypt(passwordSalt)}";
+                    fileContent += $"{Environment.NewLine}{data.Key}={AesEncrypt(data.Value, passwordSalt)}";
                 File.WriteAllText(dataIniLocation + "\\shared.ini", fileContent);
             }
             catch ( Exception exception )

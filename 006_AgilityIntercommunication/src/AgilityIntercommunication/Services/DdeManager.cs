@@ -18,7 +18,7 @@ namespace AgilityIntercommunication.Services
     public class DdeManager : DdeServer
     {
         protected readonly Log Log;
-        public readonly AutosManager autosManager;
+        public AutosManager autosManager;
         public readonly AgilityConnection connection;
         public bool AgtLicense;
         public readonly bool AgtIsTraining;

@@ -154,7 +154,8 @@ namespace AgilityIntercommunication.Services
                     OnVerifyConnection?.Invoke(this, EventArgs.Empty);
                     break;
                 default:
-                    throw new NotSupportedException();
+                    if ( !PipeCommandHandler.HandleServiceCommand(topic) ) throw new NotSupportedException();
+                    break;
             }
         }
     }

@@ -1,0 +1,7 @@
+/// <summary>
+/// The obfuscator's string table of this assembly, which the build lacks: each hidden string is named by its number.
+/// </summary>
+internal static class StringTable
+{
+    public static string Get(int id) => id.ToString();
+}
