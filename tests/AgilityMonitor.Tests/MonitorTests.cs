@@ -2,6 +2,7 @@ using System.Collections.Concurrent;
 using System.Collections.Generic;
 using System.Diagnostics;
 using System.Reflection;
+using System.Threading;
 using AgilityFramework.PipeManager;
 using AgilityMonitor.Checker;
 using AgilityMonitor.Notifier;
@@ -48,6 +49,9 @@ namespace AgilityMonitor.Tests
             Assert.Equal("AGT_SENDNOTIFICATION", message["Topic"]);
             Assert.StartsWith("Ram;Danger;", message["Args"]);
 
+            // The server closes and reopens the pipe after each answer; under Mono a client that comes
+            // in between is dropped, so the next reading waits for the reopening.
+            Thread.Sleep(300);
             notifier.SendNotifications(ReadRam("0;101;101;101"));
             Assert.True(received.TryTake(out message, 20000));
             Assert.StartsWith("Ram;Warning;", message["Args"]);

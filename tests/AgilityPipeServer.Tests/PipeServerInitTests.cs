@@ -13,6 +13,9 @@ namespace AgilityPipeServer.Tests
     {
         private static async Task<bool> AskStatusLogin(string pipeName)
         {
+            // The server builds a new pipe after each client; under Mono a client that comes in between
+            // is dropped, so each call waits for the new pipe.
+            await Task.Delay(300);
             var client = new PipeClient<IFunctionLoginStudio>(new NetJsonPipeSerializer(), pipeName);
             await client.ConnectAsync(10000);
             var status = await client.InvokeAsync(x => x.GetStatusLogin());
