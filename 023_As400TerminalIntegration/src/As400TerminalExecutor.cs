@@ -6,7 +6,7 @@ using System.Text;
 
 namespace As400TerminalIntegration
 {
-    public static class As400TerminalExecutor
+    public static partial class As400TerminalExecutor
     {
         static string apiPath;
         static string connectedSessionId;
@@ -40,9 +40,17 @@ namespace As400TerminalIntegration
         public static string StartEngine(string apiPath)
         {
             string initMessage = engine.LoadApi(apiPath);
+            As400TerminalExecutor.apiPath = apiPath;
             engineStarted = true;
             if (!string.IsNullOrWhiteSpace(connectedSessionId))
+            {
+                // The reconnect belongs to the action that started the engine, so it must not
+                // dispose the engine before that action runs.
+                bool disposeOnExecuteAction = DisposeOnExecuteAction;
+                DisposeOnExecuteAction = false;
                 ConnectToSession(connectedSessionId);
+                DisposeOnExecuteAction = disposeOnExecuteAction;
+            }
             return initMessage;
         }
 

@@ -226,7 +226,7 @@ namespace As400TerminalIntegration
             // dictionary get a fallback message.
             response = As400TerminalErrors.ErrorsDictionary.ContainsKey(returnCode) ? As400TerminalErrors.ErrorsDictionary[returnCode] : Strings.ReturnCodeNotExistedErrorMessage;
 
-            // Only these return codes count as success. Any other code gives Fail, or throws with
+            // Only these return codes count as success. Any other code gives Error, or throws with
             // the mapped message when throwOnActionError is set.
             switch (returnCode)
             {
@@ -243,7 +243,7 @@ namespace As400TerminalIntegration
                     }
                     else
                     {
-                        return As400TerminalResponse.Fail;
+                        return As400TerminalResponse.Error;
                     }
             }
         }
