@@ -80,11 +80,11 @@ public sealed class ImageSearchStep : PipeProcessStep
 
     public override void ExecuteProcess(Dictionary<string, string> aguments)
     {
-        var result = ImageSearch(int.Parse(aguments[Properties.Resources.x1]),
+        var result = (IntPtr)InvokeSearch(new object[] { int.Parse(aguments[Properties.Resources.x1]),
                         int.Parse(aguments[Properties.Resources.y1]),
                         int.Parse(aguments[Properties.Resources.x2]),
                         int.Parse(aguments[Properties.Resources.y2]),
-                        aguments[Properties.Resources.ImageSearchPath]);
+                        aguments[Properties.Resources.ImageSearchPath] });
         // A zero pointer means no result. Marshal.PtrToStringAnsi then gives null, and
         // DataResponse becomes the JSON text null.
         IsSuccess = result != IntPtr.Zero;

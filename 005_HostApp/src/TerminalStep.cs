@@ -16,8 +16,8 @@ using Properties = AgilityHelpers.Properties;
 public sealed class TerminalStep : AgilityFramework.PipeManager.PipeProcessStep, IDisposable
 {
     /// <summary>
-    /// Static so the process watcher can clear it on shutdown. Empty means no session was connected
-    /// through a non-launch action, and Dispose then skips the disconnect.
+    /// Static so the process watcher can clear it on shutdown. Empty means no session was connected,
+    /// and Dispose then skips the disconnect.
     /// </summary>
     public static string CurrentSession = string.Empty;
 
@@ -46,7 +46,7 @@ public sealed class TerminalStep : AgilityFramework.PipeManager.PipeProcessStep,
 
         // Launch connects on its own after starting the engine. Other actions reconnect only when
         // they name a different session, and actions without a session key reuse the current one.
-        if (aguments[Properties.Resources.action] != Properties.Resources.launch && aguments.ContainsKey(Properties.Resources.session) && aguments[Properties.Resources.session] != CurrentSession)
+        if (aguments[Properties.Resources.HostAction] != Properties.Resources.launch && aguments.ContainsKey(Properties.Resources.session) && aguments[Properties.Resources.session] != CurrentSession)
         {
             As400TerminalExecutor.ConnectToSession(aguments[Properties.Resources.session]);
             // Recorded only after the connect returns, so a failed connect is tried again on the
@@ -54,7 +54,8 @@ public sealed class TerminalStep : AgilityFramework.PipeManager.PipeProcessStep,
             CurrentSession = aguments[Properties.Resources.session];
         }
 
-        switch (aguments[Properties.Resources.action])
+        // The request names this step under action and the terminal action under HostAction.
+        switch (aguments[Properties.Resources.HostAction])
         {
             case Properties.Resources.launch:
                 {
@@ -64,6 +65,7 @@ public sealed class TerminalStep : AgilityFramework.PipeManager.PipeProcessStep,
                     As400TerminalExecutor.DisposeOnExecuteAction = bool.Parse(aguments[Properties.Resources.dispose_on_execute_action]);
                     As400TerminalExecutor.MaxColumnNumber = int.Parse(aguments[Properties.Resources.MaxColumnNumber]);
                     As400TerminalExecutor.ConnectToSession(aguments[Properties.Resources.session]);
+                    CurrentSession = aguments[Properties.Resources.session];
                     break;
                 }
             case Properties.Resources.disconnect:
@@ -131,7 +133,7 @@ public sealed class TerminalStep : AgilityFramework.PipeManager.PipeProcessStep,
                 }
             case Properties.Resources.WaitScreen:
                 {
-                    DataResponse = As400TerminalExecutor.WaitScreen(JsonConvert.DeserializeObject<As400ScreenRecognition>(aguments[Properties.Resources.screen_recognition]), int.Parse(aguments[Properties.Resources.TimeoutInSeconds]), int.Parse(aguments[Properties.Resources.PollingIntervalInSeconds])).ToString();
+                    DataResponse = As400TerminalExecutor.WaitScreen(JsonConvert.DeserializeObject<As400ScreenRecognition>(aguments[Properties.Resources.screen_recognition]), int.Parse(aguments[Properties.Resources.PollingIntervalInSeconds]) * 1000, int.Parse(aguments[Properties.Resources.TimeoutInSeconds]) / int.Parse(aguments[Properties.Resources.PollingIntervalInSeconds])).ToString();
                     break;
                 }
 

@@ -90,6 +90,8 @@ namespace HostApp
                     Environment.Exit(0);
                 }
             }
+            else
+                Environment.Exit(0);
             cmd = arguments[1].ToLower();
         }
 
@@ -104,7 +106,7 @@ namespace HostApp
             while (true)
             {
                 // Drops the extension, so "host.exe" becomes "host".
-                var processFindIndex = Process.GetProcessesByName(cmd.Substring(0, cmd.LastIndexOf('.')));
+                var processFindIndex = Process.GetProcessesByName(System.IO.Path.GetFileNameWithoutExtension(cmd));
                 try
                 {
 
