@@ -15,6 +15,7 @@ namespace As400TerminalIntegration.Tests
     {
         public static string Screen;
         public static int Cursor;
+        public static string Keys;
         public static int ReturnCode;
 
         /// <summary>Rows are padded to 80 columns; missing rows are blank.</summary>
@@ -49,6 +50,8 @@ namespace As400TerminalIntegration.Tests
                 case 6: length = Screen.IndexOf(data.ToString()) + 1; break;
                 case 7: length = Cursor; break;
                 case 8: data.Append(Screen.Substring(position - 1, length)); break;
+                case 3: Keys = data.ToString(); break;
+                case 40: Cursor = position; break;
             }
             return ReturnCode;
         }
