@@ -77,7 +77,7 @@ internal sealed class OfficeSession
 
                 // Unsaved documents have an empty URL and are skipped, because they have no file
                 // name to compare.
-                string curFilePath = ((XModel)component).getURL().Replace("file:///", string.Empty);
+                string curFilePath = Uri.UnescapeDataString(((XModel)component).getURL().Replace("file:///", string.Empty));
                 if (string.IsNullOrWhiteSpace(curFilePath))
                     continue;
                 _objFileInfo = new FileInfo(curFilePath);
@@ -121,6 +121,7 @@ internal sealed class OfficeSession
         PropertyValue[] lPropertyValues = new PropertyValue[1];
         lPropertyValues[0] = new PropertyValue();
         lPropertyValues[0].Value = new uno.Any(true);
+        lPropertyValues[0].Name = "Hidden";
         currentComponent = componentLoader.loadComponentFromURL(fUrl, "_blank", 0, lPropertyValues);
         currentDocument = (XSpreadsheetDocument)currentComponent;
     }
@@ -232,13 +233,13 @@ internal sealed class OfficeSession
                 Any xEleAsCompo = xComponentEnum.nextElement();
                 XSpreadsheetDocument curSpreadSheetDoc = (XSpreadsheetDocument)(XComponent)xEleAsCompo.Value;
 
-                string curFilePath = ((XModel)currentComponent).getURL();
+                string curFilePath = ((XModel)curSpreadSheetDoc).getURL();
                 if (string.IsNullOrWhiteSpace(curFilePath))
                     continue;
                 _objFileInfo = new FileInfo(curFilePath);
                 if (_objFileInfo.Extension == ".xlsx")
                 {
-                    CloseDocument();
+                    ((XCloseable)curSpreadSheetDoc).close(false);
                 }
             }
             catch (Exception) { }

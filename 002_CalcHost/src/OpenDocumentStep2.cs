@@ -1,4 +1,5 @@
 using AgilityFramework;
+using PipeManager = AgilityFramework.PipeManager;
 
 using System;
 using System.Collections.Generic;

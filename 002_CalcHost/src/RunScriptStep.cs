@@ -1,6 +1,7 @@
 using System;
 
 using AgilityFramework;
+using PipeManager = AgilityFramework.PipeManager;
 using System.Collections.Generic;
 using System.Linq;
 

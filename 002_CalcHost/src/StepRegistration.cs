@@ -31,7 +31,7 @@ public sealed class StepRegistration
         Registry.Add(new StepRegistration(StringTable.Get(1622785331), new RangeValueWriteStep()));
         Registry.Add(new StepRegistration(StringTable.Get(1622785313), new SetNumberFormatStep()));
         Registry.Add(new StepRegistration(StringTable.Get(1622785354), new ReadCellTextStep()));
-        Registry.Add(new StepRegistration(StringTable.Get(1622785404), new AuxiliaryStep()));
+        Registry.Add(new StepRegistration(StringTable.Get(1622785404), new SheetProtectionStep()));
         Registry.Add(new StepRegistration("D", new DeleteRangeStep()));
         Registry.Add(new StepRegistration(StringTable.Get(1622782601), new FilterRangeStep()));
         Registry.Add(new StepRegistration("IF", new ApplyFilterStep()));

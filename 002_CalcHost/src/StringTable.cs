@@ -84,6 +84,15 @@
             keySeed = key + keySeed;
         }
 
+        internal static string Get(int id) { return id.ToString(); }
+
+        internal static string GetString(int id) { return id.ToString(); }
+
+        private static bool IsKnownFrame(System.Diagnostics.StackTrace stackTrace, int frameIndex) { return stackTrace.GetFrame(frameIndex) != null; }
+
+        [System.Flags]
+        private enum CallerFlags { KnownCaller = 1, UnknownCaller = 2, ReflectionCall = 4 }
+
         private sealed class StreamHolder
         {
             private System.IO.Stream stream;

@@ -28,7 +28,7 @@ internal sealed class CloseDocumentStep : AgilityFramework.PipeManager.PipeProce
 
 
             this.pipeRequest    = pipeValues["command"];
-            this.pipeAction     = pipeValues["action"];
+            this.pipeAction     = pipeValues["save"];
             this.pipeParameter  = pipeValues["parameter"];
             this.pipeMethod     = pipeValues["method"];
 

@@ -55,7 +55,7 @@ public sealed class OfficeSession
             {
                 component = (XComponent)enumerate.nextElement().Value;
                 doc = (XTextDocument)component;
-                documentName = ((XModel)component).getURL().Replace("file:///","");
+                documentName = Uri.UnescapeDataString(((XModel)component).getURL().Replace("file:///",""));
 
                 if(!string.IsNullOrWhiteSpace(documentName))
                 {
@@ -102,6 +102,7 @@ public sealed class OfficeSession
 
         propertyValues[0] = new PropertyValue();
         propertyValues[0].Value = new uno.Any(true);
+        propertyValues[0].Name = "Hidden";
         this.activeComponent = componentLoader.loadComponentFromURL(sTern, "_blank", 0, propertyValues);
         this.activeDocument = (XTextDocument)this.activeComponent;
 
@@ -115,7 +116,7 @@ public sealed class OfficeSession
             return;
         }
 
-        FindOpenDocument(parameter);
+        OpenFile(parameter);
 
     }
 

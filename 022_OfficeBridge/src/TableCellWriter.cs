@@ -25,7 +25,7 @@ internal sealed class TableCellWriter : PipeProcessStep
 
     private string data;
 
-    private aa documentManager = null;
+    private OfficeSession documentManager = null;
 
     public TableCellWriter()
     {
@@ -46,10 +46,10 @@ internal sealed class TableCellWriter : PipeProcessStep
             delimiter = parameters["delimiter"];
             data = parameters["data"];
 
-            documentManager = SingletonHelper<aa>.Instance;
+            documentManager = SingletonHelper<OfficeSession>.Instance;
 
-            documentManager.cr(this.componentName, true);
-            XTextTable table = (XTextTable)((XTextTablesSupplier)documentManager.ck).getTextTables().getByName(this.tableName).Value;
+            documentManager.OpenDocument(this.componentName, true);
+            XTextTable table = (XTextTable)((XTextTablesSupplier)documentManager.activeComponent).getTextTables().getByName(this.tableName).Value;
             XCellRange cellRange = (XCellRange)table;
 
             int index;

@@ -24,7 +24,7 @@ internal sealed class TableInserter : PipeProcessStep
 
     private int rowCount;
 
-    private aa documentManager = null;
+    private OfficeSession documentManager = null;
 
     public TableInserter()
     {
@@ -45,13 +45,13 @@ internal sealed class TableInserter : PipeProcessStep
             columnCount = Convert.ToInt32(parameters["cols"]);
             rowCount = Convert.ToInt32(parameters["rows"]);
 
-            documentManager = SingletonHelper<aa>.Instance;
+            documentManager = SingletonHelper<OfficeSession>.Instance;
 
-            documentManager.cr(this.componentName, true);
-            XTextTable table = (XTextTable)((XMultiServiceFactory)documentManager.cl).createInstance("com.sun.star.text.TextTable");
+            documentManager.OpenDocument(this.componentName, true);
+            XTextTable table = (XTextTable)((XMultiServiceFactory)documentManager.activeDocument).createInstance("com.sun.star.text.TextTable");
             table.initialize(this.rowCount, this.columnCount);
-            XTextCursor cursor = ((XSimpleText)documentManager.cl.getText()).createTextCursor();
-            documentManager.cl.getText().insertTextContent(cursor, table, false);
+            XTextCursor cursor = ((XSimpleText)documentManager.activeDocument.getText()).createTextCursor();
+            documentManager.activeDocument.getText().insertTextContent(cursor, table, false);
             ((XNamed)table).setName(this.tableName);
 
             base.IsSuccess = true;

@@ -45,12 +45,16 @@ namespace CalcHost
 
             try
             {
-                // The registration whose Command equals the request's command value supplies the
+                // The registration whose StepName equals the request's command value supplies the
                 // step. The first match wins.
-                exceProcess = StepRegistration.Registry.Where(x => x.Command.Equals(sender[StringHelper.StringDecrypt(@"069/47ox5o#7x164/35130(5$s8x13g1/6$")])).FirstOrDefault().Step;
+                exceProcess = StepRegistration.Registry.Where(x => x.StepName.Equals(sender[StringHelper.StringDecrypt(@"069/47ox5o#7x164/35130(5$s8x13g1/6$")])).FirstOrDefault()?.Step;
 
                 if (exceProcess != null)
                 {
+                    // Steps are shared between requests, so the previous reply is cleared.
+                    exceProcess.IsSuccess = false;
+                    exceProcess.Log = string.Empty;
+                    exceProcess.DataResponse = string.Empty;
                     // Invoke runs the step on the UI thread and blocks until it returns, so the
                     // reply below reads its final state.
                     this.Dispatcher.Invoke(()
@@ -61,21 +65,21 @@ namespace CalcHost
             }
             catch (Exception ex)
             {
-                exceProcess.IsSuccess = false;
-                exceProcess.Log += ex.Message.ToString();
+                exceProcess?.IsSuccess = false;
+                exceProcess?.Log += ex.Message.ToString();
             }
             finally
             {
                 // Because this is in finally, a reply is built even when the step threw.
                 var packResponse = new Dictionary<string, string>
                 {
-                    { StringHelper.StringDecrypt(@"069/47ox5o#7x1649/4884"), exceProcess.IsSuccess.ToString() },
-                    { StringHelper.StringDecrypt(@"069/47ox5o#7x1649/48"), exceProcess.DataResponse.ToString() },
-                    { StringHelper.StringDecrypt(@"069/47ox5o#7x1649/48841"), exceProcess.Log.ToString() },
+                    { StringHelper.StringDecrypt(@"069/47ox5o#7x1649/4884"), (exceProcess?.IsSuccess ?? false).ToString() },
+                    { StringHelper.StringDecrypt(@"069/47ox5o#7x1649/48"), exceProcess?.DataResponse ?? string.Empty },
+                    { StringHelper.StringDecrypt(@"069/47ox5o#7x1649/48841"), exceProcess?.Log ?? string.Empty },
                 };
 
-                exceProcess.JsonResponse = JsonConvert.SerializeObject(packResponse);
-                pipeServer.Response(exceProcess.JsonResponse);
+                exceProcess?.JsonResponse = JsonConvert.SerializeObject(packResponse);
+                pipeServer.Response(JsonConvert.SerializeObject(packResponse));
             }
         }
 

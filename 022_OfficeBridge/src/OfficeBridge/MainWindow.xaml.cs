@@ -35,16 +35,22 @@ namespace OfficeBridge
             AgilityFramework.PipeManager.PipeProcessStep pipe = null;
             try
             {
-                pipe = PipeCommand.commands.Where(x => x.commandName == actions["action"]).FirstOrDefault().step;
+                pipe = PipeCommand.commands.Where(x => x.commandName == actions["action"]).FirstOrDefault()?.step;
                 if (pipe != null)
+                {
+                    // Steps are shared between requests, so the previous reply is cleared.
+                    pipe.IsSuccess = false;
+                    pipe.Log = string.Empty;
+                    pipe.DataResponse = string.Empty;
                     this.Dispatcher.Invoke(new Action(() => pipe.ExecuteProcess(actions)));
+                }
                 else
                     return;
             }
             catch (Exception ex)
             {
-                pipe.IsSuccess = false;
-                pipe.Log += ex.Message.ToString();
+                pipe?.IsSuccess = false;
+                pipe?.Log += ex.Message.ToString();
             }
             finally
             {
@@ -52,13 +58,13 @@ namespace OfficeBridge
                 Dictionary<string, string> toJson = new Dictionary<string, string>();
 
 
-                toJson.Add("Success",      pipe.IsSuccess.ToString());
-                toJson.Add("Response",     pipe.DataResponse.ToString());
-                toJson.Add("Errors",       pipe.Log.ToString());
+                toJson.Add("Success",      (pipe?.IsSuccess ?? false).ToString());
+                toJson.Add("Response",     pipe?.DataResponse ?? string.Empty);
+                toJson.Add("Errors",       pipe?.Log ?? string.Empty);
 
-                pipe.JsonResponse = Newtonsoft.Json.JsonConvert.SerializeObject(toJson);
+                pipe?.JsonResponse = Newtonsoft.Json.JsonConvert.SerializeObject(toJson);
 
-                server.Response(pipe.JsonResponse);
+                server.Response(Newtonsoft.Json.JsonConvert.SerializeObject(toJson));
             }
 
 
