@@ -270,7 +270,7 @@ namespace uno.office
                     numbers.Add(number);
                 }
             }
-            for (int row = Top; row <= Math.Max(lastRow, Sheet.HiddenRows.DefaultIfEmpty(0).Max()); row++)
+            for (int row = Top; row <= Math.Min(Bottom, Math.Max(lastRow, Sheet.HiddenRows.DefaultIfEmpty(0).Max())); row++)
             {
                 string text = Sheet.Content(Left, row);
                 if (fields.All(field => Meets(field, text, numbers)))
