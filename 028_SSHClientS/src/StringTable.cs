@@ -40,4 +40,14 @@ internal static partial class StringTable
 		seed += -~~-~-~-~-~(-330084756 - baseValue + mixed);
 		options |= (StringTable.LoadOptions)16;
 	}
+
+	[System.Flags]
+	private enum LoadOptions
+	{
+	}
+
+	internal static string bt(int id)
+	{
+		return id.ToString();
+	}
 }
