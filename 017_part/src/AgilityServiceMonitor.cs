@@ -93,8 +93,8 @@ public sealed class MonitorService : System.ServiceProcess.ServiceBase {
             timer.Elapsed += new System.Timers.ElapsedEventHandler(Timer_Elapsed);
             // BaseDirectory is the folder the service assembly loaded from, so both executables
             // are expected beside it.
-            primaryProcess.StartInfo.FileName = System.AppDomain.CurrentDomain.BaseDirectory + ServiceSupport.GetString(-647609903);
-            secondaryProcess.StartInfo.FileName = System.AppDomain.CurrentDomain.BaseDirectory + ServiceSupport.GetString(-647609922);
+            primaryProcess.StartInfo.FileName = System.IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, ServiceSupport.GetString(-647609903));
+            secondaryProcess.StartInfo.FileName = System.IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, ServiceSupport.GetString(-647609922));
         } catch (System.Exception ex) {
             // Any constructor failure is logged rather than thrown, so the service object is still
             // handed to Run.
@@ -183,7 +183,7 @@ public sealed class MonitorService : System.ServiceProcess.ServiceBase {
         }
         // The false argument overwrites the file, so it always holds just the latest state as a
         // single line.
-        using (System.IO.StreamWriter writer = new System.IO.StreamWriter(System.AppDomain.CurrentDomain.BaseDirectory + ServiceSupport.GetString(-647610214), false)) {
+        using (System.IO.StreamWriter writer = new System.IO.StreamWriter(System.IO.Path.Combine(System.AppDomain.CurrentDomain.BaseDirectory, ServiceSupport.GetString(-647610214)), false)) {
             writer.WriteLine(sessionState);
         }
     }
