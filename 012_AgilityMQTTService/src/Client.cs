@@ -1,4 +1,3 @@
-using AgilityDataManagement.Models.Socket;
 using AgilityLog;
 using Newtonsoft.Json;
 using System;
@@ -20,7 +19,7 @@ namespace AgilityMQTTService
     {
         protected MqttClient MqttClient;
         protected string ClientId;
-        public EventHandler<SocketBroadcast> OnIncomingBroadcast;
+        public EventHandler<AgilityBroadcast> OnIncomingBroadcast;
 
         public Client(string clientId,
             AgilityBroadcastSubscription[] channels,
@@ -39,8 +38,8 @@ namespace AgilityMQTTService
                 byte[] _P12 = new byte[P12.Length];
                 RootCA.Read(_RootCA, 0, _RootCA.Length);
                 P12.Read(_P12, 0, _P12.Length);
-                var caCert = X509Certificate.CreateFromCertFile("AgilityMQTTService.Security.ca.crt");
-                var ClientCert = new X509Certificate2(_RootCA);
+                var caCert = new X509Certificate(_RootCA);
+                var ClientCert = new X509Certificate2(_P12);
                 MqttClient = new MqttClient(ipAddress, 8883, true
                     , caCert, ClientCert, MqttSslProtocols.TLSv1_2);
             }
@@ -90,10 +89,10 @@ namespace AgilityMQTTService
             MqttClient.MqttMsgPublishReceived += MqttClient_MqttMsgPublishReceived;
         }
 
-        private void RaiseIncomingBroadcast(SocketBroadcast message)
+        private void RaiseIncomingBroadcast(AgilityBroadcast message)
         {
             // Copy the delegate so it cannot become null between the check and the call.
-            EventHandler<SocketBroadcast> handler = OnIncomingBroadcast;
+            EventHandler<AgilityBroadcast> handler = OnIncomingBroadcast;
             if (handler != null)
             {
                 handler(this, message);
@@ -104,10 +103,10 @@ namespace AgilityMQTTService
         {
             try
             { 
-                // The payload must be UTF-8 JSON matching SocketBroadcast. Any failure is rethrown
+                // The payload must be UTF-8 JSON matching AgilityBroadcast. Any failure is rethrown
                 // with only its message.
                 string message = Encoding.UTF8.GetString(e.Message);
-                SocketBroadcast SocketBroadcast = Newtonsoft.Json.JsonConvert.DeserializeObject<SocketBroadcast>(message);
+                AgilityBroadcast SocketBroadcast = Newtonsoft.Json.JsonConvert.DeserializeObject<AgilityBroadcast>(message);
                 RaiseIncomingBroadcast(SocketBroadcast);
             }
             catch (Exception ex)

@@ -9,6 +9,7 @@ namespace AgilityMQTTService
         STOP_AUTO = 1,
         SEND_SCREEN = 2,
         SCHEDULE_AUTO = 3,
-        SEND_LOG = 4
+        SEND_LOG = 4,
+        Broadcast = 5
     }
 }
