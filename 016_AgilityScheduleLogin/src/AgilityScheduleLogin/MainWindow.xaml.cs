@@ -6,7 +6,7 @@ using System.Windows;
 using AgilityLog;
 using AgilityMQTTService;
 using AgilityService.Mqtt;
-using AgilityTransversal.Cryptograpy.ServiceEncryption;
+using static AgilityTransversal.Cryptograpy.ServiceEncryption;
 using AgilityScheduleLogin.AutoLogin;
 using AgilityScheduleLogin.Schedule;
 

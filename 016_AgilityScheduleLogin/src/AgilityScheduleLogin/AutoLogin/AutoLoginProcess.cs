@@ -2,7 +2,7 @@ using System;
 using System.IO;
 using System.Linq;
 using AgilityLog;
-using AgilityTransversal.Cryptograpy.ServiceEncryption;
+using static AgilityTransversal.Cryptograpy.ServiceEncryption;
 
 namespace AgilityScheduleLogin.AutoLogin
 {
@@ -20,7 +20,7 @@ namespace AgilityScheduleLogin.AutoLogin
 
         public static void ExecuteLogin(string automationName, string lastActionLocation)
         {
-            var infoList = LoginEncryption.Decrypt(File.ReadAllText(LoginInfoLocation)).Split('\n');
+            var infoList = File.ReadAllLines(LoginInfoLocation).Select(line => LoginEncryption.Decrypt(line));
 
             var loginInfo = infoList.FirstOrDefault(x => x.Contains(automationName));
 

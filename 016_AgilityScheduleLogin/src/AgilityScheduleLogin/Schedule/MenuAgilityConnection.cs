@@ -1,6 +1,6 @@
 using System;
 using System.IO;
-using AgilityTransversal.Cryptograpy.ServiceEncryption;
+using static AgilityTransversal.Cryptograpy.ServiceEncryption;
 
 namespace AgilityScheduleLogin.Schedule
 {

@@ -118,6 +118,7 @@ namespace AgilityService.Mqtt
             catch (Exception ex)
             {
                 Log.StaticError("Start MQTT", "Start Connection", ex.Message);
+                throw;
             }
         }
 
@@ -135,7 +136,7 @@ namespace AgilityService.Mqtt
                     Log.LogEvent(nameof(InitializeMqttService), "Initialize Service Connection",
                         $@"Cannot start Mqtt connection: {ex.Message}");
 
-                    Task.Delay(10000);
+                    Task.Delay(10000).Wait();
                 }
         }
     }
