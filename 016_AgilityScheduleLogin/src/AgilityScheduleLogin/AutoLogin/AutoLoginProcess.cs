@@ -22,7 +22,7 @@ namespace AgilityScheduleLogin.AutoLogin
         {
             var infoList = File.ReadAllLines(LoginInfoLocation).Select(line => LoginEncryption.Decrypt(line));
 
-            var loginInfo = infoList.FirstOrDefault(x => x.Contains(automationName));
+            var loginInfo = infoList.FirstOrDefault(x => x.Split(';').Last() == automationName);
 
             if (string.IsNullOrEmpty(loginInfo)) throw new Exception("Automation hasn't AutoLogin Info");
 
