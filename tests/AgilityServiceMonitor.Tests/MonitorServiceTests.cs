@@ -94,6 +94,8 @@ namespace AgilityServiceMonitor.Tests
 				Shell("kill " + service.Pids(Programs[0])[0]);
 				Assert.True(WaitFor(() => service.Pids(Programs[0]).Length == 2, 30), "the 20 s timer restarts the exited program");
 				Assert.Single(service.Pids(Programs[1]));
+				Assert.True(WaitFor(() => Directory.GetFiles(Path.Combine(service.Folder, "eventlog"), "*.log", SearchOption.AllDirectories)
+					.Any(entry => File.ReadAllText(entry).Contains("InstanceID: 101")), 5), "the restart is written to the event log");
 				int[] running = Programs.Select(program => service.Pids(program).Last()).ToArray();
 				service.Signal("USR1");
 				Assert.True(WaitFor(() => !running.Any(IsAlive), 10), "pause kills both programs");
