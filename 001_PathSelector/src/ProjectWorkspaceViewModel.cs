@@ -1,4 +1,4 @@
-using AgilityFramework.Utility.ConstantsUtility;
+using static AgilityFramework.Utility.ConstantsUtility;
 using Prism.Mvvm;
 using System;
 using System.IO;

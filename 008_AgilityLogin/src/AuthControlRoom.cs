@@ -159,7 +159,7 @@ namespace AgilityLogin
             }
 
             var relativePath = ConnectionAddress + ConstantsUtility.Authentication;
-            var body = $@"{{""username"":""{EscapeJsonValue(username)}"",""password"":""{EscapeJsonValue(password)}"",""source"":""{EscapeJsonValue(source)}"",""device"":""{EscapeJsonValue(Environment.MachineName)}"",""company"":""{EscapeJsonValue(Environment.UserDomainName)}";
+            var body = $@"{{""username"":""{EscapeJsonValue(username)}"",""password"":""{EscapeJsonValue(password)}"",""source"":""{EscapeJsonValue(source)}"",""device"":""{EscapeJsonValue(Environment.MachineName)}"",""company"":""{EscapeJsonValue(Environment.UserDomainName)}""}}";
 
             var result = AgilityConnection.GetUrlContent(ConnectionAddress, relativePath, body);
 
@@ -239,7 +239,7 @@ namespace AgilityLogin
 
         public void SetLanguagePreference()
         {
-            var language = AgilityLanguage.Language.English.ToString();
+            var language = AgilityLanguage.Language.En.ToString();
 
             if (!string.IsNullOrWhiteSpace(AgilityConnection?.AgilityDataManagement.AgilityConfiguration.UserSettings?.Preferences?.Language))
             {
@@ -512,6 +512,8 @@ namespace AgilityLogin
             {
                 _taskControlSession?.Dispose();
                 _tokenControlSessionSource?.Dispose();
+                _taskControlSession = null;
+                _tokenControlSessionSource = null;
 
                 await Logout(string.Empty);
 
@@ -523,13 +525,16 @@ namespace AgilityLogin
         {
             await SaveCredentials(UserName, Password, Remember, AutoLogin, string.Empty);
 
+            // The server logout goes out while the token is still set.
+            var response = AgilityConnection.GetContent(ConnectionAddress + ConstantsUtility.Logout, string.Empty, Constants.EmptyStringEncoding, string.Empty, GetTokenHeader(), 60_000);
+
             AuthUtility.UserAuthenticated.logout(AutoLogin);
             AgilityConnection.AgilityDataManagement.AgilityConfiguration.UserSettings.logout(AutoLogin);
             AgilityConnection.AgilityDataManagement.SaveToConfigurationFile();
 
             OnLogout?.Invoke(this, reason);
 
-            Log.LogEvent(EnumResources.Logout, EnumResources.Access, AgilityConnection.GetContent(ConnectionAddress + ConstantsUtility.Logout, string.Empty, Constants.EmptyStringEncoding, string.Empty, GetTokenHeader(), 60_000), Log.LogSeverity.Warning);
+            Log.LogEvent(EnumResources.Logout, EnumResources.Access, response, Log.LogSeverity.Warning);
         }
 
         public void ReadCredentials()

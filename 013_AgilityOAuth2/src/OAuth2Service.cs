@@ -28,7 +28,7 @@ namespace AgilityOAuth2
 			try
 			{
 				string text = "source=" + source + "&token=" + token + "&objectId=" + objectId;
-				OpenBrowser(text);
+				OpenBrowser(_connection.ConnectionAddress + "?" + text);
 				user = await Polling(source, token, _cts.Token);
 			}
 			catch (Exception ex)
@@ -55,7 +55,7 @@ namespace AgilityOAuth2
 			Task<User> result;
 			try
 			{
-				string text = "?token=" + source + "";
+				string text = "?token=" + token + "";
 				Dictionary<string, string> dictionary = new Dictionary<string, string>();
 				dictionary.Add("Authorization", "Bearer " + token);
 				Dictionary<string, string> headers = dictionary;

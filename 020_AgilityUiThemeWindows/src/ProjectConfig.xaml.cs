@@ -1,5 +1,5 @@
 using AgilityDataManagement.Models.AgilityProject;
-using AgilityFramework.Playback.Global;
+using AgilityFramework.Playback;
 using System.Collections.Generic;
 using System.Linq;
 using System.Text.RegularExpressions;
@@ -48,7 +48,7 @@ namespace AgilityUiTheme.Windows
 
             // The entry is found by name and value, not by reference, so with duplicates the first
             // matching entry is removed.
-            automationSetting = Global.AutomationData.AgilityConfiguration.AgilityProjectSettings.AutomationSettings.FirstOrDefault(x => x.VariableName == automationSetting.VariableName && x.Value == automationSetting.Value);
+            automationSetting = Global.AutomationData.AgilityConfiguration.AgilityProjectSettings.AutomationSettings.FirstOrDefault(x => x.Name == automationSetting.Name && x.Value == automationSetting.Value);
             
             if (automationSetting == null)
                 return;
@@ -68,6 +68,22 @@ namespace AgilityUiTheme.Windows
             // A cleared selection, or more than one added item, passes null; otherwise the item's
             // text.
             SetControlValue(e.AddedItems.Count > 1 || e.AddedItems.Count == 0 ? null : e.AddedItems[0]?.ToString(), GetControl(control, ControlKind.ComboBox, control?.Name, out var _));
+        }
+
+        private void ComboBoxLoaded(object sender, RoutedEventArgs e)
+        {
+            // The combo offers the variable types and shows the row's own type.
+            if (sender is not ComboBox comboBox || comboBox.DataContext is not AutomationSetting automationSetting)
+                return;
+
+            comboBox.ItemsSource = AutomationSetting.ComboBoxItems;
+            comboBox.SelectedItem = automationSetting.Type;
+        }
+
+        private void DatePickerChanged(object sender, SelectionChangedEventArgs e)
+        {
+            var control = (sender as DatePicker);
+            SetControlValue(control?.SelectedDate?.ToString(), GetControl(control, ControlKind.DatePicker, control?.Name, out var _));
         }
 
         private void PasswordChanged(object sender, RoutedEventArgs e)
@@ -113,6 +129,50 @@ namespace AgilityUiTheme.Windows
         
         #region  Get controls
 
+        /// <summary>
+        /// Finds the control of the given kind in the row of the given control; the row's setting gives the
+        /// list position in AutomationSettings. Null when the control belongs to no setting.
+        /// </summary>
+        private FrameworkElement GetControl(FrameworkElement control, ControlKind controlKind, string name, out int listPosition)
+        {
+            listPosition = control?.DataContext is AutomationSetting automationSetting
+                ? Global.AutomationData.AgilityConfiguration.AgilityProjectSettings.AutomationSettings.IndexOf(automationSetting)
+                : -1;
+
+            if (listPosition < 0)
+                return null;
+
+            if (control.GetType().Name == controlKind.ToString())
+                return control;
+
+            return (control.Parent as Panel)?.Children.OfType<FrameworkElement>().FirstOrDefault(x => x.GetType().Name == controlKind.ToString());
+        }
+
+        private void SetControlValue(string value, FrameworkElement control)
+        {
+            // The combo holds the setting's type; every other control holds its value.
+            if (control?.DataContext is not AutomationSetting automationSetting)
+                return;
+
+            if (control is ComboBox)
+                automationSetting.Type = value;
+            else
+                automationSetting.Value = value;
+        }
+
+        private void SetControlValue(object sender, System.Windows.Forms.DialogResult dialogResult, string path)
+        {
+            // A cancelled dialog leaves the row as it was; a chosen path goes into the row's text box.
+            if (dialogResult != System.Windows.Forms.DialogResult.OK)
+                return;
+
+            if (GetControl(sender as FrameworkElement, ControlKind.TextBox, null, out var _) is not TextBox textBox)
+                return;
+
+            textBox.Text = path;
+            SetControlValue(path, textBox);
+        }
+
         private void LeaveSettingsFolder(object sender, RoutedEventArgs e)
         {
             var projectSettingsFolder = new System.Windows.Forms.FolderBrowserDialog {ShowNewFolderButton = true};
@@ -145,7 +205,7 @@ namespace AgilityUiTheme.Windows
         private void PreviewTextInputOnly_Number(object sender, TextCompositionEventArgs e)
         {
             Regex regex = new Regex(@"[^0-9]+", RegexOptions.ECMAScript);
-            e.Handled = !regex.IsMatch(e.Text);
+            e.Handled = regex.IsMatch(e.Text);
         }
 
         private void SpaceForbidden(object sender, KeyEventArgs e)

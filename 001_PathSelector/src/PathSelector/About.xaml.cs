@@ -27,6 +27,8 @@ namespace PathSelector
 
         #region Private Field
 
+        private static readonly string AgilityStudioNameWindow = AgilityLogin.Properties.EnumResources.AgilityStudio;
+
         private readonly string[] _addresses = AgilityFramework.AgilityConnection.GetConnectionAddresses();
         private readonly DispatcherTimer _timer = new DispatcherTimer();
         private AgilityLogin.ControlRoomLoginWindow _loginWindow;
@@ -70,7 +72,7 @@ namespace PathSelector
                     if (this._authenticationControlRoom.AutoLogin || this._authenticationControlRoom.GetConnectionFromMenuAgility())
                     {
                         var login = await this._authenticationControlRoom.Login(this._authenticationControlRoom.UserName, this._authenticationControlRoom.Password, this._authenticationControlRoom.Remember, this._authenticationControlRoom.AutoLogin, 15000, AgilityStudioNameWindow);
-                        if (login == AgilityLogin.LoginResult.Connected)
+                        if (login == AgilityLogin.LoginResult.Success)
                         {
                             this.UserControl_LoginControl(true, false);
                         }
@@ -126,6 +128,7 @@ namespace PathSelector
                     2000);
 
                 this._timer.Interval = TimeSpan.FromHours(6);
+                this._timer.Tick -= this.LoginTimer_Elapsed;
                 this._timer.Tick += this.LoginTimer_Elapsed;
                 this._timer.Start();
             }
@@ -193,6 +196,13 @@ namespace PathSelector
         private void OnDisconnectionControlRoom(object sender, string message)
         {
             this.Dispatcher.Invoke(new Action(() => this.OnDisconnection?.Invoke(this, message)));
+        }
+
+        private void ShowControlLogin(string status)
+        {
+            // Raised with "login" after each login and with the logout name after a logout, which asks for the login again.
+            if (status != "login")
+                this.Dispatcher.Invoke(new Action(() => this.ShowControlLogin(false, false)));
         }
 
         private void ShowControlLogin(bool isAuthenticated, bool StartRecoveryProcess)

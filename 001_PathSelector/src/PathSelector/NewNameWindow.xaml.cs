@@ -40,7 +40,7 @@ namespace PathSelector
         void Search()
         {
             string extension = "*.awfproj";
-            var directories = Directory.GetFiles(PathTextBox.Text, extension).Where(f => System.IO.File.GetAttributes(f) != System.IO.FileAttributes.Hidden).Select(System.IO.Path.GetFileNameWithoutExtension).ToArray();
+            var directories = Directory.GetFiles(PathTextBox.Text, extension).Where(f => (System.IO.File.GetAttributes(f) & System.IO.FileAttributes.Hidden) == 0).Select(System.IO.Path.GetFileNameWithoutExtension).ToArray();
             NameWorkSpaces.Clear();
             NameWorkSpaces.AddRange(directories);
 

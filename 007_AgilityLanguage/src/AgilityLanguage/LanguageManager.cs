@@ -82,7 +82,7 @@ namespace AgilityLanguage
 		/// </summary>
 		/// <param name="application">The application.</param>
 		/// <param name="additionalDictionaries">The additional dictionaries.</param>
-		public static void LoadLanguageFiles(AgilityMode application, string[] additionalDictionaries)
+		public static void LoadLanguageFiles(AgilityMode application, string[] additionalDictionaries = null)
 		{
 			SetApplication(application);
 
@@ -122,18 +122,17 @@ namespace AgilityLanguage
 		{
 			var dictionary = GetLanguageResourceDictionary(dictName);
 
-			// Only dictionaries already merged into the application are reloaded; other names are
-			// skipped.
+			// A name not merged yet gets its dictionary on the first load.
 			if (dictionary == null)
-				return;
+				dictionary = new ResourceDictionary();
 
 			// Re-adding after the Source change puts the dictionary last, and later merged
 			// dictionaries win key lookups.
 			Application.Current.Resources.MergedDictionaries.Remove(dictionary);
 
 			// For Es and "Common" this gives
-			// "..\\..\\General\\Language\\Languages/es/Common.xaml".
-			dictionary.Source = new System.Uri("..\\..\\General\\Language\\Languages/"
+			// "pack://application:,,,/AgilityLanguage;component/Languages/es/Common.xaml".
+			dictionary.Source = new System.Uri("pack://application:,,,/AgilityLanguage;component/Languages/"
 					+ Language.ToString().ToLower() + "/"
 					+ dictName +
 					".xaml", System.UriKind.Absolute);

@@ -1,0 +1,49 @@
+using System.Linq;
+using System.Threading;
+using System.Threading.Tasks;
+using AgilityFramework;
+using AgilityOAuth2;
+using Xunit;
+
+public class OAuth2ServiceTests
+{
+    private static OAuth2Service Service(ControlRoomStandIn server) =>
+        new OAuth2Service(new AgilityConnection(null, new[] { server.Address }, false), new CancellationTokenSource());
+
+    [Fact]
+    public async Task ReLoginAsync_SendsTheTokenToRevalidate_AndHandsBackTheUserOrTheWholeRefusal()
+    {
+        using (var server = new ControlRoomStandIn((request, body) =>
+                   request.Url.AbsolutePath != "/token/revalidate" ? string.Empty
+                   : request.QueryString["token"] == "good" ? "{\"success\":true,\"Username\":\"ana\",\"Token\":\"good\"}"
+                   : "{\"success\":false,\"error\":\"expired\"}"))
+        {
+            var user = await Service(server).ReLoginAsync("agilitystudio", "good");
+            Assert.True(user.success);
+            Assert.Equal("ana", user.Username);
+            Assert.Contains("GET /token/revalidate?token=good|Bearer good|", server.Requests);
+
+            var refused = await Service(server).ReLoginAsync("agilitystudio", "old");
+            Assert.False(refused.success);
+            Assert.Equal("{\"success\":false,\"error\":\"expired\"}", refused.error);
+
+            var count = server.Requests.Count;
+            Assert.False((await Service(server).ReLoginAsync("agilitystudio", string.Empty)).success);
+            Assert.Equal(count, server.Requests.Count);
+        }
+    }
+
+    [Fact]
+    public async Task LoginAsync_PollsTheServerUntilItHandsTheUser()
+    {
+        using (var server = new ControlRoomStandIn((request, body) =>
+                   request.RawUrl.StartsWith("/visitor") ? "{\"success\":true,\"Username\":\"ana\",\"Token\":\"t\"}" : string.Empty))
+        {
+            var user = await Service(server).LoginAsync("agilitystudio", "visitor", "hash");
+
+            Assert.True(user.success);
+            Assert.Equal("ana", user.Username);
+            Assert.Single(server.Requests.Where(r => r.StartsWith("GET /visitoragilitystudio")));
+        }
+    }
+}
