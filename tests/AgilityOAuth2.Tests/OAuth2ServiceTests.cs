@@ -1,4 +1,3 @@
-using System.Linq;
 using System.Threading;
 using System.Threading.Tasks;
 using AgilityFramework;
@@ -18,17 +17,18 @@ public class OAuth2ServiceTests
                    : request.QueryString["token"] == "good" ? "{\"success\":true,\"Username\":\"ana\",\"Token\":\"good\"}"
                    : "{\"success\":false,\"error\":\"expired\"}"))
         {
-            var user = await Service(server).ReLoginAsync("agilitystudio", "good");
+            var service = Service(server);
+            var user = await service.ReLoginAsync("agilitystudio", "good");
             Assert.True(user.success);
             Assert.Equal("ana", user.Username);
             Assert.Contains("GET /token/revalidate?token=good|Bearer good|", server.Requests);
 
-            var refused = await Service(server).ReLoginAsync("agilitystudio", "old");
+            var refused = await service.ReLoginAsync("agilitystudio", "old");
             Assert.False(refused.success);
             Assert.Equal("{\"success\":false,\"error\":\"expired\"}", refused.error);
 
             var count = server.Requests.Count;
-            Assert.False((await Service(server).ReLoginAsync("agilitystudio", string.Empty)).success);
+            Assert.False((await service.ReLoginAsync("agilitystudio", string.Empty)).success);
             Assert.Equal(count, server.Requests.Count);
         }
     }
@@ -43,7 +43,7 @@ public class OAuth2ServiceTests
 
             Assert.True(user.success);
             Assert.Equal("ana", user.Username);
-            Assert.Single(server.Requests.Where(r => r.StartsWith("GET /visitoragilitystudio")));
+            Assert.Single(server.Requests, r => r.StartsWith("GET /visitoragilitystudio"));
         }
     }
 }
