@@ -119,11 +119,10 @@ sealed class NativeMessageHost : Host
 
 	protected override void ProcessReceivedMessage(Newtonsoft.Json.Linq.JObject message)
 	{
-		// A payload equal to the placeholder text is ignored, so it never completes the window's
-		// pending response. TrySetResult lets only the first result through, and later ones are
-		// dropped.
-		if (message["payload"].ToString() != "transfer not identified") 
-			_host.ResponseSource.TrySetResult(message.ToString());
+		// A payload equal to the placeholder text is ignored, so it never reaches the window. The
+		// window completes its pending response with the message, or forwards it to the pipe.
+		if (message["payload"]?.ToString() != "transfer not identified") 
+			_host.ShowMessage(message.ToString());
 	}
 
 }

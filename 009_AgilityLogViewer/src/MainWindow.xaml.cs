@@ -224,14 +224,14 @@ namespace AgilityLogViewer
         private void ButtonBase_OnClick(object sender, RoutedEventArgs e)
         {
             var obj = (sender as System.Windows.Controls.Button)?.DataContext as ActionTabItem;
-            if (FilterTabControl.Items.Count < 2)
+            if (FilterTabControl.Items.Count < 1)
                 return;
 
             // get selected tab index
             var selected = FilterTabControl.Items.IndexOf(obj);
 
             // if last tab was selected then select newly last tab
-            if (selected == FilterTabControl.Items.Count - 2)
+            if (selected == FilterTabControl.Items.Count - 1)
                 FilterTabControl.SelectedIndex--;
 
             // remove tab

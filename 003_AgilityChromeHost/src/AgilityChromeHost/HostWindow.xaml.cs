@@ -94,12 +94,12 @@ namespace AgilityChromeHost
 
             if (this.nmhRequestMessage?["CommandLineArgs"] != null)
             {
-                nmhRequestMessage["CommandLineArgs"] = this.nmhRequestMessage["Browser"];
+                nmhRequestMessage["CommandLineArgs"] = this.nmhRequestMessage["CommandLineArgs"];
             }
 
             if (this.nmhRequestMessage?["Browser"] != null)
             {
-                nmhRequestMessage["Browser"] = this.nmhRequestMessage["CommandLineArgs"];
+                nmhRequestMessage["Browser"] = this.nmhRequestMessage["Browser"];
             }
 
             nmhRequestMessage["OriginalRequest"] = this.nmhRequestMessage;
@@ -113,16 +113,17 @@ namespace AgilityChromeHost
             // Create a new TaskCompletionSource with timeout
 
             ResponseSource = new TaskCompletionSource<String>();
+            var responseSource = ResponseSource;
 
             // TrySetCanceled does nothing if the extension already answered, so the timer cannot
             // overwrite a result.
             Task timeoutTask = Task.Delay(_taskResposneTimeOut).ContinueWith(t =>
             {
-                ResponseSource.TrySetCanceled();
+                responseSource.TrySetCanceled();
 
             });
 
-            _nmh.SendMessage(nmhRequestMessage);
+            _nmh?.SendMessage(nmhRequestMessage);
 
             Task.Run(async () =>
             {
@@ -301,6 +302,7 @@ namespace AgilityChromeHost
 
                     // Throws unless the message is a JSON object.
                     JObject jsonRequest = JObject.Parse(jsonNMhMessage);
+                    this.nmhRequestMessage = jsonRequest;
                     if (jsonRequest?["OriginalRequest"] != null)
                     {
                         jsonNMhMessage = jsonRequest?["OriginalRequest"]["Message"].Value<String>();

@@ -25,6 +25,7 @@ namespace Shell {
     using System.Windows;
     using System.Windows.Controls;
     using MessageBox = AgilityUiTheme.Windows.MessageBox;
+    using ProjectProperties = AgilityDataManagement.Models.AgilityProject.AutomationProperties;
     
     
     /// <summary>
@@ -272,8 +273,8 @@ namespace Shell {
 
             Title = $"{projectProperties.AgilityRunWindowsTitle} v({projectProperties.AutomationVersion})  Studio: v({applicationVersion})";
             WindowStartupLocation = System.Windows.WindowStartupLocation.Manual;
-            Left = projectProperties.AgilityRunStartupLocation.Y;
-            Top = projectProperties.AgilityRunStartupLocation.X;
+            Left = projectProperties.AgilityRunStartupLocation.X;
+            Top = projectProperties.AgilityRunStartupLocation.Y;
             if (projectProperties.AgilityRunAutoExecute) {
                 var result = PlaybackControl.ExecuteAuto();
                 if (!result) {
