@@ -1,0 +1,34 @@
+''' <summary>
+''' The tray icon. Show and Hide show and hide the icon, never a window; its menu opens the
+''' screens of the part and exits.
+''' </summary>
+Public NotInheritable Class CTray
+    Inherits Form
+
+    Friend WithEvents TrayIcon As New NotifyIcon
+    Friend WithEvents TrayMenu As New ContextMenuStrip
+
+    Public Sub New()
+        TrayIcon.Icon = ImageResources.GetIconResource01()
+        TrayIcon.Text = My.Application.Info.Title
+        TrayIcon.ContextMenuStrip = TrayMenu
+        TrayMenu.Items.Add("Options", Nothing, Sub() MyModule.Forms.OptionsForm.Show())
+        TrayMenu.Items.Add("Settings", Nothing, Sub() MyModule.Forms.SettingsForm2.Show())
+        TrayMenu.Items.Add("Capture options", Nothing, Sub() MyModule.Forms.OptionsDialog.Show())
+        TrayMenu.Items.Add("Rectangle capture", Nothing, Sub() MyModule.Forms.ScreenCaptureOverlay.Show())
+        TrayMenu.Items.Add("Freehand capture", Nothing, Sub() MyModule.Forms.SnipOverlayForm.Show())
+        TrayMenu.Items.Add("Quick look", Nothing, Sub() MyModule.Forms.WaitForm.Show())
+        TrayMenu.Items.Add("Pen", Nothing, Sub() MyModule.Forms.PenSettingsForm.Show())
+        TrayMenu.Items.Add("Image size", Nothing, Sub() MyModule.Forms.ImageResizeForm.Show())
+        TrayMenu.Items.Add("Clip image", Nothing, Sub() MyModule.Forms.ImageResizeForm2.Show())
+        TrayMenu.Items.Add("JPEG quality", Nothing, Sub() MyModule.Forms.JpegQualityForm.Show())
+        TrayMenu.Items.Add("Hot corner", Nothing, Sub() MyModule.Forms.WindowSizeDialog.Show())
+        TrayMenu.Items.Add("Exit", Nothing, Sub() Application.Exit())
+    End Sub
+
+    Protected Overrides Sub SetVisibleCore(value As Boolean)
+        TrayIcon.Visible = value
+        MyBase.SetVisibleCore(False)
+    End Sub
+
+End Class

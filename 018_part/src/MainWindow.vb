@@ -1,0 +1,30 @@
+''' <summary>
+''' The main window: holds the capture state the screens read and write, and on load sets the
+''' settings schema, the Print Screen hook and the tray going.
+''' </summary>
+Public NotInheritable Class MainWindow
+    Inherits Form
+
+    Public CaptureMode As Integer
+    Public AnimationMode As Integer
+    Public CheckSnippetBeforeProceed As Boolean
+    Public TopBottomSize As Integer = 15
+    Public SideSize As Integer = 15
+    Public affdown As Boolean
+    Public mtmr As New Timer
+    Public mtmr2 As New Timer
+    Public TimerActivity As New Timer
+    Public TimerCapture As New Timer
+    ' The whole virtual screen, which the rectangle overlay covers.
+    Public forme_interne As Size = SystemInformation.VirtualScreen.Size
+    Public zone_entiere As Point = SystemInformation.VirtualScreen.Location
+    ' The rectangle overlay is the capture dialog OptionsDialog opens.
+    Public CaptureDialog As Form = MyModule.Forms.ScreenCaptureOverlay
+
+    Private Sub MainWindow_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        ConfigFormLoader.InitializeSchema()
+        PrintScreenHook.SetEnabled(SettingsAccessor.Settings.printbutton > 0 Or SettingsAccessor.Settings.sprintbutton > 0)
+        MyModule.Forms.CTray.Show()
+    End Sub
+
+End Class
