@@ -23,7 +23,7 @@ Friend NotInheritable Class SingleInstanceApp
         For Each cmd As String In e.CommandLine
             ' The switch is the last character of each argument, so any prefix such as "/" or "-"
             ' is ignored.
-            Dim switch As String = cmd.Substring(cmd.Length - 1)
+            Dim switch As String = Right(cmd, 1)
             Select Case switch
                 Case "q"
                     bExit = True
