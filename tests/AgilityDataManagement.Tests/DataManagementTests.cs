@@ -1,5 +1,7 @@
 using System;
 using System.IO;
+using System.Collections.Generic;
+using AgilityDataManagement.Models.Machine;
 using AgilityDataManagement.Models.MenuAgility;
 using AgilityDataManagement.Models.User;
 using Newtonsoft.Json;
@@ -46,6 +48,19 @@ namespace AgilityDataManagement.Tests
             Assert.False(connection.IsValidResponse("{\"Success\":false,\"Code\":\"DENIED\"}", "HASH2", out _));
             Assert.False(connection.IsValidResponse("not json", "HASH2", out _));
             Assert.Equal(string.Empty, connection.GetData(new PasswordVault { data = ControlRoomEncryption.Encrypt("[broken") }));
+        }
+    
+        [Fact]
+        public void Machine_GetAutomation_FindsByIdFirstThenByFileName()
+        {
+            var invoices = new Automation { Id = 7, Name = "Invoices", FileName = "Invoices.agt" };
+            var payroll = new Automation { Id = 8, Name = "Payroll", FileName = "Payroll.agt" };
+            var machine = new Machine { Groups = new List<Group> { new Group { Automations = new List<Automation> { invoices, payroll } } } };
+
+            Assert.Same(payroll, machine.GetAutomation("Invoices.agt", 8));
+            Assert.Same(invoices, machine.GetAutomation("Invoices.agt", 0));
+            Assert.Null(machine.GetAutomation("Other.agt", 0));
+            Assert.Null(new Machine().GetAutomation("Invoices.agt", 0));
         }
     }
 }
