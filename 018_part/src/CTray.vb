@@ -26,9 +26,12 @@ Public NotInheritable Class CTray
         TrayMenu.Items.Add("Exit", Nothing, Sub() Application.Exit())
     End Sub
 
-    Protected Overrides Sub SetVisibleCore(value As Boolean)
-        TrayIcon.Visible = value
-        MyBase.SetVisibleCore(False)
+    Public Shadows Sub Show()
+        TrayIcon.Visible = True
+    End Sub
+
+    Public Shadows Sub Hide()
+        TrayIcon.Visible = False
     End Sub
 
 End Class

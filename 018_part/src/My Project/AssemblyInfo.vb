@@ -1,0 +1,2 @@
+' The VB test project reaches the part's Friend types.
+<Assembly: System.Runtime.CompilerServices.InternalsVisibleTo("App.Tests")>

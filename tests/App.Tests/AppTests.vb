@@ -1,0 +1,113 @@
+Imports System.IO
+Imports System.IO.Compression
+Imports Microsoft.VisualBasic.ApplicationServices
+
+Public Class AppTests
+
+    Private Shared Sub Relaunch(ParamArray args As String())
+        Dim e As New StartupNextInstanceEventArgs(New ObjectModel.ReadOnlyCollection(Of String)(args), False)
+        GetType(WindowsFormsApplicationBase).GetMethod("OnStartupNextInstance", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(MyModule.Application, {e})
+    End Sub
+
+    <Fact>
+    Public Sub StartShowsTrayAndRelaunchTogglesItAndClosesForms()
+        UiThread.Run(Sub()
+                         MyModule.Forms.MainWindow.Show()
+                         Assert.True(MyModule.Forms.CTray.TrayIcon.Visible)
+                         Dim user = MyModule.Forms.ThisUser
+                         user.Show()
+                         Relaunch("/q")
+                         Assert.False(MyModule.Forms.CTray.TrayIcon.Visible)
+                         Assert.True(user.IsDisposed)
+                         Relaunch("-f")
+                         Assert.True(MyModule.Forms.CTray.TrayIcon.Visible)
+                         Relaunch("t")
+                         Assert.False(MyModule.Forms.CTray.TrayIcon.Visible)
+                         Relaunch("")
+                         Assert.True(MyModule.Forms.CTray.TrayIcon.Visible)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub JpegQualitySavesAndReachesOpenProjects()
+        UiThread.Run(Sub()
+                         MyModule.Forms.ThisProjects.Show()
+                         Dim dialog = MyModule.Forms.JpegQualityForm
+                         dialog.Show()
+                         dialog.QualityTrack.Value = 42
+                         dialog.OkButton.PerformClick()
+                         Assert.Equal(42, SettingsAccessor.Settings.JPEGquality)
+                         Assert.Equal(42, MyModule.Forms.ThisProjects.JpegQuality)
+                         Assert.True(dialog.IsDisposed)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub WindowSizeDialogWritesHotCornerSize()
+        UiThread.Run(Sub()
+                         Dim dialog = MyModule.Forms.WindowSizeDialog
+                         dialog.Show()
+                         dialog.WidthUpDown.Value = 30
+                         dialog.HeightUpDown.Value = 40
+                         Assert.Equal(30, MyModule.Forms.MainWindow.TopBottomSize)
+                         Assert.Equal(40, MyModule.Forms.MainWindow.SideSize)
+                         dialog.Close()
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CaptureOptionsSetModesAndCloseWhenCaptureDialogSaysOk()
+        UiThread.Run(Sub()
+                         Dim capture As New Form
+                         AddHandler capture.Shown, Sub() capture.DialogResult = DialogResult.OK
+                         MyModule.Forms.MainWindow.CaptureDialog = capture
+                         Dim dialog = MyModule.Forms.OptionsDialog
+                         dialog.Show()
+                         dialog.EnableCheckBox.Checked = False
+                         Assert.False(MyModule.Forms.MainWindow.CheckSnippetBeforeProceed)
+                         dialog.EnableCheckBox.Checked = True
+                         Assert.True(MyModule.Forms.MainWindow.CheckSnippetBeforeProceed)
+                         dialog.ConfigureButton.PerformClick()
+                         Assert.Equal(1, MyModule.Forms.MainWindow.CaptureMode)
+                         Assert.Equal(1, MyModule.Forms.MainWindow.AnimationMode)
+                         Assert.Equal(DialogResult.OK, dialog.DialogResult)
+                         Assert.True(dialog.IsDisposed)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PenSettingsLoadFromSettingsAndSetEditor()
+        UiThread.Run(Sub()
+                         SettingsAccessor.Settings.pencol = Color.Blue
+                         SettingsAccessor.Settings.txtfont = New Font(FontFamily.GenericSansSerif, 14)
+                         Dim pen = MyModule.Forms.PenSettingsForm
+                         pen.Show()
+                         Assert.Equal(Color.Blue.ToArgb(), pen.ColorSwatch.BackColor.ToArgb())
+                         Assert.Equal(14.0F, pen.NoteTextBox.Font.Size)
+                         pen.ThicknessInput.Value = 9
+                         pen.TransparencyInput.Value = 30
+                         pen.StyleTwoRadio.Checked = True
+                         pen.CapRoundRadio.Checked = True
+                         pen.SizeInput.Value = 8
+                         Assert.Equal(9, SettingsAccessor.Settings.penthi)
+                         Assert.Equal(30, SettingsAccessor.Settings.transp)
+                         Dim editor = MyModule.Forms.EditorForm
+                         Assert.True(editor.arrow)
+                         Assert.False(editor.write)
+                         Assert.Equal(1, editor.arpos)
+                         Assert.Equal(4.0F, editor.arlength)
+                         pen.Close()
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub CrashTextIsLengthThenGzip()
+        Dim text = "System.Exception: crash äöü"
+        Dim data = Convert.FromBase64String(MyModule.Application.CompressToBase64(text))
+        Assert.Equal(System.Text.Encoding.UTF8.GetByteCount(text), BitConverter.ToInt32(data, 0))
+        Using gz As New GZipStream(New MemoryStream(data, 4, data.Length - 4), CompressionMode.Decompress), reader As New StreamReader(gz)
+            Assert.Equal(text, reader.ReadToEnd())
+        End Using
+    End Sub
+
+End Class

@@ -1,0 +1,46 @@
+''' <summary>
+''' Runs test bodies on one thread with a message loop, where the part's default form instances
+''' live. Without a DISPLAY it starts its own Xvfb.
+''' </summary>
+Friend Module UiThread
+
+    Private Host As Control
+
+    Private Function Start() As Control
+        If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")) Then
+            ' Xvfb is stopped once this process has gone.
+            Dim script = "Xvfb -displayfd 1 -screen 0 1024x768x24 & while kill -0 " & Process.GetCurrentProcess().Id & " 2>/dev/null; do sleep 1; done; kill $!"
+            Dim xvfb = Process.Start(New ProcessStartInfo("sh", "-c """ & script & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Environment.SetEnvironmentVariable("DISPLAY", ":" & xvfb.StandardOutput.ReadLine().Trim())
+        End If
+        Dim ready As New Threading.ManualResetEvent(False)
+        Dim created As Control = Nothing
+        Dim t As New Threading.Thread(Sub()
+                                          created = New Control()
+                                          Dim handle = created.Handle
+                                          ready.Set()
+                                          Application.Run()
+                                      End Sub)
+        t.IsBackground = True
+        t.SetApartmentState(Threading.ApartmentState.STA)
+        t.Start()
+        ready.WaitOne()
+        Return created
+    End Function
+
+    Public Sub Run(ByVal body As Action)
+        SyncLock GetType(UiThread)
+            If Host Is Nothing Then Host = Start()
+        End SyncLock
+        Dim failure As Exception = Nothing
+        Host.Invoke(Sub()
+                        Try
+                            body()
+                        Catch ex As Exception
+                            failure = ex
+                        End Try
+                    End Sub)
+        If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
+    End Sub
+
+End Module
