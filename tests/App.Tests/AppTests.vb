@@ -25,15 +25,26 @@ Public Class AppTests
                          Assert.False(MyModule.Forms.CTray.TrayIcon.Visible)
                          Relaunch("")
                          Assert.True(MyModule.Forms.CTray.TrayIcon.Visible)
+                         ' The first of f, A, I or t ends the scan; a q before it is overruled.
+                         Relaunch("/q", "/A", "/q")
+                         Assert.True(MyModule.Forms.CTray.TrayIcon.Visible)
                      End Sub)
     End Sub
 
     <Fact>
     Public Sub JpegQualitySavesAndReachesOpenProjects()
         UiThread.Run(Sub()
-                         MyModule.Forms.ThisProjects.Show()
+                         MyModule.Forms.ThisProjects.JpegQuality = 0
                          Dim dialog = MyModule.Forms.JpegQualityForm
                          dialog.Show()
+                         dialog.QualityTrack.Value = 17
+                         dialog.OkButton.PerformClick()
+                         Assert.Equal(17, SettingsAccessor.Settings.JPEGquality)
+                         Assert.Equal(0, MyModule.Forms.ThisProjects.JpegQuality)
+                         MyModule.Forms.ThisProjects.Show()
+                         dialog = MyModule.Forms.JpegQualityForm
+                         dialog.Show()
+                         Assert.Equal(17, dialog.QualityTrack.Value)
                          dialog.QualityTrack.Value = 42
                          dialog.OkButton.PerformClick()
                          Assert.Equal(42, SettingsAccessor.Settings.JPEGquality)
@@ -45,8 +56,10 @@ Public Class AppTests
     <Fact>
     Public Sub WindowSizeDialogWritesHotCornerSize()
         UiThread.Run(Sub()
+                         MyModule.Forms.MainWindow.TopBottomSize = 20
                          Dim dialog = MyModule.Forms.WindowSizeDialog
                          dialog.Show()
+                         Assert.Equal(20D, dialog.WidthUpDown.Value)
                          dialog.WidthUpDown.Value = 30
                          dialog.HeightUpDown.Value = 40
                          Assert.Equal(30, MyModule.Forms.MainWindow.TopBottomSize)
@@ -55,14 +68,21 @@ Public Class AppTests
                      End Sub)
     End Sub
 
+    Private Shared Function Answering(ByVal result As DialogResult) As Form
+        Dim capture As New Form
+        AddHandler capture.Shown, Sub() capture.DialogResult = result
+        Return capture
+    End Function
+
     <Fact>
     Public Sub CaptureOptionsSetModesAndCloseWhenCaptureDialogSaysOk()
         UiThread.Run(Sub()
-                         Dim capture As New Form
-                         AddHandler capture.Shown, Sub() capture.DialogResult = DialogResult.OK
-                         MyModule.Forms.MainWindow.CaptureDialog = capture
+                         MyModule.Forms.MainWindow.CaptureDialog = Answering(DialogResult.Cancel)
                          Dim dialog = MyModule.Forms.OptionsDialog
                          dialog.Show()
+                         dialog.ConfigureButton.PerformClick()
+                         Assert.False(dialog.IsDisposed)
+                         MyModule.Forms.MainWindow.CaptureDialog = Answering(DialogResult.OK)
                          dialog.EnableCheckBox.Checked = False
                          Assert.False(MyModule.Forms.MainWindow.CheckSnippetBeforeProceed)
                          dialog.EnableCheckBox.Checked = True

@@ -33,13 +33,15 @@ Friend Module UiThread
             If Host Is Nothing Then Host = Start()
         End SyncLock
         Dim failure As Exception = Nothing
-        Host.Invoke(Sub()
-                        Try
-                            body()
-                        Catch ex As Exception
-                            failure = ex
-                        End Try
-                    End Sub)
+        Dim pending = Host.BeginInvoke(Sub()
+                                        Try
+                                            body()
+                                        Catch ex As Exception
+                                            failure = ex
+                                        End Try
+                                    End Sub)
+        ' A form left modal would block the run for good.
+        If Not pending.AsyncWaitHandle.WaitOne(60000) Then Throw New TimeoutException()
         If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
     End Sub
 
