@@ -33,7 +33,7 @@ namespace CalcHost
             WatchParentProcess();
             this.InitializeComponent();
             stepRegistration = SingletonHelper<StepRegistration>.Instance;
-            pipeServer = new PipeServer(PipeServerName.ServerOpenOfficeCalc);
+            pipeServer = new PipeServer(PipeServerName.ServerOpenOfficeCalc + Process.GetCurrentProcess().Id);
             // The handler is subscribed before Listen, so no request can arrive without it.
             pipeServer.PipeAction += HandleRequest;
             pipeServer.Listen();

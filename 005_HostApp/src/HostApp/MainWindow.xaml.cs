@@ -65,11 +65,11 @@ namespace HostApp
             }
             finally
             {
-                // Reply keys are the property names IsSuccess, DataResponse and Log.
+                // Reply keys are the ones PipeClient.SendPipeProcess reads: IsSucceed, Response and Log.
                 var response = new Dictionary<string, string>
                 {
-                    { nameof(pipe.IsSuccess), pipe.IsSuccess.ToString() },
-                    { nameof(pipe.DataResponse), pipe.DataResponse },
+                    { "IsSucceed", pipe.IsSuccess.ToString() },
+                    { "Response", pipe.DataResponse },
                     { nameof(pipe.Log), pipe.Log },
                 };
                 pipe.JsonResponse = JsonConvert.SerializeObject(response);

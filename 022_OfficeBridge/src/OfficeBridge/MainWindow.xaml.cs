@@ -23,7 +23,7 @@ namespace OfficeBridge
             Watch();
             InitializeComponent();
             _acciones = AgilityFramework.SingletonHelper<PipeCommand>.Instance;
-            server = new AgilityFramework.PipeManager.PipeServer(AgilityFramework.PipeManager.PipeServerName.ServerOpenOfficeWriter);
+            server = new AgilityFramework.PipeManager.PipeServer(AgilityFramework.PipeManager.PipeServerName.ServerOpenOfficeWriter + Process.GetCurrentProcess().Id);
             server.PipeAction += new AgilityFramework.PipeManager.DelegateAction(AsyncCallbackAction);
             server.Listen();
         }
@@ -58,9 +58,9 @@ namespace OfficeBridge
                 Dictionary<string, string> toJson = new Dictionary<string, string>();
 
 
-                toJson.Add("Success",      (pipe?.IsSuccess ?? false).ToString());
+                toJson.Add("IsSucceed",    (pipe?.IsSuccess ?? false).ToString());
                 toJson.Add("Response",     pipe?.DataResponse ?? string.Empty);
-                toJson.Add("Errors",       pipe?.Log ?? string.Empty);
+                toJson.Add("Log",          pipe?.Log ?? string.Empty);
 
                 pipe?.JsonResponse = Newtonsoft.Json.JsonConvert.SerializeObject(toJson);
 
@@ -75,7 +75,7 @@ namespace OfficeBridge
         {
             string[] args = Environment.GetCommandLineArgs();
 
-            if (args.Length < 2 || !args[1].ToLower().StartsWith("server"))
+            if (args.Length < 2 || !args[1].ToLower().StartsWith("agility"))
                 Environment.Exit(0);
 
             this.processName = args[1].ToLower();

@@ -16,14 +16,18 @@ namespace AgilityFramework.PipeManager
             { nameof(PipeServerName.ServerMenuAgility), Program.AGILITY_PATH + @"\Agility.MenuAgility.exe"},
             { nameof(PipeServerName.ServerSnippingTool), Program.AGILITY_PATH + @"\Agility.SnippingTool.exe"},
             { nameof(PipeServerName.ServerOpenOfficeWriter), Program.AGILITY_PATH + @"\Agility.WriterDocument.exe"},
-            { nameof(PipeServerName.ServerSap), Program.AGILITY_PATH + @"\Agility.SAPConnector.exe"}
+            { nameof(PipeServerName.ServerSap), Program.AGILITY_PATH + @"\Agility.SAPConnector.exe"},
+            { nameof(PipeServerName.ServerOpenOfficeCalc), Program.AGILITY_PATH + @"\AgilityCalcManager.exe"},
+            { nameof(PipeServerName.ServerHelpers), Program.AGILITY_PATH + @"\AgilityHelpers.exe"}
         };
 
         public static readonly Dictionary<string, int> Processes = new Dictionary<string, int> {
             { nameof(PipeServerName.ServerMenuAgility), 0},
             { nameof(PipeServerName.ServerSnippingTool), 0},
             { nameof(PipeServerName.ServerOpenOfficeWriter), 0},
-            { nameof(PipeServerName.ServerSap), 0}
+            { nameof(PipeServerName.ServerSap), 0},
+            { nameof(PipeServerName.ServerOpenOfficeCalc), 0},
+            { nameof(PipeServerName.ServerHelpers), 0}
         };
 
         /// <summary>
