@@ -11,6 +11,7 @@ using static AgilityTransversal.Cryptograpy.ServiceEncryption;
 
 namespace AgilityScheduleLogin.Tests
 {
+	[Collection("Program folder")]
 	public sealed class ScheduleValidationTests : IDisposable
 	{
 		private static readonly string Folder = AppDomain.CurrentDomain.BaseDirectory;

@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Threading.Tasks;
+using AgilityDataManagement;
 using AgilityLog;
 using AgilityMQTTService;
 
@@ -94,6 +95,7 @@ namespace AgilityService.Mqtt
             {
                 var clientId = $"SCHEDULE.{DomainName}.{MachineName}";
                 Log.LogEvent("InitializeMqttService", "Try to start Connection", clientId);
+                var mqttServer = new DataManagement().AgilityConfiguration.MenuSettings.MqttServer;
 
                 MqttService = new Client(clientId,
                     new[]
@@ -110,7 +112,7 @@ namespace AgilityService.Mqtt
                                 Topic = $"{clientId}"
                             }
                         },
-                    false, "manager.broker-host.example");
+                    false, string.IsNullOrWhiteSpace(mqttServer) ? "manager.broker-host.example" : mqttServer);
                 MqttService.OnIncomingBroadcast += OnIncomingBroadcast;
 
                 Log.LogEvent("InitializeMqttService", "Start Connection", "Connection Success");
