@@ -229,6 +229,7 @@ namespace AgilityLogin
             _auth.Remember = rememberCheckBox.IsChecked.GetValueOrDefault();
             _auth.AutoLogin = autoLoginCheckBox.IsChecked.GetValueOrDefault();
             await _auth.Logout();
+            _isConnected = false;
             ControlRoom.IsConnected = false;
             emailTextBox.IsEnabled = true;
             passwordBox.IsEnabled = true;
