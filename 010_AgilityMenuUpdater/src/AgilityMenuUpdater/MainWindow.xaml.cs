@@ -144,10 +144,10 @@ namespace AgilityMenuUpdater
                 ProxyUrl = ConfigurationManager.AppSettings["ProxyServer"];
                 return new WebProxy(ProxyUrl) { UseDefaultCredentials = true };
             }
-            string _isProxyEnabled = Registry.GetValue("HKEY_CURRENT_USER\\Software\\Microsoft\\Windows\\CurrentVersion\\Internet Settings", "ProxyEnable", 0).ToString();
+            string _isProxyEnabled = Registry.GetValue("HKEY_CURRENT_USER\\Software\\Microsoft\\Windows\\CurrentVersion\\Internet Settings", "ProxyEnable", 0)?.ToString();
             if (_isProxyEnabled != "1")
                 return null;
-            string _proxyServer = Registry.GetValue(@"HKEY_CURRENT_USER\Software\Microsoft\Windows\CurrentVersion\Internet Settings", "ProxyServer", "").ToString();
+            string _proxyServer = Registry.GetValue(@"HKEY_CURRENT_USER\Software\Microsoft\Windows\CurrentVersion\Internet Settings", "ProxyServer", "")?.ToString();
             if (string.IsNullOrEmpty(_proxyServer))
                 return null;
             ProxyUrl = _proxyServer;
