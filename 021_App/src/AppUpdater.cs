@@ -1,4 +1,5 @@
 using AgilityFramework;
+using PipeManager = AgilityFramework.PipeManager;
 using AgilityFramework.Utility;
 using AgilityLog;
 using App;

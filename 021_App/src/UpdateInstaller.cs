@@ -16,14 +16,14 @@ public sealed partial class UpdateInstaller
     MainWindow _mainWindow;
 
     readonly Log _log = new Log(Log.AgilityApplication.StandaloneUpdater, false, ConstantsUtility.BaseDirectoryLocation, "Updater");
-    readonly string _downloadFile = ConstantsUtility.BaseDirectoryLocation + @"AgilityLog\";
+    readonly string _downloadFile = ConstantsUtility.BaseDirectoryLocation + @"AgilityUpdater.zip";
     readonly string _extractPath = ConstantsUtility.BaseDirectoryLocation + @"AgilityUpdater\";
     readonly string _backupPath = ConstantsUtility.BaseDirectoryLocation + @"AgilityBackup\";
     readonly string _installPath = ConstantsUtility.BaseDirectoryLocation + @"AgilityLog\";
 
     AgilityConnection _requestServer = new AgilityConnection(AgilityConnection.GetProxyConfiguration(), AgilityConnection.GetConnectionAddresses());
     readonly AppUpdater _appUpdater = new AppUpdater();
-    readonly AutoResetEvent _downloader = new AutoResetEvent(false);
+    AutoResetEvent _downloader => _mainWindow._downloader;
 
     public UpdateInstaller(MainWindow mainWindow)
     {
@@ -145,6 +145,22 @@ public sealed partial class UpdateInstaller
             _log.LogMyEvent("Updater", "Downloader", exception);
             _mainWindow.ExitApplication();
         }
+    }
+
+    /// <summary>
+    /// Copies one extracted file into the installation; with an installation present, the file it replaces is kept in the backup first.
+    /// </summary>
+    private void ApplyFile(string file, bool exists)
+    {
+        string destination = file.Replace(_extractPath, _installPath);
+
+        if (exists && File.Exists(destination))
+        {
+            BackupFile(destination);
+        }
+
+        Directory.CreateDirectory(Path.GetDirectoryName(destination));
+        File.Copy(file, destination, true);
     }
 
     private void BackupFile(string filePath)

@@ -48,12 +48,12 @@ namespace App
         }
 
         AgilityConnection _requestServer = new AgilityConnection(AgilityConnection.GetProxyConfiguration(), AgilityConnection.GetConnectionAddresses());
-        readonly string _filesPath = ConstantsUtility.BaseDirectoryLocation + @"AgilityLog\";
+        readonly string _filesPath = ConstantsUtility.BaseDirectoryLocation + @"AgilityUpdater.zip";
         readonly string _filesUpdate = ConstantsUtility.BaseDirectoryLocation + @"AgilityUpdater\";
 
         readonly Log _updateLog = new Log(Log.AgilityApplication.StandaloneUpdater, false, ConstantsUtility.BaseDirectoryLocation, "Updater");
         readonly AppUpdater _preferencesUpdater;
-        readonly AutoResetEvent _downloader = new AutoResetEvent(false);
+        internal readonly AutoResetEvent _downloader = new AutoResetEvent(false);
         private readonly UpdateInstaller _updateInstaller;
 
         private string ShortcutLanguage { get; set; }
@@ -143,9 +143,9 @@ namespace App
                 _updateInstaller.ApplyDownloadedFiles();
                 _preferencesUpdater.RunUpdate(this);
 
-                ExitApplication();
-
                 MessageBox.Show(LanguageManager.GetString(StringRes.Message_Update_Done), "Agility Updater", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Asterisk);
+
+                ExitApplication();
             }
             catch (Exception exception)
             {
