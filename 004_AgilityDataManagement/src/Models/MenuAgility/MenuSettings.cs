@@ -31,6 +31,10 @@ namespace AgilityDataManagement.Models.MenuAgility
 
         public bool UseSocket { get; set; }
 
+        public string MqttServer { get; set; }
+
+        public bool UseMosquitto { get; set; }
+
         public bool UseMonitor { get; set; }
 
         public bool UseTitleValidator { get; set; }

@@ -8,12 +8,13 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Forms;
 using AgilityFramework;
-using AgilityTransversal.Cryptograpy.ServiceEncryption;
+using static AgilityTransversal.Cryptograpy.ServiceEncryption;
 using AgilityTransversal.Windows;
 using Application = System.Windows.Application;
 using AgilityDataManagement.Models.MenuAgility;
 using AgilityLog;
 using ModalMessageBox = System.Windows.MessageBox;
+using Menu_Agility;
 
 namespace Agility.Desktop
 {
@@ -23,7 +24,7 @@ namespace Agility.Desktop
     public sealed partial class SettingsWindow : Window
     {
         private readonly string _link = AppDomain.CurrentDomain.BaseDirectory;
-        private MenuSettings _settings = new MenuSettings();
+        private MenuSettings _settings = MenuConstants.DataManagement.AgilityConfiguration.MenuSettings;
 
         public SettingsWindow(AgilityConnection agilityApi, List<string> instances = null)
         {
@@ -45,17 +46,17 @@ namespace Agility.Desktop
             try
             {
                 Log.LogEvent("Settings", "LoadToLogin", "Se creo Nuevo Login", Log.LogSeverity.Information, string.Empty);
-                ProxyCheckBox.IsChecked = Session.fo.AgilityConfiguration.MenuSettings?.UseProxy ?? true;
-                AutoUpdateCheckBox.IsChecked = Session.fo.AgilityConfiguration.MenuSettings?.AutomaticUpdate ?? true;
-                ProxyServerBox.Text = Session.fo.AgilityConfiguration.MenuSettings?.ProxyServer ?? string.Empty;
-                InstancesBox.Text = Session.fo.AgilityConfiguration.MenuSettings?.Instances ?? string.Empty;
-                RecorderPathBox.Text = Session.fo.AgilityConfiguration.MenuSettings?.PathScreenRecorder ?? string.Empty;
-                SocketServerBox.Text = Session.fo.AgilityConfiguration.MenuSettings?.SocketServer ?? string.Empty;
-                ScheduleTimePicker.Text = Session.fo.AgilityConfiguration.MenuSettings?.ScheduleUpdate ?? string.Empty;
-                MultiInstanceCheckBox.IsChecked = Session.fo.AgilityConfiguration.MenuSettings?.MultiInstance ?? false;
-                UseSocketCheckBox.IsChecked = Session.fo.AgilityConfiguration.MenuSettings?.UseSocket ?? false;
-                TitleValidatorCheckBox.IsChecked = Session.fo.AgilityConfiguration.MenuSettings?.UseTitleValidator ?? false;
-                MonitorCheckBox.IsChecked = Session.fo.AgilityConfiguration.MenuSettings?.UseMonitor ?? false;
+                ProxyCheckBox.IsChecked = MenuConstants.DataManagement.AgilityConfiguration.MenuSettings?.UseProxy ?? true;
+                AutoUpdateCheckBox.IsChecked = MenuConstants.DataManagement.AgilityConfiguration.MenuSettings?.AutomaticUpdate ?? true;
+                ProxyServerBox.Text = MenuConstants.DataManagement.AgilityConfiguration.MenuSettings?.ProxyServer ?? string.Empty;
+                InstancesBox.Text = MenuConstants.DataManagement.AgilityConfiguration.MenuSettings?.Instances ?? string.Empty;
+                RecorderPathBox.Text = MenuConstants.DataManagement.AgilityConfiguration.MenuSettings?.PathScreenRecorder ?? string.Empty;
+                SocketServerBox.Text = MenuConstants.DataManagement.AgilityConfiguration.MenuSettings?.SocketServer ?? string.Empty;
+                ScheduleTimePicker.Text = MenuConstants.DataManagement.AgilityConfiguration.MenuSettings?.ScheduleUpdate ?? string.Empty;
+                MultiInstanceCheckBox.IsChecked = MenuConstants.DataManagement.AgilityConfiguration.MenuSettings?.MultiInstance ?? false;
+                UseSocketCheckBox.IsChecked = MenuConstants.DataManagement.AgilityConfiguration.MenuSettings?.UseSocket ?? false;
+                TitleValidatorCheckBox.IsChecked = MenuConstants.DataManagement.AgilityConfiguration.MenuSettings?.UseTitleValidator ?? false;
+                MonitorCheckBox.IsChecked = MenuConstants.DataManagement.AgilityConfiguration.MenuSettings?.UseMonitor ?? false;
             }
             catch (Exception ex)
             {
@@ -80,7 +81,7 @@ namespace Agility.Desktop
             _settings.UseSocket = UseSocketCheckBox.IsChecked != null && Convert.ToBoolean(UseSocketCheckBox.IsChecked);
             _settings.UseTitleValidator = TitleValidatorCheckBox.IsChecked != null && Convert.ToBoolean(TitleValidatorCheckBox.IsChecked);
             _settings.UseMonitor = MonitorCheckBox.IsChecked != null && Convert.ToBoolean(MonitorCheckBox.IsChecked);
-            Session.fo.AgilityConfiguration.MenuSettings = _settings;
+            MenuConstants.DataManagement.AgilityConfiguration.MenuSettings = _settings;
             Log.LogEvent("Settings", "Settings", "Los datos fueron salvados correctamente", Log.LogSeverity.Information, string.Empty);
             ModalMessageBox.Show("Los datos se guardaron correctamente ...", "Agility Menu", MessageBoxButton.OK, MessageBoxImage.Information);
 

@@ -26,7 +26,7 @@ namespace Menu_Agility.CallRemote
 
         internal override void HandleGetRequest(HttpProcessor httpProcessor)
         {
-            httpProcessor.SendResponse($"{{ \"result\":\"error\", \"description\":\"use post instead\",timestamp: \"{GetCurrentDateTime()}\" }}");
+            httpProcessor.SendResponse($"{{ \"result\":\"error\", \"description\":\"use post instead\",\"timestamp\": \"{GetCurrentDateTime()}\" }}");
         }
 
         internal override void HandlePostRequest(HttpProcessor httpProcessor, HttpRequest inputData)
@@ -42,7 +42,7 @@ namespace Menu_Agility.CallRemote
                 r.args.ToList().ForEach(x =>
                 {
                     //Generamos un string con los argumentos que espera el método para ejectuar la automatizacion
-                    agrs += $"\"{x.Value}\"";
+                    agrs += $" \"{x.Value}\"";
                 });
                 var result = OnRun(r.auto, agrs);
 
@@ -90,9 +90,9 @@ namespace Menu_Agility.CallRemote
             var descr = "";
             if (description != null)
             {
-                descr = $",  description: \"{description}\"";
+                descr = $",  \"description\": \"{description}\"";
             }
-            httpProcessor.SendResponse($"{{ result: \"{result}\"{descr}, timestamp: \"{GetCurrentDateTime()}\"  }}");
+            httpProcessor.SendResponse($"{{ \"result\": \"{result}\"{descr}, \"timestamp\": \"{GetCurrentDateTime()}\"  }}");
         }
 
         private static string GetCurrentDateTime()

@@ -9,7 +9,7 @@ using System.Windows;
 using System.Windows.Controls;
 using AgilityFramework;
 using AgilityLog;
-using AgilityTransversal.Cryptograpy.ServiceEncryption;
+using static AgilityTransversal.Cryptograpy.ServiceEncryption;
 using AgilityTransversal.Windows;
 using Menu_Agility.Utility;
 
@@ -23,7 +23,7 @@ namespace Menu_Agility.Forms
         #region Fields
         private Configuration config;
         private readonly string currentDirectory = AppDomain.CurrentDomain.BaseDirectory;
-        private AgilityDataManagement.Models.MenuAgility.MenuSettings menuSettings = new AgilityDataManagement.Models.MenuAgility.MenuSettings();
+        private AgilityDataManagement.Models.MenuAgility.MenuSettings menuSettings = MenuConstants.DataManagement.AgilityConfiguration.MenuSettings;
         #endregion
         #region Constructor
         public SettingsWindow(AgilityConnection connection, List<string> autosName = null)
