@@ -25,8 +25,6 @@ namespace AgilityDataManagement.Models.MenuAgility
             set => _socketServer = value;
         }
 
-        public string MqttServer { get; set; }
-
         public string ScheduleUpdate { get; set; }
 
         public bool MultiInstance { get; set; }
