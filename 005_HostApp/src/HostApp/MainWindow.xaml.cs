@@ -65,11 +65,11 @@ namespace HostApp
             }
             finally
             {
-                // Reply keys are the property names IsSuccess, DataResponse and Log.
+                // Reply keys are the ones PipeClient.SendPipeProcess reads: IsSucceed, Response and Log.
                 var response = new Dictionary<string, string>
                 {
-                    { nameof(pipe.IsSuccess), pipe.IsSuccess.ToString() },
-                    { nameof(pipe.DataResponse), pipe.DataResponse },
+                    { "IsSucceed", pipe.IsSuccess.ToString() },
+                    { "Response", pipe.DataResponse },
                     { nameof(pipe.Log), pipe.Log },
                 };
                 pipe.JsonResponse = JsonConvert.SerializeObject(response);
@@ -90,6 +90,8 @@ namespace HostApp
                     Environment.Exit(0);
                 }
             }
+            else
+                Environment.Exit(0);
             cmd = arguments[1].ToLower();
         }
 
@@ -104,7 +106,7 @@ namespace HostApp
             while (true)
             {
                 // Drops the extension, so "host.exe" becomes "host".
-                var processFindIndex = Process.GetProcessesByName(cmd.Substring(0, cmd.LastIndexOf('.')));
+                var processFindIndex = Process.GetProcessesByName(System.IO.Path.GetFileNameWithoutExtension(cmd));
                 try
                 {
 
