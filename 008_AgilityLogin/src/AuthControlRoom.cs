@@ -5,6 +5,7 @@ using AgilityFramework.Utility;
 using AgilityLanguage;
 using AgilityLog;
 using AgilityOAuth2;
+using AgilityPipeServer;
 using AgilityTransversal.Cryptograpy;
 using AgilityUiTheme.Windows;
 using AgilityLogin.Properties;
@@ -41,8 +42,10 @@ namespace AgilityLogin
         private CancellationTokenSource _tokenControlSessionSource;
         private CancellationTokenSource _tokenSource;
         private ControlStatusLogin StatusLogin;
+        private readonly PipeServerInit _pipeServerInit = new PipeServerInit(new Log(Log.AgilityApplication.AgilityAutomatizer));
         
-        public AuthControlRoom() { }
+        // The login status pipe answers what the last status told: "login" or the logout.
+        public AuthControlRoom() { StatusLogin += status => _pipeServerInit._currentStatusLogin = status == "login"; }
 
         public event ControlStatusLogin EventSendSatusLogin
         {
@@ -385,6 +388,8 @@ namespace AgilityLogin
                 _pipeServer.PipeAction += ProcessPipeAction;
 
                 _pipeServer.Listen();
+
+                _ = _pipeServerInit.StarPipeServer(this, PipeServerName.ServerAgilityStudioLogin + ".MessageServer");
 
                 SaveCredentialsConfigFile();
             }

@@ -1,7 +1,10 @@
 using System;
 using System.Diagnostics;
 using System.Threading.Tasks;
+using System.Reflection;
+using AgilityFramework.PipeManager;
 using AgilityLog;
+using AgilityLogin;
 using FuntionsPipeInterface;
 using PipeMethodCalls;
 using PipeMethodCalls.NetJson;
@@ -26,7 +29,7 @@ namespace AgilityPipeServer.Tests
         [Fact]
         public async Task LoginPipeAnswersTheCurrentLoginStatusAcrossRestarts()
         {
-            var pipeName = "Agility.Studio.Login.Test" + Process.GetCurrentProcess().Id;
+            var pipeName = "Agility.Login.Status.Test" + Process.GetCurrentProcess().Id;
             var init = new PipeServerInit(new Log(Log.AgilityApplication.AgilityIntercommunication, false, AppDomain.CurrentDomain.BaseDirectory));
             var serving = init.StarPipeServer(this, pipeName);
             Assert.False(await AskStatusLogin(pipeName));
@@ -37,6 +40,21 @@ namespace AgilityPipeServer.Tests
             var restarted = init.StarPipeServer(this, pipeName);
             Assert.True(await AskStatusLogin(pipeName));
             await init.ServerPipe2.StopListenAsync();
+        }
+    
+        [Fact]
+        public async Task StudioLoginServesTheLoginStatusTheAuthenticationTells()
+        {
+            PipeServerName.ServerAgilityStudioLogin = "Agility.Studio.Login.Test" + Process.GetCurrentProcess().Id;
+            var room = new AuthControlRoom();
+            var status = (AuthControlRoom.ControlStatusLogin)typeof(AuthControlRoom).GetField("StatusLogin", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(room);
+            status("login");
+            typeof(AuthControlRoom).GetMethod("StartListeningLoginPipe", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(room, null);
+
+            var pipeName = PipeServerName.ServerAgilityStudioLogin + ".MessageServer";
+            Assert.True(await AskStatusLogin(pipeName));
+            status(AgilityLogin.Properties.EnumResources.Logout);
+            Assert.False(await AskStatusLogin(pipeName));
         }
     }
 }
