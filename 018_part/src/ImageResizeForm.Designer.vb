@@ -172,7 +172,7 @@ Partial Class ImageResizeForm
 		Me.PixelHeightLabel.Name = "PixelHeightLabel"
 		Me.PixelHeightLabel.Size = New System.Drawing.Size(36, 13)
 		Me.PixelHeightLabel.TabIndex = 5
-		Me.PixelHeightLabel.Text = "Width"
+		Me.PixelHeightLabel.Text = "Height"
 		'
 		'PixelWidthLabel
 		'
@@ -181,7 +181,7 @@ Partial Class ImageResizeForm
 		Me.PixelWidthLabel.Name = "PixelWidthLabel"
 		Me.PixelWidthLabel.Size = New System.Drawing.Size(37, 13)
 		Me.PixelWidthLabel.TabIndex = 4
-		Me.PixelWidthLabel.Text = "Height"
+		Me.PixelWidthLabel.Text = "Width"
 		'
 		'PixelHeightBox
 		'
@@ -246,7 +246,7 @@ Partial Class ImageResizeForm
 		Me.PercentHeightLabel.Name = "PercentHeightLabel"
 		Me.PercentHeightLabel.Size = New System.Drawing.Size(36, 13)
 		Me.PercentHeightLabel.TabIndex = 9
-		Me.PercentHeightLabel.Text = "Width"
+		Me.PercentHeightLabel.Text = "Height"
 		'
 		'PercentHeightBox
 		'
@@ -266,7 +266,7 @@ Partial Class ImageResizeForm
 		Me.PercentWidthLabel.Name = "PercentWidthLabel"
 		Me.PercentWidthLabel.Size = New System.Drawing.Size(37, 13)
 		Me.PercentWidthLabel.TabIndex = 8
-		Me.PercentWidthLabel.Text = "Height"
+		Me.PercentWidthLabel.Text = "Width"
 		'
 		'PercentWidthBox
 		'
@@ -356,7 +356,7 @@ Partial Class ImageResizeForm
 		Me.InchHeightLabel.Name = "InchHeightLabel"
 		Me.InchHeightLabel.Size = New System.Drawing.Size(36, 13)
 		Me.InchHeightLabel.TabIndex = 5
-		Me.InchHeightLabel.Text = "Width"
+		Me.InchHeightLabel.Text = "Height"
 		'
 		'InchWidthLabel
 		'
@@ -365,7 +365,7 @@ Partial Class ImageResizeForm
 		Me.InchWidthLabel.Name = "InchWidthLabel"
 		Me.InchWidthLabel.Size = New System.Drawing.Size(37, 13)
 		Me.InchWidthLabel.TabIndex = 4
-		Me.InchWidthLabel.Text = "Height"
+		Me.InchWidthLabel.Text = "Width"
 		'
 		'InchHeightBox
 		'

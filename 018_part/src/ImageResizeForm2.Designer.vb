@@ -186,7 +186,7 @@ Partial Class ImageResizeForm2
         Me.ResetButton.Name = "ResetButton"
         Me.ResetButton.Size = New System.Drawing.Size(220, 23)
         Me.ResetButton.TabIndex = 6
-        Me.ResetButton.Text = "Save"
+        Me.ResetButton.Text = "Reset"
         Me.ResetButton.UseVisualStyleBackColor = True
         '
         'CloseButton
@@ -196,7 +196,7 @@ Partial Class ImageResizeForm2
         Me.CloseButton.Name = "CloseButton"
         Me.CloseButton.Size = New System.Drawing.Size(75, 23)
         Me.CloseButton.TabIndex = 7
-        Me.CloseButton.Text = "Reset"
+        Me.CloseButton.Text = "Save"
         Me.CloseButton.UseVisualStyleBackColor = True
         '
         'KeepAspectCheckBox

@@ -24,8 +24,8 @@ Public Class ImageResizeForm2
         If ImageFileDialog.ShowDialog() = DialogResult.OK Then
             Try
                 LoadImage(ImageFileDialog.FileName)
-                aspectRatio = (My.Forms.MainForm.OriginalClipImage.Width) / My.Forms.MainForm.OriginalClipImage.Height
-                SaveButton.Enabled = (My.Forms.MainForm.ClipImage.Width > 2)
+                aspectRatio = (My.Forms.EditorForm.OriginalClipImage.Width) / My.Forms.EditorForm.OriginalClipImage.Height
+                SaveButton.Enabled = (My.Forms.EditorForm.ClipImage.Width > 2)
             Catch
                 MsgBox("Image could not be imported", vbCritical, "Error!")
             End Try
@@ -36,22 +36,22 @@ Public Class ImageResizeForm2
         ' Setting the up-downs below raises their change handlers. Keeping syncEnabled False stops
         ' those handlers from calling ApplySize, which would call this method again.
         syncEnabled = False
-        SourcePictureBox.Image = My.Forms.MainForm.ClipImage
-        PreviewPictureBox.Image = My.Forms.MainForm.ClipImage
+        SourcePictureBox.Image = My.Forms.EditorForm.ClipImage
+        PreviewPictureBox.Image = My.Forms.EditorForm.ClipImage
         ' The maximum is at least 1000 and is raised to the image size so the values below fit,
         ' e.g. a 1200-wide clip gives a maximum of 1200.
-        WidthUpDown.Maximum = If(My.Forms.MainForm.ClipImage.Width <= 1000, 1000, My.Forms.MainForm.ClipImage.Width)
-        HeightUpDown.Maximum = If(My.Forms.MainForm.ClipImage.Height <= 1000, 1000, My.Forms.MainForm.ClipImage.Height)
-        WidthUpDown.Value = My.Forms.MainForm.ClipImage.Width
-        HeightUpDown.Value = My.Forms.MainForm.ClipImage.Height
+        WidthUpDown.Maximum = If(My.Forms.EditorForm.ClipImage.Width <= 1000, 1000, My.Forms.EditorForm.ClipImage.Width)
+        HeightUpDown.Maximum = If(My.Forms.EditorForm.ClipImage.Height <= 1000, 1000, My.Forms.EditorForm.ClipImage.Height)
+        WidthUpDown.Value = My.Forms.EditorForm.ClipImage.Width
+        HeightUpDown.Value = My.Forms.EditorForm.ClipImage.Height
         syncEnabled = True
     End Sub
     Public Sub LoadImage(path As String)
         ' The file is copied into new bitmaps and the loaded one disposed, so Image.FromFile does
         ' not keep the file locked and it can later be deleted.
         Dim loaded As Bitmap = Image.FromFile(path)
-        My.Forms.MainForm.ClipImage = New Bitmap(loaded)
-        My.Forms.MainForm.OriginalClipImage = New Bitmap(loaded)
+        My.Forms.EditorForm.ClipImage = New Bitmap(loaded)
+        My.Forms.EditorForm.OriginalClipImage = New Bitmap(loaded)
         loaded.Dispose()
     End Sub
     Private Sub SourceComboBox_SelectedIndexChanged(sender As Object, e As EventArgs) Handles SourceComboBox.SelectedIndexChanged
@@ -59,7 +59,7 @@ Public Class ImageResizeForm2
             SourceComboBox.Width = 125
             OpenButton.Visible = True
             SaveButton.Visible = True
-            SaveButton.Enabled = (My.Forms.MainForm.ClipImage.Width > 2)
+            SaveButton.Enabled = (My.Forms.EditorForm.ClipImage.Width > 2)
             DeleteButton.Visible = False
         Else
             SourceComboBox.Width = 218
@@ -77,20 +77,20 @@ Public Class ImageResizeForm2
                 Catch
                 End Try
             Case 1
-                My.Forms.MainForm.ClipImage = ImageResources.GetBitmapResource34
-                My.Forms.MainForm.OriginalClipImage = ImageResources.GetBitmapResource34
+                My.Forms.EditorForm.ClipImage = ImageResources.GetBitmapResource34
+                My.Forms.EditorForm.OriginalClipImage = ImageResources.GetBitmapResource34
             Case 2
-                My.Forms.MainForm.ClipImage = ImageResources.GetBitmapResource35
-                My.Forms.MainForm.OriginalClipImage = ImageResources.GetBitmapResource35
+                My.Forms.EditorForm.ClipImage = ImageResources.GetBitmapResource35
+                My.Forms.EditorForm.OriginalClipImage = ImageResources.GetBitmapResource35
             Case 3
-                My.Forms.MainForm.ClipImage = ImageResources.GetBitmapResource16
-                My.Forms.MainForm.OriginalClipImage = ImageResources.GetBitmapResource16
+                My.Forms.EditorForm.ClipImage = ImageResources.GetBitmapResource16
+                My.Forms.EditorForm.OriginalClipImage = ImageResources.GetBitmapResource16
             Case 4
-                My.Forms.MainForm.ClipImage = ImageResources.GetBitmapResource05
-                My.Forms.MainForm.OriginalClipImage = ImageResources.GetBitmapResource05
+                My.Forms.EditorForm.ClipImage = ImageResources.GetBitmapResource05
+                My.Forms.EditorForm.OriginalClipImage = ImageResources.GetBitmapResource05
             Case 5
-                My.Forms.MainForm.ClipImage = ImageResources.GetBitmapResource06
-                My.Forms.MainForm.OriginalClipImage = ImageResources.GetBitmapResource06
+                My.Forms.EditorForm.ClipImage = ImageResources.GetBitmapResource06
+                My.Forms.EditorForm.OriginalClipImage = ImageResources.GetBitmapResource06
             Case Else
                 DeleteButton.Enabled = True
                 Try
@@ -106,8 +106,8 @@ Public Class ImageResizeForm2
                     End Try
                 End Try
         End Select
-        My.Forms.MainForm.ClipSourceIndex = SourceComboBox.SelectedIndex
-        aspectRatio = (My.Forms.MainForm.OriginalClipImage.Width) / My.Forms.MainForm.OriginalClipImage.Height
+        My.Forms.EditorForm.ClipSourceIndex = SourceComboBox.SelectedIndex
+        aspectRatio = (My.Forms.EditorForm.OriginalClipImage.Width) / My.Forms.EditorForm.OriginalClipImage.Height
         RefreshSizeControls()
     End Sub
     Private Sub ImageResizeForm2_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -132,12 +132,12 @@ Public Class ImageResizeForm2
 
         ' Clear leaves no selection, so this always raises SelectedIndexChanged and loads the
         ' source.
-        SourceComboBox.SelectedIndex = My.Forms.MainForm.ClipSourceIndex
+        SourceComboBox.SelectedIndex = My.Forms.EditorForm.ClipSourceIndex
     End Sub
     Private Sub ResetButton_Click(sender As Object, e As EventArgs) Handles ResetButton.Click
-        My.Forms.MainForm.ClipImage = New Bitmap(My.Forms.MainForm.OriginalClipImage.Width, My.Forms.MainForm.OriginalClipImage.Height)
-        Dim g As Graphics = Graphics.FromImage(My.Forms.MainForm.ClipImage)
-        g.DrawImage(My.Forms.MainForm.OriginalClipImage, New Rectangle(0, 0, My.Forms.MainForm.ClipImage.Width, My.Forms.MainForm.ClipImage.Height))
+        My.Forms.EditorForm.ClipImage = New Bitmap(My.Forms.EditorForm.OriginalClipImage.Width, My.Forms.EditorForm.OriginalClipImage.Height)
+        Dim g As Graphics = Graphics.FromImage(My.Forms.EditorForm.ClipImage)
+        g.DrawImage(My.Forms.EditorForm.OriginalClipImage, New Rectangle(0, 0, My.Forms.EditorForm.ClipImage.Width, My.Forms.EditorForm.ClipImage.Height))
         RefreshSizeControls()
     End Sub
     Private Sub CloseButton_Click(sender As Object, e As EventArgs) Handles CloseButton.Click
@@ -151,11 +151,11 @@ Public Class ImageResizeForm2
         If Not isLoaded Then Exit Sub
         ' Convert.ToInt32 rounds a fractional Decimal to the nearest integer, e.g. 66.67 becomes
         ' 67.
-        My.Forms.MainForm.ClipImage = New Bitmap(Convert.ToInt32(WidthUpDown.Value), Convert.ToInt32(HeightUpDown.Value))
-        Dim g As Graphics = Graphics.FromImage(My.Forms.MainForm.ClipImage)
+        My.Forms.EditorForm.ClipImage = New Bitmap(Convert.ToInt32(WidthUpDown.Value), Convert.ToInt32(HeightUpDown.Value))
+        Dim g As Graphics = Graphics.FromImage(My.Forms.EditorForm.ClipImage)
         g.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
         g.CompositingQuality = Drawing2D.CompositingQuality.HighQuality
-        g.DrawImage(My.Forms.MainForm.OriginalClipImage, New Rectangle(0, 0, My.Forms.MainForm.ClipImage.Width, My.Forms.MainForm.ClipImage.Height))
+        g.DrawImage(My.Forms.EditorForm.OriginalClipImage, New Rectangle(0, 0, My.Forms.EditorForm.ClipImage.Width, My.Forms.EditorForm.ClipImage.Height))
         RefreshSizeControls()
     End Sub
     Private Sub WidthUpDown_Changed(sender As Object, e As EventArgs) Handles WidthUpDown.MouseUp, WidthUpDown.KeyUp, WidthUpDown.ValueChanged
@@ -220,13 +220,13 @@ Public Class ImageResizeForm2
     Private Sub DeleteButton_Click(sender As Object, e As EventArgs) Handles DeleteButton.Click
         Try
             If IO.File.Exists(dataFolder & "\" & SourceComboBox.SelectedItem.ToString & ".png") Then
-                My.Forms.MainForm.ClipImage.Dispose()
-                My.Forms.MainForm.OriginalClipImage.Dispose()
+                My.Forms.EditorForm.ClipImage.Dispose()
+                My.Forms.EditorForm.OriginalClipImage.Dispose()
                 IO.File.Delete(dataFolder & "\" & SourceComboBox.SelectedItem.ToString & ".png")
             End If
             ' A 2x2 bitmap marks "no image"; SaveButton is enabled only when the width is over 2.
-            My.Forms.MainForm.ClipImage = New Bitmap(2, 2)
-            My.Forms.MainForm.OriginalClipImage = New Bitmap(2, 2)
+            My.Forms.EditorForm.ClipImage = New Bitmap(2, 2)
+            My.Forms.EditorForm.OriginalClipImage = New Bitmap(2, 2)
             ' Stores ClipSourceIndex 0 before the reload, so the list is not re-selected at the
             ' deleted entry.
             SourceComboBox.SelectedIndex = 0
@@ -236,7 +236,7 @@ Public Class ImageResizeForm2
     End Sub
     Private Sub SaveButton_Click(sender As Object, e As EventArgs) Handles SaveButton.Click
         Try
-            Dim imageName As String = InputBox("Name your new custom image" & vbNewLine & "Width: " & My.Forms.MainForm.ClipImage.Width & vbTab & "Height: " & My.Forms.MainForm.ClipImage.Height & vbTab & vbNewLine & "Leave empty for default name", "Naming", String.Empty)
+            Dim imageName As String = InputBox("Name your new custom image" & vbNewLine & "Width: " & My.Forms.EditorForm.ClipImage.Width & vbTab & "Height: " & My.Forms.EditorForm.ClipImage.Height & vbTab & vbNewLine & "Leave empty for default name", "Naming", String.Empty)
             ' InputBox returns an empty string on Cancel, so Cancel and an empty name are handled
             ' alike.
             If imageName.Length < 1 Then
@@ -251,7 +251,7 @@ Public Class ImageResizeForm2
                     End If
                 End While
             End If
-            My.Forms.MainForm.ClipImage.Save(dataFolder & "\" & imageName & ".png", Imaging.ImageFormat.Png)
+            My.Forms.EditorForm.ClipImage.Save(dataFolder & "\" & imageName & ".png", Imaging.ImageFormat.Png)
             ReloadSourceList()
         Catch ex As Exception
             MsgBox("Something went wrong" & vbNewLine & ex.Message, vbCritical, "Error!")

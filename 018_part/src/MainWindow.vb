@@ -11,6 +11,7 @@ Public NotInheritable Class MainWindow
     Public TopBottomSize As Integer = 15
     Public SideSize As Integer = 15
     Public affdown As Boolean
+    Public bIsSnippingActive As Boolean
     Public mtmr As New Timer
     Public mtmr2 As New Timer
     Public TimerActivity As New Timer

@@ -190,17 +190,17 @@ Partial Public Class OptionsForm
         If Not _isReady Then
             Select Case MsgBox("Achtung Änderungen wurden nicht gespeichert, jetzt speichern?", vbOKCancel Or vbAbortRetryIgnore Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "Warnung")
                 Case MsgBoxResult.Yes
-                Case MsgBoxResult.No
                     Call SaveSettings()
+                Case MsgBoxResult.No
                 Case Else
                     e.Cancel = True
             End Select
         End If
 
         ' Immer Ausführen, falls Optionen geschlossen werden 
-        If Not e.Cancel And MyModule.Forms.SettingsWindow.Visible Then
-            MyModule.Forms.SettingsWindow.Location = _lastLocation
-            MyModule.Forms.SettingsWindow.Text = "Einstellungen" & IIf(_isClosing, String.Empty, ": Wichtig! Nicht-Online-Datei!!!")
+        If Not e.Cancel And MyModule.Forms.MainWindow.Visible Then
+            MyModule.Forms.MainWindow.Location = _lastLocation
+            MyModule.Forms.MainWindow.Text = "Einstellungen" & IIf(_isClosing, String.Empty, ": Wichtig! Nicht-Online-Datei!!!")
         End If
 
     End Sub
@@ -221,9 +221,9 @@ Partial Public Class OptionsForm
         ' Button 
         FileLinkLabel.Text = "Dateiverknüpfung wird ge&ändert..."
         FileLinkLabel.Refresh()
-        MyModule.Forms.SettingsWindow.TopMost = False
+        MyModule.Forms.MainWindow.TopMost = False
 
-        Dim backupPath = UpdateManager.ActiveFilePath.Replace(".oldsav", ".oldsavb")
+        Dim backupPath = UpdateManager.ActiveFilePath & ".oldsav"
 
         Try
 
@@ -259,7 +259,7 @@ Partial Public Class OptionsForm
         MainHelpProvider.HelpNamespace = UpdateManager.ActiveFilePath
         ' Button 
         FileLinkLabel.Text = "  &ändern..."
-        MyModule.Forms.SettingsWindow.TopMost = True
+        MyModule.Forms.MainWindow.TopMost = True
     End Sub
 
     Private Sub OnAutosaveChanged(ByVal sender As Object, ByVal e As EventArgs)

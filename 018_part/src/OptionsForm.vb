@@ -22,7 +22,7 @@ Partial Public NotInheritable Class OptionsForm
     Friend WithEvents PathTextBox As TextBox
     Friend WithEvents AutoStartCheckBox As CheckBox
     Friend WithEvents OkButton As Button
-    Friend WithEvents CancelButton As Button
+    Friend Shadows WithEvents CancelButton As Button
     Friend WithEvents HelpLinkLabel As LinkLabel
     Friend WithEvents SupportLinkLabel As LinkLabel
     Friend WithEvents ApplyButton As Button
@@ -44,7 +44,7 @@ Partial Public NotInheritable Class OptionsForm
     Friend WithEvents ThirdCaptionLabel As Label
     Friend WithEvents SizeComboBox As ComboBox
 
-    Private Sub OnFormLoad(sender As Object, e As EventArgs) Handles Me.FormClosing, MyBase.Load
+    Private Sub OnFormLoad(sender As Object, e As EventArgs) Handles MyBase.Load
         _collapsedWidth = 531
         ' Read before the width is reduced on the next line, so this keeps the designed full
         ' width; reading it afterwards would also give 531.

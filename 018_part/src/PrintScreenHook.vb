@@ -81,16 +81,16 @@ Friend Module PrintScreenHook
                 ' Settings values 1 to 4 choose the action. Any other value does nothing.
                 Select Case If(shiftisdown1, SettingsAccessor.Settings.sprintbutton, SettingsAccessor.Settings.printbutton)
                     Case 1
-                        MyModule.Forms.aoc.amo()
+                        MyModule.Forms.MainWindow.Show()
                     Case 2
-                        MyModule.Forms.aoc.Hide()
+                        MyModule.Forms.MainWindow.Hide()
                         ' The flag is set before ajs is called so that ajs sees it.
-                        MyModule.Forms.aoh.ajm = True
-                        MyModule.Forms.aoh.ajs()
+                        MyModule.Forms.WaitForm.IsHidingWindow = True
+                        MyModule.Forms.WaitForm.CheckForegroundWindow()
                     Case 3
-                        MyModule.Forms.aop.Show()
+                        MyModule.Forms.ScreenCaptureOverlay.Show()
                     Case 4
-                        MyModule.Forms.aoj.Show()
+                        MyModule.Forms.SnipOverlayForm.Show()
                 End Select
             End If
         End If
@@ -106,15 +106,15 @@ Friend Module PrintScreenHook
         ' Names that match no case are ignored.
         Select Case actionname
             Case CallerChecker.tk(444803751)
-                MyModule.Forms.aop.Show()
+                MyModule.Forms.ScreenCaptureOverlay.Show()
             Case CallerChecker.tk(444803775)
-                MyModule.Forms.aoj.Show()
+                MyModule.Forms.SnipOverlayForm.Show()
             Case CallerChecker.tk(444803767)
-                MyModule.Forms.aoc.amo()
+                MyModule.Forms.MainWindow.Show()
             Case CallerChecker.tk(444803663)
                 ' The flag is set before Show so the form sees it when it opens.
-                MyModule.Forms.aoh.ajn = True
-                MyModule.Forms.aoh.Show()
+                MyModule.Forms.WaitForm.DisableConfirm = True
+                MyModule.Forms.WaitForm.Show()
         End Select
     End Sub
 

@@ -169,10 +169,10 @@ Partial Public Class ScreenCaptureOverlay
         Loop
         tmpgr.CopyFromScreen(px, py, 0, 0, New Size(CInt(pw), CInt(ph)))
         tmpgr.Dispose()
-        MyModule.Forms.forme_codecolor.avoirs_ret = chgsize
-        MyModule.Forms.forme_codecolor.avoirs_ecr = Screen.FromRectangle(New Rectangle(px, py, pw, ph)).Bounds
-        MyModule.Forms.forme_codecolor.Pic_maj(tmpbit, True, True)
-        ' The bitmap has been handed to forme_codecolor, and the overlay closes itself.
+        MyModule.Forms.OverlayWindow.omous0 = chgsize
+        MyModule.Forms.OverlayWindow.scr = Screen.FromRectangle(New Rectangle(px, py, pw, ph)).Bounds
+        MyModule.Forms.OverlayWindow.NewBildchenPack(tmpbit, True, True)
+        ' The bitmap has been handed to OverlayWindow, and the overlay closes itself.
         Me.Close()
     End Sub
 

@@ -19,8 +19,8 @@ Public Class SettingsForm2
             Dim y As Integer = 103
             For Each prop As String In ConfigFormLoader.LabelPairs.Keys
                 Dim info As String() = ConfigFormLoader.LabelPairs(prop)
+                Dim value As Object = SettingsAccessor.Settings(prop)
                 Dim sp As SettingsPropertyValue = SettingsAccessor.Settings.PropertyValues(prop)
-                Dim value As Object = sp.PropertyValue
                 Dim myType As Type = sp.Property.PropertyType
 
                 Dim chk As New CheckBox
@@ -69,11 +69,11 @@ Public Class SettingsForm2
                         Dim ctrl As New System.Windows.Forms.NumericUpDown
                         ctrl.Name = "Control_" + prop
                         ctrl.Location = New System.Drawing.Point(206, y)
-                        ctrl.Value = CDec(sp.PropertyValue)
                         If ConfigFormLoader.RangeRules.ContainsKey(prop) AndAlso ConfigFormLoader.RangeRules(prop)(1).GetType().Equals(GetType(Integer)) Then
                             ctrl.Minimum = ConfigFormLoader.RangeRules(prop)(0)
                             ctrl.Maximum = ConfigFormLoader.RangeRules(prop)(1)
                         End If
+                        ctrl.Value = CDec(sp.PropertyValue)
                         Me.DisplayPage.Controls.Add(ctrl)
                     End If
                 ElseIf myType.Equals(GetType(Color)) Then
@@ -124,8 +124,8 @@ Public Class SettingsForm2
     End Sub
 
     Private Sub SettingsForm2_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
-        MyModule.Forms.MainForm.Enabled = True
-        MyModule.Forms.MainForm.CancelSnip()
+        MyModule.Forms.EditorForm.Enabled = True
+        MyModule.Forms.EditorForm.CancelSnip()
     End Sub
 
     Private Sub MainTabs_SelectedIndexChanged(sender As Object, e As EventArgs) Handles MainTabs.SelectedIndexChanged
@@ -268,7 +268,7 @@ Public Class SettingsForm2
 
     Private Sub PathTextBox_Click(sender As Object, e As EventArgs) Handles PathTextBox.Click
 
-        If Not (Me.BackColor = System.Drawing.Color.LightGray) Then
+        If Not (PathTextBox.BackColor = System.Drawing.Color.LightGray) Then
             If OpenDialog.ShowDialog() = DialogResult.OK Then
                 LoadConfigFile(OpenDialog.FileName)
             End If

@@ -29,7 +29,7 @@ Public NotInheritable Class SnipOverlayForm
 
     Private Sub NoBorder_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
-        My.Forms.RectangleListenerForm.Close()
+        My.Forms.res_frame.Close()
 
         'Aufnahmebereich auswählen
         Location = New Point(20000, 20000)
@@ -42,18 +42,18 @@ Public NotInheritable Class SnipOverlayForm
                      ControlStyles.OptimizedDoubleBuffer, True)
 
         'Verstecke Bereichsauswahlform
-        My.Forms.SelectionForm.bIsSnippingActive = False
+        My.Forms.MainWindow.bIsSnippingActive = False
 
 
         SettingsAccessor.Settings.showrect = False
-        My.Forms.SelectionForm.Timer2.Enabled = True
-        My.Forms.SelectionForm.Timer3.Enabled = True
+        My.Forms.MainWindow.mtmr2.Enabled = True
+        My.Forms.MainWindow.mtmr.Enabled = True
         vorschau = SettingsAccessor.Settings.fhvorschau
         glatt = SettingsAccessor.Settings.fhglatt
         rand = SettingsAccessor.Settings.fhrand
         zeigrand = SettingsAccessor.Settings.fhshowrand
 
-        Size = My.Forms.SelectionForm.mysize
+        Size = My.Forms.MainWindow.forme_interne
 
         Opacity = 0.65F '(1 nicht ganz durchsichtig 0 ganz durchsichtig)
 
@@ -62,9 +62,9 @@ Public NotInheritable Class SnipOverlayForm
         ' Reading Handle forces the window handle to be created before it is passed on.
         i = Handle
         SetForegroundWindow(i)
-        SetForegroundWindow(My.Forms.SelectionForm.Handle)
-        My.Forms.SelectionForm.WindowState = FormWindowState.Normal
-        StartEndPoint = My.Forms.SelectionForm.Location
+        SetForegroundWindow(My.Forms.MainWindow.Handle)
+        My.Forms.MainWindow.WindowState = FormWindowState.Normal
+        StartEndPoint = My.Forms.MainWindow.Location
         FollowTimer.Start()
     End Sub
 
@@ -82,15 +82,15 @@ Public NotInheritable Class SnipOverlayForm
         _mousePoints.Add(MousePosition)
 
 
-        My.Forms.SelectionForm.WindowState = FormWindowState.Normal
-        Dim temp = My.Forms.SelectionForm.Location
+        My.Forms.MainWindow.WindowState = FormWindowState.Normal
+        Dim temp = My.Forms.MainWindow.Location
 
         ' Moved off-screen before hiding, then the old location is restored so the form reappears
         ' in the same place when shown.
-        My.Forms.SelectionForm.Location = New Point(20000, 20000)
-        My.Forms.SelectionForm.Hide()
+        My.Forms.MainWindow.Location = New Point(20000, 20000)
+        My.Forms.MainWindow.Hide()
 
-        My.Forms.SelectionForm.Location = temp
+        My.Forms.MainWindow.Location = temp
 
     End Sub
 
@@ -98,7 +98,7 @@ Public NotInheritable Class SnipOverlayForm
     Private Sub NoBorder_MouseUp(sender As Object, e As EventArgs) Handles MyBase.MouseUp
 
         ' Fewer than five points counts as a click, not an outline; the list is reset and
-        ' SelectionForm is shown again.
+        ' MainWindow is shown again.
         If _mousePoints.Count > 4 Then
 
             Dim a() As Point = _mousePoints.ToArray
@@ -134,14 +134,14 @@ Public NotInheritable Class SnipOverlayForm
                 _mousePoints.Clear()
                 RefreshOverlay()
 
-                My.Forms.SelectionForm.Show()
+                My.Forms.MainWindow.Show()
 
             End If
         Else
             bIsMouseDown = False
             _mousePoints.Clear()
             RefreshOverlay()
-            My.Forms.SelectionForm.Show()
+            My.Forms.MainWindow.Show()
 
         End If
     End Sub
@@ -277,25 +277,25 @@ Public NotInheritable Class SnipOverlayForm
                 Dim iCount As Integer = 0
                 ' Subtracting FrameLocation gives client coordinates, since FollowTimer places the
                 ' form there.
-                templist.Add(New Point(_mousePoints(0).X - My.Forms.SelectionForm.FrameLocation.X, _mousePoints(0).Y - My.Forms.SelectionForm.FrameLocation.Y))
+                templist.Add(New Point(_mousePoints(0).X - My.Forms.MainWindow.zone_entiere.X, _mousePoints(0).Y - My.Forms.MainWindow.zone_entiere.Y))
 
                 For i As Integer = 1 To _mousePoints.Count - 2
                     If (CInt((_mousePoints(i).X - lastTemp.X) ^ 2)) + CInt((_mousePoints(i).Y - lastTemp.Y) ^ 2) > 99 Or iCount >= 10 Then
-                        templist.Add(New Point(_mousePoints(i).X - My.Forms.SelectionForm.FrameLocation.X, _mousePoints(i).Y - My.Forms.SelectionForm.FrameLocation.Y))
+                        templist.Add(New Point(_mousePoints(i).X - My.Forms.MainWindow.zone_entiere.X, _mousePoints(i).Y - My.Forms.MainWindow.zone_entiere.Y))
                         iCount = 0
                     Else
                         iCount = iCount + 1
                     End If
                     lastTemp = _mousePoints(i)
                 Next
-                templist.Add(New Point(_mousePoints(_mousePoints.Count - 1).X - My.Forms.SelectionForm.FrameLocation.X, _mousePoints(_mousePoints.Count - 1).Y - My.Forms.SelectionForm.FrameLocation.Y))
+                templist.Add(New Point(_mousePoints(_mousePoints.Count - 1).X - My.Forms.MainWindow.zone_entiere.X, _mousePoints(_mousePoints.Count - 1).Y - My.Forms.MainWindow.zone_entiere.Y))
                 temp = templist.ToArray
 
             Else
                 Dim templist As New List(Of Point)
                 ' Starts at index 1, so the mouse-down point is not drawn.
                 For i As Integer = 1 To _mousePoints.Count - 1
-                    templist.Add(New Point(_mousePoints(i).X - My.Forms.SelectionForm.FrameLocation.X, _mousePoints(i).Y - My.Forms.SelectionForm.FrameLocation.Y))
+                    templist.Add(New Point(_mousePoints(i).X - My.Forms.MainWindow.zone_entiere.X, _mousePoints(i).Y - My.Forms.MainWindow.zone_entiere.Y))
                 Next
                 temp = templist.ToArray
             End If
@@ -363,8 +363,8 @@ Public NotInheritable Class SnipOverlayForm
 
 
         MyBase.OnClosing(e)
-        My.Forms.SelectionForm.Timer3.Enabled = False
-        My.Forms.SelectionForm.Timer2.Enabled = True
+        My.Forms.MainWindow.mtmr.Enabled = False
+        My.Forms.MainWindow.mtmr2.Enabled = True
 
     End Sub
 
@@ -380,7 +380,7 @@ Public NotInheritable Class SnipOverlayForm
         ' Runs once, aligning the overlay with the selection frame after load.
         FollowTimer.Enabled = False
 
-        Location = My.Forms.SelectionForm.FrameLocation
+        Location = My.Forms.MainWindow.zone_entiere
         RefreshOverlay()
 
     End Sub

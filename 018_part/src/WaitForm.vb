@@ -105,7 +105,7 @@ Partial Public NotInheritable Class WaitForm
 
             MsgBox("An error occurred trying to Quick Look : " + ex.ToString)
 
-            If MsgBox("Do you want to look again ?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Do you want to look again ?") = vbNo Then
+            If MsgBox("Do you want to look again ?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Do you want to look again ?") = vbYes Then
                 Me.PollTimer.Enabled = True
             End If
 
