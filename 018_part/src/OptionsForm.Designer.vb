@@ -123,7 +123,7 @@ Partial Public NotInheritable Class OptionsForm
     Friend ColorPicker As ColorDialog
     Friend WithEvents AnimationTimer As Timer
 
-    ' Creates the controls; layout and handlers are still to come.
+    ' Builds the dialog: items, a plain row layout and the handlers of OptionsForm.2.vb.
     Private Sub InitializeComponent()
         Me._components = New System.ComponentModel.Container()
         Me.HeaderLabel = New Label()
@@ -202,6 +202,147 @@ Partial Public NotInheritable Class OptionsForm
         Me.FolderDialog = New FolderBrowserDialog()
         Me.ColorPicker = New ColorDialog()
         Me.AnimationTimer = New Timer(Me._components)
+        Me.SuspendLayout()
+        '
+        ' Items: file formats and rubber quality are stored as index + 1, the Print Screen
+        ' actions as index (0 = off), the date codes of the autosave name at 1 to 6.
+        '
+        Me.FileFormatComboBox.Items.AddRange(New Object() {"PNG", "JPG", "GIF", "BMP", "TIFF"})
+        Me.RubberQualityComboBox.Items.AddRange(New Object() {"1", "2", "3", "4", "5", "6", "7"})
+        Me.AutoSaveDateComboBox.Items.AddRange(New Object() {"", "-jmm", "-jjj", "-ttm", "-mmt", "-jjm", "-mmj"})
+        Me.PrimaryComboBox.Items.AddRange(New Object() {"1", "2", "3", "4", "5", "6"})
+        Me.SecondaryComboBox.Items.AddRange(New Object() {"1", "2", "3"})
+        Me.TertiaryComboBox.Items.AddRange(New Object() {"1", "2", "3"})
+        Me.ShowSizeComboBox.Items.AddRange(New Object() {"Pixel", "Zentimeter", "Aus"})
+        Me.LanguageComboBox.Items.AddRange(New Object() {"Aus", "Hauptfenster", "Aktives Fenster", "Rechteck", "Freihand"})
+        Me.SizeComboBox.Items.AddRange(Me.LanguageComboBox.Items.Cast(Of Object).ToArray())
+        For Each box As ComboBox In {Me.FileFormatComboBox, Me.RubberQualityComboBox, Me.AutoSaveDateComboBox, Me.PrimaryComboBox, Me.SecondaryComboBox, Me.TertiaryComboBox, Me.ShowSizeComboBox, Me.LanguageComboBox, Me.SizeComboBox}
+            box.DropDownStyle = ComboBoxStyle.DropDownList
+        Next
+        Me.WaitTimeUpDown.Maximum = 1000
+        Me.SmoothingUpDown.Maximum = 250
+        Me.LimitUpDown.Maximum = 100
+        Me.DateColorPanel1.BorderStyle = BorderStyle.FixedSingle
+        Me.DateColorPanel2.BorderStyle = BorderStyle.FixedSingle
+        Me.PreviewPanel.BorderStyle = BorderStyle.FixedSingle
+        Me.AutoSaveFolderTextBox.ReadOnly = True
+        Me.PathTextBox.ReadOnly = True
+        Me.AnimationTimer.Interval = 10
+        '
+        ' Layout: one row per control; the general options left of the collapsed width 531, the
+        ' extended ones right of it, shown by the expand animation.
+        '
+        Dim rows As Object(,) = {
+            {Me.WaitTimeUpDown, "Wartezeit (ms)"}, {Me.CopyClipboardCheckBox, "In Zwischenablage kopieren"},
+            {Me.FreehandSmoothCheckBox, "Freihand glätten"}, {Me.FreehandPreviewCheckBox, "Freihand-Vorschau"},
+            {Me.FileFormatComboBox, "Dateiformat"}, {Me.SmoothingUpDown, "Malglättung"},
+            {Me.AutoSaveCheckBox, "Automatisch speichern"}, {Me.NoTaskCheckBox, "Ohne Taskleiste"},
+            {Me.AutoSaveFolderTextBox, "Ordner"}, {Me.FilePrefixTextBox, "Dateiname vor"}, {Me.FileSuffixTextBox, "Dateiname nach"},
+            {Me.AutoSaveDateComboBox, "Datum im Namen"}, {Me.ShowDateCheckBox, "Datum anzeigen"},
+            {Me.DateColorPanel1, Me.DateColorLink1}, {Me.DateColorPanel2, Me.SupportLinkLabel},
+            {Me.DateTransparencyUpDown, "Transparenz"}, {Me.PrimaryComboBox, "Datumsformat"},
+            {Me.ShowErrorCheckBox, "Fehler anzeigen"}, {Me.VersionErrorCheckBox, "Versionsfehler anzeigen"},
+            {Me.NoMessageVersionTextBox, "Keine Meldung für Version"}, {Me.RubberQualityComboBox, "Radierer-Qualität"},
+            {Me.TitleTextBox, "Meldung"}, {Me.OnlineFileButton, Me.FileLinkLabel},
+            {Me.SecondaryComboBox, "Ansicht"}, {Me.LanguageComboBox, "Druck-Taste"}, {Me.SizeComboBox, "Umschalt + Druck-Taste"},
+            {Me.OneScreenCheckBox, "Nur ein Bildschirm"}, {Me.VisibleCheckBox, "Klein zoomen"}, {Me.TertiaryComboBox, "Vorschau"},
+            {Me.AutoStartCheckBox, "Eigener Standardordner"}, {Me.PathTextBox, "Standardordner"},
+            {Me.ConfirmCheckBox, "Lupe anzeigen"}, {Me.ReadOnlyCheckBox, "Lupe mit Strg"}, {Me.ShowSizeComboBox, "Größe anzeigen"},
+            {Me.ShowTipsCheckBox, "Freihand-Rand anzeigen"}, {Me.LimitUpDown, "Freihand-Rand"}, {Me.PreviewPanel, "Freihand-Hintergrund"},
+            {Me.FourthOptionRadio, "Datum oben links"}, {Me.ThirdOptionRadio, "Datum oben rechts"}, {Me.SecondOptionRadio, "Datum unten links"},
+            {Me.FirstOptionRadio, "Datum unten rechts"}, {Me.FifthOptionRadio, "Datum Mitte"}}
+        For row As Integer = 0 To rows.GetUpperBound(0)
+            Dim x As Integer = If(row < 23, 10, 540)
+            Dim y As Integer = 10 + (row Mod 23) * 26
+            Dim caption As Control = TryCast(rows(row, 1), Control)
+            If caption Is Nothing Then caption = New Label With {.Text = CStr(rows(row, 1))}
+            caption.SetBounds(x, y + 3, 220, 20)
+            Dim value As Control = CType(rows(row, 0), Control)
+            If TypeOf value Is CheckBox OrElse TypeOf value Is RadioButton Then
+                value.Text = caption.Text
+                value.SetBounds(x, y, 440, 22)
+            Else
+                value.SetBounds(x + 230, y, 250, 22)
+                Me.Controls.Add(caption)
+            End If
+            Me.Controls.Add(value)
+        Next
+        Me.FileLinkLabel.Text = "  &ändern..."
+        Me.DateColorLink1.Text = "Datumsfarbe"
+        Me.SupportLinkLabel.Text = "Datumshintergrund"
+        Me.OkButton.Text = "OK"
+        Me.CancelButton.Text = "Abbrechen"
+        Me.ApplyButton.Text = "Übernehmen"
+        Me.ExpandButton.Text = "Alle Optionen anzeigen"
+        Me.HelpLinkLabel.Text = "Hilfe"
+        Me.OkButton.SetBounds(10, 615, 90, 25)
+        Me.CancelButton.SetBounds(110, 615, 90, 25)
+        Me.ApplyButton.SetBounds(210, 615, 90, 25)
+        Me.ExpandButton.SetBounds(310, 615, 200, 25)
+        Me.HelpLinkLabel.SetBounds(10, 648, 200, 20)
+        Me.Controls.AddRange(New Control() {Me.OkButton, Me.CancelButton, Me.ApplyButton, Me.ExpandButton, Me.HelpLinkLabel})
+        '
+        ' Handlers
+        '
+        AddHandler Me.OkButton.Click, AddressOf OnOkButtonClick
+        AddHandler Me.CancelButton.Click, AddressOf OnCancelButtonClick
+        AddHandler Me.ApplyButton.Click, AddressOf OnQuitClick
+        AddHandler Me.HelpLinkLabel.LinkClicked, AddressOf OnHelpButtonClick
+        AddHandler Me.FileLinkLabel.LinkClicked, AddressOf OnFileRenameLinkClicked
+        AddHandler Me.AutoSaveCheckBox.CheckedChanged, AddressOf OnAutosaveChanged
+        AddHandler Me.NoTaskCheckBox.CheckedChanged, AddressOf OnAutosaveChanged
+        AddHandler Me.AutoSaveFolderTextBox.Click, AddressOf OnBrowseFolderClick
+        AddHandler Me.FilePrefixTextBox.Leave, AddressOf OnTextBoxLeave
+        AddHandler Me.FileSuffixTextBox.Leave, AddressOf OnTextBoxLeave
+        AddHandler Me.AnimationTimer.Tick, AddressOf OnAnimationTick
+        AddHandler Me.ExpandButton.Click, AddressOf OnCollapseButtonEnabled
+        AddHandler Me.OnlineFileButton.Click, AddressOf OnOnlineToggleClick
+        AddHandler Me.ShowDateCheckBox.CheckedChanged, AddressOf OnShowDateChanged
+        AddHandler Me.DateColorLink1.LinkClicked, AddressOf OnDateColorLinkClicked
+        AddHandler Me.SupportLinkLabel.LinkClicked, AddressOf OnBackgroundColorLinkClicked
+        AddHandler Me.AutoStartCheckBox.CheckedChanged, AddressOf OnStandardDirToggled
+        AddHandler Me.PathTextBox.Click, AddressOf OnStandardDirBrowseClick
+        AddHandler Me.PreviewPanel.Click, AddressOf OnBackgroundColorClick
+        AddHandler Me.WaitTimeUpDown.ValueChanged, AddressOf OnWaitTimeChanged
+        AddHandler Me.CopyClipboardCheckBox.CheckedChanged, AddressOf OnClipboardChanged
+        AddHandler Me.FileFormatComboBox.SelectedIndexChanged, AddressOf OnFileFormatChanged
+        AddHandler Me.AutoSaveDateComboBox.SelectedIndexChanged, AddressOf OnAutoSaveOptionChanged
+        AddHandler Me.RubberQualityComboBox.SelectedIndexChanged, AddressOf OnRubberChanged
+        AddHandler Me.SecondaryComboBox.SelectedIndexChanged, AddressOf OnViewModeChanged
+        AddHandler Me.LanguageComboBox.SelectedIndexChanged, AddressOf OnPrintButtonChanged
+        AddHandler Me.SizeComboBox.SelectedIndexChanged, AddressOf OnPrintButtonChanged
+        AddHandler Me.SmoothingUpDown.ValueChanged, AddressOf OnDelayChanged
+        AddHandler Me.PrimaryComboBox.SelectedIndexChanged, AddressOf OnDateFormatChanged
+        AddHandler Me.DateTransparencyUpDown.ValueChanged, AddressOf OnDateTransparencyChanged
+        For Each radio As RadioButton In {Me.FirstOptionRadio, Me.SecondOptionRadio, Me.ThirdOptionRadio, Me.FourthOptionRadio, Me.FifthOptionRadio}
+            AddHandler radio.CheckedChanged, AddressOf OnDatePositionChanged
+        Next
+        AddHandler Me.ShowErrorCheckBox.CheckedChanged, AddressOf OnShowErrorChanged
+        AddHandler Me.VersionErrorCheckBox.CheckedChanged, AddressOf OnVersionErrorChanged
+        AddHandler Me.VisibleCheckBox.CheckedChanged, AddressOf OnZoomChanged
+        AddHandler Me.OneScreenCheckBox.CheckedChanged, AddressOf OnScreenChanged
+        AddHandler Me.ShowSizeComboBox.SelectedIndexChanged, AddressOf OnSizeChanged
+        AddHandler Me.ConfirmCheckBox.CheckedChanged, AddressOf OnMagnifierChanged
+        AddHandler Me.ShowTipsCheckBox.CheckedChanged, AddressOf OnRandomChanged
+        AddHandler Me.PreviewPanel.BackColorChanged, AddressOf OnBackgroundChanged
+        AddHandler Me.PathTextBox.TextChanged, AddressOf OnStandardDirChanged
+        AddHandler Me.TertiaryComboBox.SelectedIndexChanged, AddressOf OnPreviewModeChanged
+        AddHandler Me.FreehandSmoothCheckBox.CheckedChanged, AddressOf OnFormatChanged
+        AddHandler Me.FreehandPreviewCheckBox.CheckedChanged, AddressOf OnSaveModeChanged
+        AddHandler Me.LimitUpDown.ValueChanged, AddressOf OnTimerChanged
+        AddHandler Me.ReadOnlyCheckBox.CheckedChanged, AddressOf OnTooltipChanged
+        AddHandler Me.TitleTextBox.TextChanged, AddressOf OnHelpTextChanged
+        AddHandler Me.NoMessageVersionTextBox.TextChanged, AddressOf OnAboutChanged
+        AddHandler Me.AutoSaveFolderTextBox.TextChanged, AddressOf OnStartupChanged
+        AddHandler Me.FilePrefixTextBox.TextChanged, AddressOf OnPrefixChanged
+        AddHandler Me.FileSuffixTextBox.TextChanged, AddressOf OnSuffixChanged
+        '
+        'OptionsForm
+        '
+        Me.ClientSize = New System.Drawing.Size(1040, 680)
+        Me.FormBorderStyle = FormBorderStyle.FixedDialog
+        Me.Text = "Optionen"
+        Me.ResumeLayout(False)
     End Sub
 
 

@@ -20,7 +20,7 @@ Module UpdateManager
         ' Creation failures are ignored and the path is returned anyway.
         Dim folder As String = If(forAllUsers = True, My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData, My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData)
         Try
-            If Not Directory.Exists(folder) Then Directory.CreateDirectory(folder)
+            If Not Directory.Exists(folder & "\updates") Then Directory.CreateDirectory(folder & "\updates")
         Catch
         End Try
         Return folder
@@ -68,7 +68,7 @@ Module UpdateManager
         totalRead = 0
         Dim chunkSize As Integer
         Dim responseStream As Stream
-        With CType(WebRequest.Create("https://www.valdedex.de/updates/update.agl"), HttpWebRequest)
+        With CType(WebRequest.Create(SettingsAccessor.Settings.updateserver & "/updates/update.agl"), HttpWebRequest)
             Try
                 responseStream = CType(.GetResponse, HttpWebResponse).GetResponseStream
                 While remaining > 0
@@ -112,7 +112,7 @@ Module UpdateManager
         Try
             ' The manifest is versions and notes separated by "~". Without "~", parts(1) throws
             ' and the fetch counts as failed.
-            Dim parts As String() = (New WebClient).DownloadString("https://www.valdedex.de/updates/update.htm").Split("~")
+            Dim parts As String() = (New WebClient).DownloadString(SettingsAccessor.Settings.updateserver & "/updates/update.htm").Split("~")
             RemoteVersions = parts(0)
             RemoteNotes = parts(1)
             Return True

@@ -551,6 +551,19 @@ Namespace My
                 Me("txtfont") = Value
             End Set
         End Property
+
+        ' The server the data file and the update manifest come from.
+        <Global.System.Configuration.UserScopedSettingAttribute(),
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),
+         Global.System.Configuration.DefaultSettingValueAttribute("https://www.valdedex.de")>
+        Public Property updateserver() As String
+            Get
+                Return CType(Me("updateserver"), String)
+            End Get
+            Set
+                Me("updateserver") = Value
+            End Set
+        End Property
     End Class
 
 End Namespace
