@@ -1,0 +1,202 @@
+Imports System.IO
+Imports System.Net
+
+''' <summary>
+''' One test per job of the capture overlays, the editor's dialogs, the settings and the updates.
+''' </summary>
+Public Class JobTests
+
+    ''' <summary>
+    ''' Answers the message boxes that open while body runs, in turn, with the given results.
+    ''' </summary>
+    Private Shared Sub Answering(ByVal body As Action, ParamArray results As DialogResult())
+        Dim pending As New Queue(Of DialogResult)(results)
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   For Each box As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                       If box.GetType().Name = "MessageBoxForm" AndAlso pending.Count > 0 Then box.DialogResult = pending.Dequeue()
+                                   Next
+                               End Sub
+        timer.Start()
+        Try
+            body()
+        Finally
+            timer.Dispose()
+        End Try
+        Assert.Empty(pending)
+    End Sub
+
+    <Fact>
+    Public Sub RectangleCaptureHandsImageToOverlayWindowAndEditor()
+        UiThread.Run(Sub()
+                         SettingsAccessor.Settings.waittime = 0
+                         Dim overlay As New ScreenCaptureOverlay
+                         overlay.CaptureRegion(5, 6, 40, 30, False)
+                         Dim shown = MyModule.Forms.OverlayWindow
+                         Assert.True(shown.Visible)
+                         Assert.Equal(New Size(40, 30), shown.CapturePictureBox.Image.Size)
+                         Assert.Same(shown.CapturePictureBox.Image, MyModule.Forms.EditorForm.PropPictureBox1.Image)
+                         Assert.Equal(Screen.PrimaryScreen.Bounds, shown.scr)
+                         Assert.True(overlay.IsDisposed)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub FreehandCaptureFillsOutsideOfOutlineWithBackground()
+        UiThread.Run(Sub()
+                         SettingsAccessor.Settings.waittime = 0
+                         SettingsAccessor.Settings.fhbackground = Color.Lime
+                         Dim overlay As New SnipOverlayForm
+                         overlay._mousePoints.AddRange({New Point(50, 10), New Point(90, 50), New Point(50, 90), New Point(10, 50), New Point(50, 10)})
+                         overlay.CaptureRegion(10, 10, 81, 81)
+                         Dim picture = CType(MyModule.Forms.OverlayWindow.CapturePictureBox.Image, Bitmap)
+                         Assert.Equal(New Size(81, 81), picture.Size)
+                         Assert.Equal(Color.Lime.ToArgb(), picture.GetPixel(1, 1).ToArgb())
+                         Assert.True(MyModule.Forms.OverlayWindow.Visible)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub QuickLookLooksAgainOnlyWhenAskedTo()
+        ' Without Win32 the foreground window cannot be read: the error path asks whether to look again.
+        UiThread.Run(Sub()
+                         Dim tick = GetType(WaitForm).GetMethod("PollTimer_Tick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+                         Dim look As New WaitForm
+                         Answering(Sub() tick.Invoke(look, {look, EventArgs.Empty}), DialogResult.OK, DialogResult.Yes)
+                         Assert.True(look.PollTimer.Enabled)
+                         Answering(Sub() tick.Invoke(look, {look, EventArgs.Empty}), DialogResult.OK, DialogResult.No)
+                         Assert.False(look.PollTimer.Enabled)
+                         look.Dispose()
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ImageResizeKeepsAspectAndResolutionAndGivesImageBack()
+        UiThread.Run(Sub()
+                         Dim picture As New Bitmap(200, 100)
+                         picture.SetResolution(96, 96)
+                         MyModule.Forms.EditorForm.PropPictureBox1.Image = picture
+                         Dim dialog = MyModule.Forms.ImageResizeForm
+                         dialog.Show()
+                         dialog.PixelRadio.Checked = True
+                         dialog.PixelWidthBox.Value = 1
+                         Assert.Equal(1D, dialog.PixelHeightBox.Value)
+                         dialog.PixelWidthBox.Value = 100
+                         Assert.Equal(50D, dialog.PixelHeightBox.Value)
+                         Assert.Equal(50D, dialog.PercentWidthBox.Value)
+                         dialog.DpiXBox.Value = 300
+                         Assert.Equal(300D, dialog.DpiYBox.Value)
+                         dialog.OkButton.PerformClick()
+                         Dim image = MyModule.Forms.EditorForm.PropPictureBox1.Image
+                         Assert.Equal(New Size(100, 50), image.Size)
+                         Assert.Equal(300.0F, image.HorizontalResolution)
+                         Assert.True(dialog.IsDisposed)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ClipImageChooserSetsBuiltInImageAndLocksAspect()
+        UiThread.Run(Sub()
+                         Dim editor = MyModule.Forms.EditorForm
+                         editor.ClipSourceIndex = 1
+                         Dim dialog = MyModule.Forms.ImageResizeForm2
+                         dialog.Show()
+                         Assert.Equal("Reset", dialog.ResetButton.Text)
+                         Dim original = editor.OriginalClipImage.Size
+                         dialog.WidthUpDown.Value = original.Width * 2
+                         Assert.Equal(CDec(original.Height * 2), dialog.HeightUpDown.Value)
+                         Assert.Equal(New Size(original.Width * 2, original.Height * 2), editor.ClipImage.Size)
+                         dialog.ResetButton.PerformClick()
+                         Assert.Equal(original, editor.ClipImage.Size)
+                         dialog.SourceComboBox.SelectedIndex = 4
+                         Assert.Equal(4, editor.ClipSourceIndex)
+                         dialog.CloseButton.PerformClick()
+                         Assert.True(dialog.IsDisposed)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SettingsWindowListsSettingsExportsAndLoadsXml()
+        UiThread.Run(Sub()
+                         ConfigFormLoader.LabelPairs.Clear()
+                         ConfigFormLoader.LabelPairs.Add("waittime", {"Wait", "Delay before capture"})
+                         ConfigFormLoader.LabelPairs.Add("showrect", {"Rectangle", "Show the rectangle"})
+                         ConfigFormLoader.RangeRules("waittime") = New Object() {0, 1000}
+                         SettingsAccessor.Settings.waittime = 300
+                         Dim window = MyModule.Forms.SettingsForm2
+                         window.Show()
+                         window.MainTabs.SelectedTab = window.DisplayPage
+                         Dim wait = CType(window.DisplayPage.Controls("Control_waittime"), NumericUpDown)
+                         Assert.Equal(300D, wait.Value)
+                         CType(window.DisplayPage.Controls("bDefault_waittime"), Button).PerformClick()
+                         Assert.Equal(200D, wait.Value)
+                         Dim file = Path.GetTempFileName()
+                         Answering(Sub() window.SaveConfigFile(file), DialogResult.OK)
+                         Assert.Contains("name=""waittime"" value=""200""", IO.File.ReadAllText(file, Text.Encoding.Unicode))
+                         window.LoadConfigFile(file)
+                         Assert.Equal("Wait = 200", window.RowsPanel.Controls("Summary_waittime").Text)
+                         window.LoadButton.PerformClick()
+                         Assert.Equal(Color.White, window.PathTextBox.BackColor)
+                         window.Close()
+                         IO.File.Delete(file)
+                         ConfigFormLoader.LabelPairs.Clear()
+                         ConfigFormLoader.RangeRules.Clear()
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub OptionsDialogLoadsSavesAndExpands()
+        UiThread.Run(Sub()
+                         SettingsAccessor.Settings.waittime = 150
+                         SettingsAccessor.Settings.fileformat = 2
+                         Dim dialog = MyModule.Forms.OptionsForm
+                         dialog.Show()
+                         Assert.Equal(531, dialog.Width)
+                         Assert.Equal(150D, dialog.WaitTimeUpDown.Value)
+                         Assert.Equal(1, dialog.FileFormatComboBox.SelectedIndex)
+                         dialog.WaitTimeUpDown.Value = 321
+                         dialog.FileFormatComboBox.SelectedIndex = 3
+                         Assert.True(dialog.CancelButton.Enabled)
+                         dialog.ExpandButton.PerformClick()
+                         Dim start = Environment.TickCount
+                         Do While dialog.AnimationTimer.Enabled And Environment.TickCount - start < 20000
+                             Application.DoEvents()
+                         Loop
+                         Assert.True(dialog.Width > 1000)
+                         ' Closing with unsaved changes asks; Yes saves.
+                         Answering(Sub() dialog.Close(), DialogResult.Yes)
+                         Assert.Equal(321, SettingsAccessor.Settings.waittime)
+                         Assert.Equal(4, SettingsAccessor.Settings.fileformat)
+                         Assert.True(dialog.IsDisposed)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub UpdatesDownloadDataFileAndReportNewerVersion()
+        Dim port = New Random().Next(20000, 40000)
+        Dim listener As New HttpListener
+        listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        listener.Start()
+        Dim serving = Threading.Tasks.Task.Run(Sub()
+                                                   Do While listener.IsListening
+                                                       Dim context = listener.GetContext()
+                                                       Dim body = Text.Encoding.UTF8.GetBytes(If(context.Request.Url.AbsolutePath = "/updates/update.agl", "data file", "1.0.0.0#old*99.1.0.0#new tool+faster~"))
+                                                       context.Response.OutputStream.Write(body, 0, body.Length)
+                                                       context.Response.Close()
+                                                   Loop
+                                               End Sub)
+        Try
+            SettingsAccessor.Settings.updateserver = "http://127.0.0.1:" & port
+            Assert.True(UpdateManager.EnsureDataFile(True))
+            Assert.Equal("data file", File.ReadAllText(UpdateManager.ActiveFilePath))
+            Assert.Equal(12, UpdateManager.CompareVersions("1.2.3", "1.3.0"))
+            Assert.Equal(-1, UpdateManager.CompareVersions("1.x", "1.3"))
+            Dim message = UpdateManager.CheckForUpdate()
+            Assert.Contains("99.1.0.0", message)
+            Assert.Contains("new tool" & vbNewLine & "faster", message)
+        Finally
+            listener.Stop()
+        End Try
+    End Sub
+
+End Class
