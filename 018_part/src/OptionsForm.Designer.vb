@@ -213,8 +213,8 @@ Partial Public NotInheritable Class OptionsForm
         Me.PrimaryComboBox.Items.AddRange(New Object() {"1", "2", "3", "4", "5", "6"})
         Me.SecondaryComboBox.Items.AddRange(New Object() {"1", "2", "3"})
         Me.TertiaryComboBox.Items.AddRange(New Object() {"1", "2", "3"})
-        Me.ShowSizeComboBox.Items.AddRange(New Object() {"Pixel", "Zentimeter", "Aus"})
-        Me.LanguageComboBox.Items.AddRange(New Object() {"Aus", "Hauptfenster", "Aktives Fenster", "Rechteck", "Freihand"})
+        Me.ShowSizeComboBox.Items.AddRange(New Object() {"0", "1", "2"})
+        Me.LanguageComboBox.Items.AddRange(New Object() {"0", "1", "2", "3", "4"})
         Me.SizeComboBox.Items.AddRange(Me.LanguageComboBox.Items.Cast(Of Object).ToArray())
         For Each box As ComboBox In {Me.FileFormatComboBox, Me.RubberQualityComboBox, Me.AutoSaveDateComboBox, Me.PrimaryComboBox, Me.SecondaryComboBox, Me.TertiaryComboBox, Me.ShowSizeComboBox, Me.LanguageComboBox, Me.SizeComboBox}
             box.DropDownStyle = ComboBoxStyle.DropDownList
