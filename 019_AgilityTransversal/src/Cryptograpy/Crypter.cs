@@ -1,5 +1,4 @@
 using System;
-using System.IO;
 using System.Security.Cryptography;
 using System.Text;
 
@@ -36,16 +35,7 @@ namespace AgilityTransversal.Cryptograpy
             using (var random = RandomNumberGenerator.Create())
                 random.GetBytes(salt);
             using (Aes aes = CreateAes(password, salt))
-            using (var output = new MemoryStream())
-            {
-                output.Write(salt, 0, salt.Length);
-                using (var crypto = new CryptoStream(output, aes.CreateEncryptor(), CryptoStreamMode.Write))
-                {
-                    byte[] data = Encoding.UTF8.GetBytes(plainText);
-                    crypto.Write(data, 0, data.Length);
-                }
-                return Convert.ToBase64String(output.ToArray());
-            }
+                return AesText.Encrypt(aes, salt, plainText);
         }
 
         public string Decrypt(string cipherText, string password = "")
@@ -54,12 +44,7 @@ namespace AgilityTransversal.Cryptograpy
             byte[] salt = new byte[saltLength];
             Array.Copy(data, salt, saltLength);
             using (Aes aes = CreateAes(password, salt))
-            using (var output = new MemoryStream())
-            {
-                using (var crypto = new CryptoStream(output, aes.CreateDecryptor(), CryptoStreamMode.Write))
-                    crypto.Write(data, saltLength, data.Length - saltLength);
-                return Encoding.UTF8.GetString(output.ToArray());
-            }
+                return AesText.Decrypt(aes, data, saltLength);
         }
 
         private Aes CreateAes(string password, byte[] salt)

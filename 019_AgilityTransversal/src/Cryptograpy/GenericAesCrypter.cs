@@ -1,5 +1,4 @@
 using System;
-using System.IO;
 using System.Security.Cryptography;
 using System.Text;
 
@@ -29,16 +28,9 @@ namespace AgilityTransversal.Cryptograpy
         public string Encrypt(string plainText, string password = "")
         {
             using (Aes aes = CreateAes(password))
-            using (var output = new MemoryStream())
             {
                 aes.GenerateIV();
-                output.Write(aes.IV, 0, aes.IV.Length);
-                using (var crypto = new CryptoStream(output, aes.CreateEncryptor(), CryptoStreamMode.Write))
-                {
-                    byte[] data = Encoding.UTF8.GetBytes(plainText);
-                    crypto.Write(data, 0, data.Length);
-                }
-                return Convert.ToBase64String(output.ToArray());
+                return AesText.Encrypt(aes, aes.IV, plainText);
             }
         }
 
@@ -46,14 +38,11 @@ namespace AgilityTransversal.Cryptograpy
         {
             byte[] data = Convert.FromBase64String(cipherText);
             using (Aes aes = CreateAes(password))
-            using (var output = new MemoryStream())
             {
                 byte[] iv = new byte[blockSize / 8];
                 Array.Copy(data, iv, iv.Length);
                 aes.IV = iv;
-                using (var crypto = new CryptoStream(output, aes.CreateDecryptor(), CryptoStreamMode.Write))
-                    crypto.Write(data, iv.Length, data.Length - iv.Length);
-                return Encoding.UTF8.GetString(output.ToArray());
+                return AesText.Decrypt(aes, data, iv.Length);
             }
         }
 
