@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
+using System.IO;
 using System.Linq;
 
 namespace AgilityFramework.PipeManager
@@ -36,7 +37,7 @@ namespace AgilityFramework.PipeManager
         /// <param name="processName">Nombre del proceso -> <see cref="PipeServerName"/></param>
         public static void Start(string processName, string assemblyName)
         {
-            var procesos = Process.GetProcessesByName(processName);
+            var procesos = Process.GetProcessesByName(Path.GetFileNameWithoutExtension(PipeProcesses[processName]));
             if (procesos.Any(p => p.Id != -1 && p.Responding)) return;
 
             try
@@ -66,7 +67,7 @@ namespace AgilityFramework.PipeManager
         /// <param name="processName">Nombre del proceso -> <see cref="PipeServerName"/></param>
         public static void Stop(string processName)
         {
-            KillProcesses(Process.GetProcessesByName(processName));
+            KillProcesses(Process.GetProcessesByName(Path.GetFileNameWithoutExtension(PipeProcesses[processName])));
         }
 
         /// <summary>
@@ -76,7 +77,7 @@ namespace AgilityFramework.PipeManager
         {
             foreach (var process in PipeProcesses)
             {
-                KillProcesses(Process.GetProcessesByName(process.Key));
+                KillProcesses(Process.GetProcessesByName(Path.GetFileNameWithoutExtension(process.Value)));
             }
         }
 
