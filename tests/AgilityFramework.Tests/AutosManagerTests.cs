@@ -1,10 +1,13 @@
 using System;
+using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Threading;
 using System.Xml;
 using AgilityDataManagement;
+using AgilityDataManagement.Enums;
+using AgilityDataManagement.Models.Machine;
 using AgilityFramework.Automation;
 using AgilityFramework.Utility;
 using Xunit;
@@ -46,6 +49,62 @@ namespace AgilityFramework.Tests
 
             for (var i = 0; i < 50 && !File.Exists(output); i++) Thread.Sleep(100);
             Assert.Equal("first second", File.ReadAllText(output).Trim());
+        }
+
+        private static string Script(string path, string output, string text)
+        {
+            Directory.CreateDirectory(Path.GetDirectoryName(path));
+            File.WriteAllText(path, "#!/bin/sh\necho " + text + "\"$@\" > " + output + "\n");
+            Process.Start("chmod", "+x " + path).WaitForExit();
+            return output;
+        }
+
+        private static string WaitFor(string output)
+        {
+            for (var i = 0; i < 50 && !File.Exists(output); i++) Thread.Sleep(100);
+            return File.ReadAllText(output).Trim();
+        }
+
+        [Fact]
+        public void Catalogue_FromMachineConfiguration_RunsByNameWithItsArguments()
+        {
+            var folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N")) + Path.DirectorySeparatorChar;
+            var output = folder + "ran.txt";
+            var names = new[] { "Invoices", "Payroll" };
+            foreach (var name in names) Script(folder + name + "/" + name + ".jar", output, name + " ");
+            ConstantsUtility.DataManagement = new DataManagement(folder + "AgilityConfiguration.CFG");
+            var connection = new AgilityConnection(null, new string[0], true);
+            var machine = new Machine { Groups = new List<Group> { new Group { Id = 3, CompanyId = 9, Name = "Office",
+                Automations = names.Select(n => new AgilityDataManagement.Models.Machine.Automation { Name = n, FileName = n + ".jar", Version = "1.00.000", AutomationType = AutomationType.Hidden }).ToList() } } };
+
+            var manager = new AutosManager(folder, connection);
+            manager.InitializeFromMachine(machine, connection);
+
+            Assert.False(manager.RunIfExists("Sales", connection, "test", string.Empty));
+            Assert.True(manager.RunIfExists("Payroll", connection, "test", " \"3\" \"Ana B\""));
+            Assert.Equal("Payroll 3 Ana B", WaitFor(output));
+        }
+
+        [Fact]
+        public void Components_StartTheMonitorWithItsLevelsAsArgs()
+        {
+            var folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N")) + Path.DirectorySeparatorChar;
+            var output = Script(ConstantsUtility.AgilityMonitorFolder + ConstantsUtility.AgilityMonitorName + ".exe", ConstantsUtility.AgilityMonitorFolder + "ran.txt", string.Empty);
+            ConstantsUtility.DataManagement = new DataManagement(folder + "AgilityConfiguration.CFG");
+            ConstantsUtility.DataManagement.AgilityConfiguration.MenuSettings.UseMonitor = true;
+            var connection = new AgilityConnection(null, new string[0], true);
+            var manager = new AutosManager(folder, connection);
+            manager.InitializeFromMachine(new Machine(), connection);
+
+            try
+            {
+                manager.StartComponents();
+                Assert.Equal("--args 70;90;75;90", WaitFor(output));
+            }
+            finally
+            {
+                Directory.Delete(ConstantsUtility.AgilityMonitorFolder, true);
+            }
         }
 
         [Fact]

@@ -27,4 +27,17 @@ public class CrypterTests
         catch (CryptographicException) { wrong = null; }
         Assert.NotEqual(text, wrong);
     }
+
+    [Fact]
+    public void MenuAgilityEncryption_SameTextAndKey_GiveTheSameCipherText()
+    {
+        string cipher = ServiceEncryption.MenuAgilityEncryption.Encrypt("1", "day-key");
+        Assert.Equal(cipher, ServiceEncryption.MenuAgilityEncryption.Encrypt("1", "day-key"));
+        Assert.Equal("1", ServiceEncryption.MenuAgilityEncryption.Decrypt(cipher, "day-key"));
+
+        string wrong;
+        try { wrong = ServiceEncryption.MenuAgilityEncryption.Decrypt(cipher, "other-key"); }
+        catch (CryptographicException) { wrong = null; }
+        Assert.NotEqual("1", wrong);
+    }
 }

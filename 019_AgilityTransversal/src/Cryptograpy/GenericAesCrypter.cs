@@ -1,4 +1,5 @@
 using System;
+using System.Linq;
 using System.Security.Cryptography;
 using System.Text;
 
@@ -6,7 +7,8 @@ namespace AgilityTransversal.Cryptograpy
 {
     /// <summary>
     /// AES crypter with the given cipher mode, block size, key size and padding. The key is the
-    /// SHA-256 hash of the key text cut to the key size; a fresh IV is written in front of every cipher text.
+    /// SHA-256 hash of the key text cut to the key size; a fresh IV is written in front of every cipher text,
+    /// or, when asked, one taken from the SHA-256 hash of the key, so that the same text and key give the same cipher text.
     /// </summary>
     public class GenericAesCrypter : ICryptography
     {
@@ -15,21 +17,27 @@ namespace AgilityTransversal.Cryptograpy
         private readonly int blockSize;
         private readonly int keySize;
         private readonly PaddingMode padding;
+        private readonly bool ivFromKey;
 
-        public GenericAesCrypter(string key, CipherMode mode, int blockSize, int keySize, PaddingMode padding)
+        public GenericAesCrypter(string key, CipherMode mode, int blockSize, int keySize, PaddingMode padding, bool ivFromKey = false)
         {
             this.key = key;
             this.mode = mode;
             this.blockSize = blockSize;
             this.keySize = keySize;
             this.padding = padding;
+            this.ivFromKey = ivFromKey;
         }
 
         public string Encrypt(string plainText, string password = "")
         {
             using (Aes aes = CreateAes(password))
             {
-                aes.GenerateIV();
+                if (ivFromKey)
+                    using (var sha = SHA256.Create())
+                        aes.IV = sha.ComputeHash(aes.Key).Take(blockSize / 8).ToArray();
+                else
+                    aes.GenerateIV();
                 return AesText.Encrypt(aes, aes.IV, plainText);
             }
         }

@@ -56,6 +56,7 @@ namespace Menu_Agility
             startWindow.UpdateProgressBar("Iniciando servicios...", 70);
             MenuConstants.DataManagement.AgilityConfiguration.MenuSettings.AddNewInstance(menuFolder);
             MenuConstants.DataManagement.SaveToConfigurationFile();
+            autosManager.StartComponents();
             clientEngine = new ClientEngine(string.Format(ConstantsUtility.IntercommunicationActionPath, menuFolder));
             clientEngine.OnActionReceived += OnActionReceived;
             clientEngine.Listen();
@@ -67,9 +68,10 @@ namespace Menu_Agility
 
         private void LoadAutos()
         {
-            autosManager = new AutosManager(string.Empty, connection.AgilityDataManagement.AgilityConfiguration.MachineSettings.GetAllAutomations(), connection);
+            autosManager = new AutosManager(AppDomain.CurrentDomain.BaseDirectory, connection);
+            autosManager.InitializeFromMachine(connection.AgilityDataManagement.AgilityConfiguration.MachineSettings, connection);
             autosManager.OnNotify += (sender, message) => Dispatcher.BeginInvoke((Action)(() => new MessageWindow("Menu Agility", message).Show()));
-            AutosList.ItemsSource = autosManager.Autos.Select(a => a.Name).ToList();
+            AutosList.ItemsSource = autosManager.Autos.Where(a => a.TypeAuto != AutosManager.TypeAuto.RunComponent).Select(a => a.Name).ToList();
         }
 
         /// <summary>
@@ -87,10 +89,7 @@ namespace Menu_Agility
 
         private bool Run(string automation, string args)
         {
-            if (!autosManager.ExistAuto(automation)) return false;
-
-            autosManager.RunByName(automation, connection, nameof(Run), false, string.Empty, args);
-            return true;
+            return autosManager.RunIfExists(automation, connection, nameof(Run), args);
         }
 
         private void OnActionReceived(object sender, ActionEventArgs e)

@@ -11,6 +11,7 @@ using System.Threading;
 using System.Windows;
 using System.Xml;
 using AgilityDataManagement;
+using AgilityDataManagement.Enums;
 using AgilityDataManagement.Models.Machine;
 using AgilityFramework.EventArgs;
 using AgilityFramework.Persistence;
@@ -231,6 +232,56 @@ namespace AgilityFramework.Automation
             ClearUnusedDirectories();
         }
 
+        /// <summary>
+        /// The menu's catalogue: each automation of the machine configuration as the tree entry InitializeFromXml reads
+        /// (its hash, when it has one, is the entry's Version, checked against the files; its version is VersionShow).
+        /// </summary>
+        public void InitializeFromMachine(Machine machine, AgilityConnection connection)
+        {
+            var tree = new XmlDocument();
+            var menu = tree.AppendChild(tree.CreateElement("Menu"));
+
+            foreach (var group in machine.Groups ?? new List<AgilityDataManagement.Models.Machine.Group>())
+            {
+                var groupNode = (XmlElement)menu.AppendChild(tree.CreateElement("Group"));
+                groupNode.SetAttribute("Group", group.Id.ToString());
+                groupNode.SetAttribute("Cid", group.CompanyId.ToString());
+                groupNode.SetAttribute("Name", group.Name);
+
+                foreach (var automation in group.Automations)
+                {
+                    var node = (XmlElement)groupNode.AppendChild(tree.CreateElement("Auto"));
+                    node.SetAttribute("Name", automation.Name);
+                    node.SetAttribute("VersionShow", automation.Version);
+                    node.AppendChild(tree.CreateElement("File")).InnerText = automation.FileName;
+                    node.AppendChild(tree.CreateElement("Type")).InnerText = automation.AutomationType == AutomationType.Url ? "component" : automation.AutomationType.ToString();
+                    node.AppendChild(tree.CreateElement("Url")).InnerText = automation.Url;
+                    node.AppendChild(tree.CreateElement("Key")).InnerText = automation.Password;
+                    node.AppendChild(tree.CreateElement("Version")).InnerText = automation.Hash;
+                }
+            }
+
+            InitializeFromXml(tree, connection, false);
+        }
+
+        /// <summary>
+        /// Starts the menu's local components that the suite holds: 006 AgilityIntercommunication and, with the monitor
+        /// on, 011 AgilityMonitor with its levels as --args. One whose exe is absent is logged.
+        /// </summary>
+        public void StartComponents()
+        {
+            foreach (var auto in GetAutosByType(TypeAuto.RunComponent).Where(a => a.Name != ConstantsUtility.AgilityStatusName))
+            {
+                if (!File.Exists(auto.Path))
+                {
+                    Log.LogEvent(nameof(StartComponents), auto.Path, "Component not found", Log.LogSeverity.Warning);
+                    continue;
+                }
+
+                Process.Start(auto.Path, string.IsNullOrEmpty(auto.Args) ? string.Empty : "--args \"" + auto.Args + "\"");
+            }
+        }
+
         public IEnumerable<Group> Groups => _groups.AsEnumerable();
         public IEnumerable<Auto> Autos => _autos.AsEnumerable();
 
@@ -248,6 +299,18 @@ namespace AgilityFramework.Automation
                 UpdateStatus("");
                 WriteLogError(MethodBase.GetCurrentMethod().Name, string.Empty, ex.Message);
             }
+        }
+
+        /// <summary>
+        /// Runs the automation of that name, as the menu's list, its remote call and its action file ask; false when the
+        /// catalogue has no such name.
+        /// </summary>
+        public bool RunIfExists(string name, AgilityConnection connection, string method, string args)
+        {
+            if (!ExistAuto(name)) return false;
+
+            RunByName(name, connection, method, false, string.Empty, args);
+            return true;
         }
 
         public void RunByVersion(string version, AgilityConnection connection, string method,
