@@ -1,6 +1,6 @@
 ''' <summary>
 ''' The tray icon. Show and Hide show and hide the icon, never a window; its menu opens the
-''' screens of the part and exits.
+''' screens of the part, checks for updates and exits.
 ''' </summary>
 Public NotInheritable Class CTray
     Inherits Form
@@ -23,6 +23,10 @@ Public NotInheritable Class CTray
         TrayMenu.Items.Add("Clip image", Nothing, Sub() MyModule.Forms.ImageResizeForm2.Show())
         TrayMenu.Items.Add("JPEG quality", Nothing, Sub() MyModule.Forms.JpegQualityForm.Show())
         TrayMenu.Items.Add("Hot corner", Nothing, Sub() MyModule.Forms.WindowSizeDialog.Show())
+        TrayMenu.Items.Add("Updates", Nothing, Sub()
+                                                   Dim message = UpdateManager.CheckForUpdate()
+                                                   If message IsNot Nothing Then MsgBox(message)
+                                               End Sub)
         TrayMenu.Items.Add("Exit", Nothing, Sub() Application.Exit())
     End Sub
 

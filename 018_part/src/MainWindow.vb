@@ -1,6 +1,6 @@
 ''' <summary>
 ''' The main window: holds the capture state the screens read and write, and on load sets the
-''' settings schema, the Print Screen hook and the tray going.
+''' settings schema, the Print Screen hook and the tray going, and prepares the data file on a first start.
 ''' </summary>
 Public NotInheritable Class MainWindow
     Inherits Form
@@ -24,6 +24,7 @@ Public NotInheritable Class MainWindow
 
     Private Sub MainWindow_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ConfigFormLoader.InitializeSchema()
+        UpdateManager.EnsureDataFile(False)
         PrintScreenHook.SetEnabled(SettingsAccessor.Settings.printbutton > 0 Or SettingsAccessor.Settings.sprintbutton > 0)
         MyModule.Forms.CTray.Show()
     End Sub

@@ -171,22 +171,30 @@ Public Class JobTests
                      End Sub)
     End Sub
 
-    <Fact>
-    Public Sub UpdatesDownloadDataFileAndReportNewerVersion()
+    ''' <summary>
+    ''' Serves the data file and the given update manifest on 127.0.0.1 and points the updateserver setting at it.
+    ''' </summary>
+    Private Shared Function UpdateServer(ByVal manifest As String) As HttpListener
         Dim port = New Random().Next(20000, 40000)
         Dim listener As New HttpListener
         listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
         listener.Start()
-        Dim serving = Threading.Tasks.Task.Run(Sub()
-                                                   Do While listener.IsListening
-                                                       Dim context = listener.GetContext()
-                                                       Dim body = Text.Encoding.UTF8.GetBytes(If(context.Request.Url.AbsolutePath = "/updates/update.agl", "data file", "1.0.0.0#old*99.1.0.0#new tool+faster~"))
-                                                       context.Response.OutputStream.Write(body, 0, body.Length)
-                                                       context.Response.Close()
-                                                   Loop
-                                               End Sub)
+        Threading.Tasks.Task.Run(Sub()
+                                     Do While listener.IsListening
+                                         Dim context = listener.GetContext()
+                                         Dim body = Text.Encoding.UTF8.GetBytes(If(context.Request.Url.AbsolutePath = "/updates/update.agl", "data file", manifest))
+                                         context.Response.OutputStream.Write(body, 0, body.Length)
+                                         context.Response.Close()
+                                     Loop
+                                 End Sub)
+        SettingsAccessor.Settings.updateserver = "http://127.0.0.1:" & port
+        Return listener
+    End Function
+
+    <Fact>
+    Public Sub UpdatesDownloadDataFileAndReportNewerVersion()
+        Dim listener = UpdateServer("1.0.0.0#old*99.1.0.0#new tool+faster~")
         Try
-            SettingsAccessor.Settings.updateserver = "http://127.0.0.1:" & port
             Assert.True(UpdateManager.EnsureDataFile(True))
             Assert.Equal("data file", File.ReadAllText(UpdateManager.ActiveFilePath))
             Assert.Equal(12, UpdateManager.CompareVersions("1.2.3", "1.3.0"))
@@ -197,6 +205,38 @@ Public Class JobTests
         Finally
             listener.Stop()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub FirstStartFetchesDataFileIntoFreshDataFolder()
+        Dim listener = UpdateServer("")
+        Try
+            UiThread.Run(Sub()
+                             Dim data = UpdateManager.UserDataFolder & "\updates\update.agl"
+                             File.Delete(data)
+                             SettingsAccessor.Settings.firststart = True
+                             MyModule.Forms.MainWindow.Dispose()
+                             MyModule.Forms.MainWindow.Show()
+                             Assert.Equal(data, UpdateManager.ActiveFilePath)
+                             Assert.Equal("data file", File.ReadAllText(data))
+                         End Sub)
+        Finally
+            listener.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TrayUpdatesItemReportsNewerVersionAndNothingForSame()
+        UiThread.Run(Sub()
+                         Dim item = MyModule.Forms.CTray.TrayMenu.Items.Cast(Of ToolStripItem).First(Function(i) i.Text = "Updates")
+                         Dim listener = UpdateServer("99.1.0.0#new~")
+                         Answering(Sub() item.PerformClick(), DialogResult.OK)
+                         listener.Stop()
+                         listener = UpdateServer(MyModule.Application.Info.Version.ToString() & "#same~")
+                         ' No box opens, so the OK is left unused.
+                         Assert.Throws(Of Sdk.EmptyException)(Sub() Answering(Sub() item.PerformClick(), DialogResult.OK))
+                         listener.Stop()
+                     End Sub)
     End Sub
 
 End Class
