@@ -13,6 +13,8 @@ Friend Module UiThread
             Dim xvfb = Process.Start(New ProcessStartInfo("sh", "-c """ & script & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
             Environment.SetEnvironmentVariable("DISPLAY", ":" & xvfb.StandardOutput.ReadLine().Trim())
         End If
+        ' A start on a fresh profile downloads the data file: no test reaches the server the settings name.
+        SettingsAccessor.Settings.updateserver = "http://127.0.0.1:9"
         Dim ready As New Threading.ManualResetEvent(False)
         Dim created As Control = Nothing
         Dim t As New Threading.Thread(Sub()
