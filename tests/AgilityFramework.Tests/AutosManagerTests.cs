@@ -26,10 +26,7 @@ namespace AgilityFramework.Tests
         public void Catalogue_FromXmlMenu_AnswersQueriesAndRunsAutomation()
         {
             var folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N")) + Path.DirectorySeparatorChar;
-            Directory.CreateDirectory(folder + "Tool");
-            var output = folder + "ran.txt";
-            File.WriteAllText(folder + "Tool/Tool.jar", "#!/bin/sh\necho \"$@\" > " + output + "\n");
-            Process.Start("chmod", "+x " + folder + "Tool/Tool.jar").WaitForExit();
+            var output = Script(folder + "Tool/Tool.jar", folder + "ran.txt", string.Empty);
             ConstantsUtility.DataManagement = new DataManagement(folder + "AgilityConfiguration.CFG");
             var connection = new AgilityConnection(null, new string[0], true);
             var menu = new XmlDocument();
@@ -47,8 +44,7 @@ namespace AgilityFramework.Tests
 
             manager.RunByName("Tool", connection, "test", true, string.Empty, "first second");
 
-            for (var i = 0; i < 50 && !File.Exists(output); i++) Thread.Sleep(100);
-            Assert.Equal("first second", File.ReadAllText(output).Trim());
+            Assert.Equal("first second", WaitFor(output));
         }
 
         private static string Script(string path, string output, string text)
