@@ -130,4 +130,32 @@ Public Class AppTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub SettingsAtTheirDefaultsReadBackAsDefaultsAfterSave()
+        ' A domain of its own has a user.config of its own, which no other test saves to.
+        Dim name = "SettingsDefaults" & Guid.NewGuid().ToString("N")
+        Dim domain = AppDomain.CreateDomain(name, Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Try
+            domain.DoCallBack(AddressOf SaveAndReloadDefaults)
+            Assert.Equal({"https://www.valdedex.de", "https://www.valdedex.de"}, domain.GetData("updateserver"))
+            Assert.Equal({Color.Red.ToArgb(), Color.Red.ToArgb()}, domain.GetData("pencol"))
+        Finally
+            AppDomain.Unload(domain)
+            For Each company In Directory.GetDirectories(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData))
+                For Each folder In Directory.GetDirectories(company, name & "*")
+                    Directory.Delete(folder, True)
+                Next
+            Next
+        End Try
+    End Sub
+
+    Private Shared Sub SaveAndReloadDefaults()
+        Dim settings As New Global.My.MySettings()
+        Dim server = settings.updateserver, pen = settings.pencol.ToArgb()
+        settings.Save()
+        settings.Reload()
+        AppDomain.CurrentDomain.SetData("updateserver", {server, settings.updateserver})
+        AppDomain.CurrentDomain.SetData("pencol", {pen, settings.pencol.ToArgb()})
+    End Sub
+
 End Class
