@@ -18,11 +18,18 @@ namespace AgilityFramework.Tests
             Process.Start("chmod", "+x " + Path.Combine(AppDomain.CurrentDomain.BaseDirectory, Path.GetFileName(exe))).WaitForExit();
             Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "StepHost.exe"));
 
-            // A step reaches the host the table names. (Under Mono Process.Responding is always false, so Start
-            // cannot see a running host there and a second step would start a second one.)
-            Assert.Equal("book.ods", PipeClient.SendPipeProcess(nameof(PipeServerName.ServerHelpers), PipeServerName.ServerHelpers, Tuple.Create("Open", "book.ods")));
-            int host = PipeProcess.Processes[nameof(PipeServerName.ServerHelpers)];
-            Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", null);
+            int host;
+            try
+            {
+                // A step reaches the host the table names. (Under Mono Process.Responding is always false, so Start
+                // cannot see a running host there and a second step would start a second one.)
+                Assert.Equal("book.ods", PipeClient.SendPipeProcess(nameof(PipeServerName.ServerHelpers), PipeServerName.ServerHelpers, Tuple.Create("Open", "book.ods")));
+                host = PipeProcess.Processes[nameof(PipeServerName.ServerHelpers)];
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", null);
+            }
 
             PipeProcess.Stop(nameof(PipeServerName.ServerHelpers));
             Assert.True(Process.GetProcessById(host).WaitForExit(5000));
