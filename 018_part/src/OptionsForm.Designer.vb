@@ -10,6 +10,7 @@ Partial Public NotInheritable Class OptionsForm
     Private _autoStartCheck As System.Windows.Forms.CheckBox
     Private _helpProvider As System.Windows.Forms.HelpProvider
     Private _resetLink As System.Windows.Forms.LinkLabel
+    Private _aboutLink As System.Windows.Forms.LinkLabel
     Private _generalGroup As GroupBox
     Private _enableLogCheck As System.Windows.Forms.CheckBox
     Private _hintTips As ToolTip
@@ -150,6 +151,8 @@ Partial Public NotInheritable Class OptionsForm
         Me.CancelButton = New Button()
         Me.HelpLinkLabel = New LinkLabel()
         Me.SupportLinkLabel = New LinkLabel()
+        Me._resetLink = New LinkLabel()
+        Me._aboutLink = New LinkLabel()
         Me.ApplyButton = New Button()
         Me.ExportLabel = New Label()
         Me.HintLabel = New Label()
@@ -275,12 +278,16 @@ Partial Public NotInheritable Class OptionsForm
         Me.ApplyButton.Text = "Übernehmen"
         Me.ExpandButton.Text = "Alle Optionen anzeigen"
         Me.HelpLinkLabel.Text = "Hilfe"
+        Me._resetLink.Text = "Zurücksetzen"
+        Me._aboutLink.Text = "Über"
         Me.OkButton.SetBounds(10, 615, 90, 25)
         Me.CancelButton.SetBounds(110, 615, 90, 25)
         Me.ApplyButton.SetBounds(210, 615, 90, 25)
         Me.ExpandButton.SetBounds(310, 615, 200, 25)
         Me.HelpLinkLabel.SetBounds(10, 648, 200, 20)
-        Me.Controls.AddRange(New Control() {Me.OkButton, Me.CancelButton, Me.ApplyButton, Me.ExpandButton, Me.HelpLinkLabel})
+        Me._resetLink.SetBounds(220, 648, 140, 20)
+        Me._aboutLink.SetBounds(370, 648, 140, 20)
+        Me.Controls.AddRange(New Control() {Me.OkButton, Me.CancelButton, Me.ApplyButton, Me.ExpandButton, Me.HelpLinkLabel, Me._resetLink, Me._aboutLink})
         '
         ' Handlers
         '
@@ -288,6 +295,8 @@ Partial Public NotInheritable Class OptionsForm
         AddHandler Me.CancelButton.Click, AddressOf OnCancelButtonClick
         AddHandler Me.ApplyButton.Click, AddressOf OnQuitClick
         AddHandler Me.HelpLinkLabel.LinkClicked, AddressOf OnHelpButtonClick
+        AddHandler Me._resetLink.LinkClicked, AddressOf OnResetLinkClicked
+        AddHandler Me._aboutLink.LinkClicked, AddressOf OnShowAboutClick
         AddHandler Me.FileLinkLabel.LinkClicked, AddressOf OnFileRenameLinkClicked
         AddHandler Me.AutoSaveCheckBox.CheckedChanged, AddressOf OnAutosaveChanged
         AddHandler Me.NoTaskCheckBox.CheckedChanged, AddressOf OnAutosaveChanged

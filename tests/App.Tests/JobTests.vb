@@ -171,6 +171,35 @@ Public Class JobTests
                      End Sub)
     End Sub
 
+    <Fact>
+    Public Sub OptionsResetLinkAsksAndRestoresDefaultsAndAboutLinkShowsAbout()
+        UiThread.Run(Sub()
+                         Dim dialog = MyModule.Forms.OptionsForm
+                         dialog.Show()
+                         Dim click = Sub(caption As String)
+                                         Dim link = dialog.Controls.OfType(Of LinkLabel)().Single(Function(l) l.Text = caption)
+                                         GetType(LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(link, {New LinkLabelLinkClickedEventArgs(link.Links(0), MouseButtons.Left)})
+                                     End Sub
+                         Try
+                             dialog.WaitTimeUpDown.Value = 321
+                             dialog.ApplyButton.PerformClick()
+                             ' No keeps the saved value; Yes brings back the defaults, in the settings and in the dialog.
+                             Answering(Sub() click("Zurücksetzen"), DialogResult.No)
+                             Assert.Equal(321, SettingsAccessor.Settings.waittime)
+                             Answering(Sub() click("Zurücksetzen"), DialogResult.Yes)
+                             Assert.Equal(200, SettingsAccessor.Settings.waittime)
+                             Assert.Equal(200D, dialog.WaitTimeUpDown.Value)
+                             Assert.False(SettingsAccessor.Settings.firststart)
+                             click("Über")
+                             Assert.True(MyModule.Forms.AboutWindow.Visible)
+                         Finally
+                             SettingsAccessor.Settings.updateserver = "http://127.0.0.1:9"
+                             MyModule.Forms.AboutWindow.Close()
+                             dialog.Close()
+                         End Try
+                     End Sub)
+    End Sub
+
     ''' <summary>
     ''' Serves the data file and the given update manifest on 127.0.0.1 and points the updateserver setting at it.
     ''' </summary>
