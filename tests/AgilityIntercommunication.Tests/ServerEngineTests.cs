@@ -39,8 +39,9 @@ namespace AgilityIntercommunication.Tests
 
         public ServerEngineTests()
         {
-            // A name of this test run, so that no other program's pipe answers in its place.
-            PipeServerName.ServerMenuAgility = "Agility.MenuAgility.Test" + Process.GetCurrentProcess().Id;
+            // A name of this test, so that no other program's pipe answers in its place, nor one that an earlier
+            // test's server opened again while its engine was being stopped.
+            PipeServerName.ServerMenuAgility = "Agility.MenuAgility.Test" + Guid.NewGuid().ToString("N");
 
             var port = FreePort();
             configurationServer.Prefixes.Add($"http://127.0.0.1:{port}/");
