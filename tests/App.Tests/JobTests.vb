@@ -193,7 +193,7 @@ Public Class JobTests
                              click("Über")
                              Assert.True(MyModule.Forms.AboutWindow.Visible)
                          Finally
-                             SettingsAccessor.Settings.updateserver = "http://127.0.0.1:9"
+                             SettingsAccessor.Settings.updateserver = UiThread.NoUpdateServer
                              MyModule.Forms.AboutWindow.Close()
                              dialog.Close()
                          End Try

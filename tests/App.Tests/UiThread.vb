@@ -6,6 +6,9 @@ Friend Module UiThread
 
     Private Host As Control
 
+    ' A start on a fresh profile downloads the data file: no test reaches the server the settings name.
+    Public Const NoUpdateServer As String = "http://127.0.0.1:9"
+
     Private Function Start() As Control
         If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")) Then
             ' Xvfb is stopped once this process has gone.
@@ -13,8 +16,7 @@ Friend Module UiThread
             Dim xvfb = Process.Start(New ProcessStartInfo("sh", "-c """ & script & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
             Environment.SetEnvironmentVariable("DISPLAY", ":" & xvfb.StandardOutput.ReadLine().Trim())
         End If
-        ' A start on a fresh profile downloads the data file: no test reaches the server the settings name.
-        SettingsAccessor.Settings.updateserver = "http://127.0.0.1:9"
+        SettingsAccessor.Settings.updateserver = NoUpdateServer
         Dim ready As New Threading.ManualResetEvent(False)
         Dim created As Control = Nothing
         Dim t As New Threading.Thread(Sub()
