@@ -113,11 +113,15 @@ namespace AgilityMenuUpdater
                     try
                     {
                         Log("=> Extrayendo " + Path.Combine(arguments[3], entry.FullName));
-                        entry.ExtractToFile(GetExtractionPath(arguments[3], entry.FullName), true);
+                        string path = GetExtractionPath(arguments[3], entry.FullName);
+                        Directory.CreateDirectory(Path.GetDirectoryName(path));
+                        if (!string.IsNullOrEmpty(entry.Name))
+                            entry.ExtractToFile(path, true);
                     }
                     catch (Exception e)
                     {
                         Log("Error: " + e.Message);
+                        throw;
                     }
                 }
             }

@@ -79,11 +79,17 @@ namespace Updating
                     try
                     {
                         this.Log("Extracting " + System.IO.Path.Combine(this.arguments[3], zipArchiveEntry.FullName));
-                        zipArchiveEntry.ExtractToFile(ResolveEntryPath(this.arguments[3], zipArchiveEntry.FullName), true);
+                        string entryPath = ResolveEntryPath(this.arguments[3], zipArchiveEntry.FullName);
+                        System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(entryPath));
+                        if (!string.IsNullOrEmpty(zipArchiveEntry.Name))
+                        {
+                            zipArchiveEntry.ExtractToFile(entryPath, true);
+                        }
                     }
                     catch (System.Exception ex)
                     {
                         this.Log("Error Extracting src.zip: " + ex.Message);
+                        throw;
                     }
                 }
             }
@@ -164,9 +170,9 @@ namespace Updating
                     this.Log("Extracting Updates");
                     this.ExtractUpdate();
                     this.Log("Cleaning Up");
-                    System.IO.Directory.Delete(this.workingDirectory, true);
+                    System.IO.File.Delete(this.workingDirectory + "src.zip");
                     this.Log("Starting ");
-                    Process.Start(string.Format("\"{0}\" -update={1}", this.arguments[3], this.arguments[4]));
+                    Process.Start(this.arguments[3], string.Format("-update={0}", this.arguments[4]));
                 }
                 this.Log("Success!?");
                 this.Dispatcher.BeginInvoke(new Action(delegate ()
