@@ -137,6 +137,12 @@ namespace App
         {
             try
             {
+                //A cancel is reported by the code that cancelled the download
+                if (e.Cancelled || e.Error != null)
+                {
+                    if (!e.Cancelled) CancelDownload((WebClient)sender, e.Error);
+                    return;
+                }
 
                 ZipFile.ExtractToDirectory(_filesPath, _filesUpdate);
                 _preferencesUpdater.ResetAgility();
@@ -150,6 +156,10 @@ namespace App
             catch (Exception exception)
             {
                 _updateLog.LogError(MethodBase.GetCurrentMethod().Name, string.Empty, exception.Message);
+                MessageBox.Show("The update could not be completed!", "Agility Updater", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Hand);
+                _updateInstaller.RestoreFromBackup();
+                _preferencesUpdater.RunUpdate(this);
+                ExitApplication();
             }
             finally
             {
