@@ -30,8 +30,8 @@ namespace AgilityUiTheme.Windows
         {
             for (int i = 0; i < value; i++)
             {
-                // Each step waits 50 ms on the calling thread, so a value of 40 takes about 2 s
-                // before this returns.
+                // Each step waits 50 ms on a pool thread, so a value of 40 fills the bar in about 2 s
+                // while the window keeps redrawing.
                 Thread.Sleep(50);
                 // Invoke is synchronous, so the lambda reads i before the loop advances it.
                 ProgressIndicator.Dispatcher?.Invoke(() => { 
@@ -44,7 +44,7 @@ namespace AgilityUiTheme.Windows
         {
             TitleLabel.Content = title;
             NameLabel.Content = nameProgress;
-            SetValugeProgress(value);
+            ThreadPool.QueueUserWorkItem(_ => SetValugeProgress(value));
         }
 
         public void ShowProgress(bool value)
