@@ -34,16 +34,16 @@ using System.Linq;
                 this.session = AgilityFramework.SingletonHelper<OfficeSession>.Instance;
                 this.session.SelectOrCreateSheet(this.documentName, this.sheetName, true);
 
-                // Only the first character of a multi-character column argument is kept as the
-                // column letter. For "AB" this gives "A", so the end cell lands in column A.
-                string sCalculatedColumn = (filterColumn.Length > 1) ? filterColumn.ToCharArray()[0].ToString() : filterColumn;
+                // The column letters of the argument are kept, so "AB" and "AB2" both give "AB" and
+                // the end cell lands in that column.
+                string sCalculatedColumn = filterColumn.TrimEnd("0123456789".ToCharArray());
                 // The row number comes from the last filled row of the filter column. If that
                 // column is empty, GetLastRowText returns an empty suffix and the end cell is a
                 // bare column letter.
                 string sCalculatedRow = sCalculatedColumn + GetLastRowText(filterColumn).ToString();
-                // A one-letter column uses a different separator string than a longer one, so the
-                // range text is built two ways here.
-                string sRange = (filterColumn.Length == 1) ? filterColumn + StringTable.GetString(1622784114) + sCalculatedRow : filterColumn + StringTable.GetString(1622784998) + sCalculatedRow;
+                // A bare column uses a different separator string than a column given with its row,
+                // so the range text is built two ways here.
+                string sRange = (sCalculatedColumn == filterColumn) ? filterColumn + StringTable.GetString(1622784114) + sCalculatedRow : filterColumn + StringTable.GetString(1622784998) + sCalculatedRow;
 
                 this.session.currentRange = this.session.currentSheet.getCellRangeByName(sRange);
                 // The range is cast straight to the filter interface; a range that does not
@@ -131,14 +131,14 @@ using System.Linq;
         }
 
         /// <summary>
-        /// Returns a 1-based row number for the last row with any non-blank cell, or 0 when only
-        /// the first row or no row has content. For example, content at indices 0 and 4 gives 5.
+        /// Returns a 1-based row number for the last row with any non-blank cell, or 0 when no row
+        /// has content. For example, content at indices 0 and 4 gives 5.
         /// </summary>
         private int GetLastFilledRow()
         {
             unoidl.com.sun.star.sheet.XCellRangeData xCellRangeData = (unoidl.com.sun.star.sheet.XCellRangeData)session.currentRange;
             uno.Any[][] cellData = xCellRangeData.getDataArray();
-            int iMaxRow = 0;
+            int iMaxRow = -1;
             int iRowCount = 0;
 
             foreach (var row in cellData)
@@ -153,8 +153,8 @@ using System.Linq;
                 iRowCount++;
             }
 
-            // A hit only on row index 0 is indistinguishable from no hit at all; both return 0.
-            return (iMaxRow == 0) ? 0 : iMaxRow + 1;
+            // No hit leaves iMaxRow at -1, which returns 0.
+            return (iMaxRow == -1) ? 0 : iMaxRow + 1;
         }
 
         /// <summary>

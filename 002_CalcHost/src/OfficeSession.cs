@@ -101,7 +101,7 @@ internal sealed class OfficeSession
         // A document that is already open is reused rather than loaded a second time.
         if (!IsDocumentOpen(_objFileInfo.Name))
         {
-            fUrl = "file:///" + fUrl;
+            fUrl = "file:///" + fUrl.Replace(System.IO.Path.DirectorySeparatorChar, '/');
             PropertyValue[] lPropertyValues = new PropertyValue[1];
             lPropertyValues[0] = new PropertyValue();
             // Hidden=true loads the document without showing a window.

@@ -222,9 +222,11 @@ sealed class RangeValueWriteStep : PipeManager.PipeProcessStep
         if (!string.IsNullOrWhiteSpace(_numberFormat))
         {
             XNumberFormats oNumbers = (_calc.currentDocument as XNumberFormatsSupplier).getNumberFormats();
-            // addNew registers the format code in the document and returns its key; the range then
-            // refers to that key.
-            int nKey = oNumbers.addNew(_numberFormat, new unoidl.com.sun.star.lang.Locale("us", "US", string.Empty));
+            unoidl.com.sun.star.lang.Locale locale = new unoidl.com.sun.star.lang.Locale("us", "US", string.Empty);
+            // A format code the document already holds is looked up, since addNew refuses it; any
+            // other is registered by addNew. Either way the range then refers to its key.
+            int nKey = oNumbers.queryKey(_numberFormat, locale, false);
+            if (nKey == -1) { nKey = oNumbers.addNew(_numberFormat, locale); }
 
             (_calc.currentRange as XPropertySet).setPropertyValue("NumberFormat", new Any(nKey));
         }

@@ -100,7 +100,7 @@ sealed class ReadCellTextStep : PipeManager.PipeProcessStep
     {
         string result = string.Empty;
 
-        _calc.currentRange = _calc.currentSheet.getCellRangeByName(type + ":" + type +"1048576");
+        _calc.currentRange = _calc.currentSheet.getCellRangeByName(type + "1:" + type +"1048576");
 
         CellRangeAddress tRangeAddress = (_calc.currentRange as XCellRangeAddressable).getRangeAddress();
 
@@ -136,7 +136,7 @@ sealed class ReadCellTextStep : PipeManager.PipeProcessStep
     {
         XCellRangeData cellData = _calc.currentRange as XCellRangeData;
 
-        int lastcolumns = 0;
+        int lastcolumns = -1;
 
 
         int withIndex = 0;
@@ -156,9 +156,8 @@ sealed class ReadCellTextStep : PipeManager.PipeProcessStep
 
         }
 
-        // A non-blank value in the first row only also gives lastcolumns 0, so that case returns
-        // 0, the same as an empty range.
-        if (lastcolumns == 0){ return lastcolumns; }
+        // No non-blank value leaves lastcolumns at -1, and that case returns 0.
+        if (lastcolumns == -1){ return 0; }
 
         return lastcolumns + 1;
 

@@ -122,7 +122,11 @@ namespace unoidl.com.sun.star.util
 
     public interface XNumberFormatsSupplier { XNumberFormats getNumberFormats(); }
 
-    public interface XNumberFormats { int addNew(string formatCode, Locale locale); }
+    public interface XNumberFormats
+    {
+        int addNew(string formatCode, Locale locale);
+        int queryKey(string formatCode, Locale locale, bool scan);
+    }
 
     public interface XNumberFormatTypes { int getStandardFormat(short type, Locale locale); }
 

@@ -45,6 +45,11 @@ namespace uno.office
             return formats.Count - 1;
         }
 
+        /// <summary>
+        /// The key of the format code, or -1 when the document does not hold it.
+        /// </summary>
+        public int queryKey(string formatCode, Locale locale, bool scan) => formats.FindIndex(format => format.Key == formatCode);
+
         public int getStandardFormat(short type, Locale locale)
         {
             int key = formats.FindIndex(format => format.Value == type);
@@ -130,14 +135,15 @@ namespace uno.office
         }
 
         /// <summary>
-        /// Reads "A1", "A1:C3" or a column alone ("B" is row 1 as a start, the last row as an end).
+        /// Reads "A1", "A1:C3" or whole columns ("B:D"); a column alone joined to a cell ("B:B5") is
+        /// no range, as in the office.
         /// </summary>
         public XCellRange getCellRangeByName(string range)
         {
             string[] parts = range.Split(':');
             int[] start = ParseCell(parts[0], 0);
             int[] end = parts.Length == 2 ? ParseCell(parts[1], Sheet.MaxRow) : parts.Length == 1 && Regex.IsMatch(range, "[0-9]") ? start : null;
-            if (start == null || end == null)
+            if (start == null || end == null || parts.Length == 2 && Regex.IsMatch(parts[0], "[0-9]") != Regex.IsMatch(parts[1], "[0-9]"))
             {
                 throw new unoidl.com.sun.star.uno.Exception("Invalid range name: " + range);
             }

@@ -162,12 +162,15 @@ public class CalcStepTests
     public void RangeValueWriteFillsTheCellsOneByOneAndSetsTheNumberFormat()
     {
         XSpreadsheet sheet = NewSheet("Write");
+        string[] keys = { "filePath", "", "sheetName", "Write", "cell", "", "params", "1;2;a;4.5", "dataType", "", "lineType", "LINE",
+            "numberFormat", "0.00", "border_Color", "", "border_Direction", "6", "color_Font", "", "color_Fill", "", "border_Width", "" };
 
-        Run("1622785331", "filePath", "", "sheetName", "Write", "range", "A1", "cell", "B2", "params", "1;2;a;4.5", "dataType", "", "lineType", "LINE",
-            "numberFormat", "0.00", "border_Color", "", "border_Direction", "6", "color_Font", "", "color_Fill", "", "border_Width", "");
+        Run("1622785331", keys.Concat(new[] { "range", "A1:B2" }).ToArray());
+        Run("1622785331", keys.Concat(new[] { "range", "C1" }).ToArray());
 
-        Assert.Equal(new[] { "1", "2", "a", "4.5" }, new[] { sheet.getCellByPosition(0, 0), sheet.getCellByPosition(1, 0), sheet.getCellByPosition(0, 1), sheet.getCellByPosition(1, 1) }.Select(cell => cell.getFormula()));
+        Assert.Equal(new[] { "1", "2", "a", "4.5", "1" }, new[] { sheet.getCellByPosition(0, 0), sheet.getCellByPosition(1, 0), sheet.getCellByPosition(0, 1), sheet.getCellByPosition(1, 1), sheet.getCellByPosition(2, 0) }.Select(cell => cell.getFormula()));
         Assert.IsType<int>(((XPropertySet)sheet.getCellByPosition(1, 1)).getPropertyValue("NumberFormat").Value);
+        Assert.Equal(((XPropertySet)sheet.getCellByPosition(1, 1)).getPropertyValue("NumberFormat").Value, ((XPropertySet)sheet.getCellByPosition(2, 0)).getPropertyValue("NumberFormat").Value);
     }
 
     [Fact]
@@ -191,6 +194,10 @@ public class CalcStepTests
         Assert.Equal("3", Run("1622785354", "filePath", "", "sheetName", "Rows", "range", "A", "cell", "").DataResponse);
         Assert.Equal("4", Run("1622785354", "filePath", "", "sheetName", "Rows", "range", "A1", "cell", "B4").DataResponse);
         Assert.Equal("4", Run("1622785354", "filePath", "", "sheetName", "Rows", "range", "", "cell", "").DataResponse);
+
+        NewSheet("HeaderOnly", new[] { "a", "b" });
+        Assert.Equal("1", Run("1622785354", "filePath", "", "sheetName", "HeaderOnly", "range", "B", "cell", "").DataResponse);
+        Assert.Equal("1", Run("1622785354", "filePath", "", "sheetName", "HeaderOnly", "range", "A1", "cell", "B4").DataResponse);
     }
 
     [Fact]
