@@ -52,6 +52,7 @@ internal sealed class CloseDocumentStep : AgilityFramework.PipeManager.PipeProce
             if(this.pipeMethod.ToLower() == "selected")
             {
                 this.qLibreOffice.TerminateOffice();
+                AgilityFramework.SingletonHelper<OfficeSession>.Instance = null;
             }
 
 

@@ -83,7 +83,7 @@ public sealed class OfficeSession
         fileInfo = new FileInfo(parameter);
         if(!FindOpenDocument(fileInfo.Name))
         {
-            parameter = "file:///" + parameter;
+            parameter = "file:///" + parameter.Replace(Path.DirectorySeparatorChar, '/');
             PropertyValue[] propertyValues = new PropertyValue[1];
 
             propertyValues[0] = new PropertyValue();

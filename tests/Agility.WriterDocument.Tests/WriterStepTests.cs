@@ -112,8 +112,7 @@ public class WriterStepTests
         Open("terminate.odt");
         Assert.True(Run("close", "command", "terminate.odt", "save", "", "parameter", "", "method", "selected").IsSuccess);
         Assert.Empty(Components());
-        // The session keeps the terminated office, as the program would until it is started again.
-        SingletonHelper<OfficeSession>.Instance = null;
+        Open("after terminate.odt");
     }
 
     [Fact]
