@@ -144,13 +144,14 @@ internal sealed class PipeServer
 		catch (Exception ex)
 		{
 			_log.LogError("ControlService.ChromeNativeMessaging", "*** ChromeNativeMessaging ,readThread: ", ex.Message);
+			InitPipeServer();
 		}
 	}
 
 	/// <summary>
 	/// Writes raw UTF-8 with no length prefix. When the client is still connected afterwards, the
-	/// connection is closed and a new listening pipe is raised. When it has already disconnected,
-	/// nothing is re-armed here.
+	/// connection is closed and a new listening pipe is raised; so it is when the write fails, as
+	/// when the client has gone. With no client connected, nothing is written or re-armed.
 	/// </summary>
 	public void Send(string message)
 	{
@@ -166,6 +167,7 @@ internal sealed class PipeServer
 		{
 			_log.LogMyEvent("AgilityChromeMessaging.ChromeNativeMessaging", "PipeStream.Write", ex,
 				Log.LogSeverity.internalexception);
+			InitPipeServer();
 		}
 		finally { if (_pipestream.IsConnected) InitPipeServer(); }
 	}
