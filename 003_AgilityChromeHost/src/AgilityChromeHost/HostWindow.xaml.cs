@@ -128,17 +128,17 @@ namespace AgilityChromeHost
             Task.Run(async () =>
             {
                 // Wait for either the response or timeout using Task.WhenAny
-                await Task.WhenAny(ResponseSource.Task, timeoutTask);
+                await Task.WhenAny(responseSource.Task, timeoutTask);
 
-                if (ResponseSource.Task.IsCompleted && !ResponseSource.Task.IsCanceled)
+                if (responseSource.Task.IsCompleted && !responseSource.Task.IsCanceled)
                 {
                     SecureLogger.LogTraceSafe(_log, nameof(HostWindow),
                         nameof(PipeServerCallback), "Received Result from NMH: "
-                        + ResponseSource.Task.Result);
+                        + responseSource.Task.Result);
 
-                    _pipeHandler.Send(ResponseSource.Task.Result);
+                    _pipeHandler.Send(responseSource.Task.Result);
                 }
-                else if (ResponseSource.Task.IsCanceled)
+                else if (responseSource.Task.IsCanceled)
                 {
                     _log.LogTrace(nameof(HostWindow), nameof(PipeServerCallback),
                         "Timeout");
@@ -153,9 +153,10 @@ namespace AgilityChromeHost
                 {
                     timeoutTask.Dispose();
                 }
-                ResponseSource.Task.Dispose();
-                // Cleared so ShowMessage treats any later message as unsolicited.
-                ResponseSource = null;
+                responseSource.Task.Dispose();
+                // Cleared, unless a newer request holds it, so ShowMessage treats any later message
+                // as unsolicited.
+                Interlocked.CompareExchange(ref ResponseSource, null, responseSource);
             });
         }
 
