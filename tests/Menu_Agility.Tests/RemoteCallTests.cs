@@ -34,7 +34,7 @@ namespace Menu_Agility.Tests
             process.WaitForExit();
         }
 
-        // A strict JSON reader: property names must be quoted.
+        // A strict JSON reader: property names must be quoted. No reply lets a browser page of another origin read it.
         private static XElement Call(int port, string method, string body)
         {
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12;
@@ -51,7 +51,10 @@ namespace Menu_Agility.Tests
 
             using (var response = request.GetResponse())
             using (var reader = new StreamReader(response.GetResponseStream()))
+            {
+                Assert.Null(response.Headers["Access-Control-Allow-Origin"]);
                 return XElement.Load(JsonReaderWriterFactory.CreateJsonReader(Encoding.UTF8.GetBytes(reader.ReadToEnd()), XmlDictionaryReaderQuotas.Max));
+            }
         }
 
         [Fact]
@@ -74,9 +77,9 @@ namespace Menu_Agility.Tests
             Thread.Sleep(500);
             try
             {
-                var ok = Call(port, "POST", "{\"auto\":\"Invoices\",\"args\":{\"month\":\"3\",\"client\":\"Ana B\"}}");
+                var ok = Call(port, "POST", "{\"auto\":\"Invoices\",\"args\":{\"month\":\"3\",\"client\":\"Ana B\",\"size\":\"5\\\" screen\"}}");
                 Assert.Equal("ok", (string)ok.Element("result"));
-                Assert.Equal("Invoices| \"3\" \"Ana B\"", ran);
+                Assert.Equal("Invoices| \"3\" \"Ana B\" \"5\\\" screen\"", ran);
 
                 Assert.Equal("error", (string)Call(port, "POST", "{\"auto\":\"Other\",\"args\":{}}").Element("result"));
 

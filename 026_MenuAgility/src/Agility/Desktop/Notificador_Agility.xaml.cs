@@ -33,6 +33,13 @@ namespace Agility.Desktop
 
         private void Client_DownloadFileCompleted(object sender, AsyncCompletedEventArgs e)
         {
+            // A failed download stays open with its error, so it is not taken for a finished one.
+            if (e.Error != null)
+            {
+                StatusLabel.Content = e.Error.Message;
+                return;
+            }
+
             var window = Window.GetWindow(this);
             window?.Close();
         }

@@ -20,7 +20,7 @@ namespace Agility.Desktop
         }
         private void Window_Closed(object sender, System.EventArgs e)
         {
-            Owner.Activate();
+            Owner?.Activate();
         }
 
 

@@ -42,7 +42,7 @@ namespace Menu_Agility.CallRemote
                 r.args.ToList().ForEach(x =>
                 {
                     //Generamos un string con los argumentos que espera el método para ejectuar la automatizacion
-                    agrs += $" \"{x.Value}\"";
+                    agrs += $" \"{x.Value?.Replace("\"", "\\\"")}\"";
                 });
                 var result = OnRun(r.auto, agrs);
 

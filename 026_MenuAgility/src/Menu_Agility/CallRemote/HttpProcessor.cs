@@ -55,7 +55,6 @@ namespace Menu_Agility.CallRemote
             var response = _request.CreateResponse();
             response.StatusCode = 200;
             response.ContentType = _contentType;
-            response.AddHeader("Access-Control-Allow-Origin", "*");
             response.ContentCharset = Encoding.UTF8;
             response.AddHeader("Connection", "close");
             response.Body = new System.IO.MemoryStream(Encoding.UTF8.GetBytes(message));

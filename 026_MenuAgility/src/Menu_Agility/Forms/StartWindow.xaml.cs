@@ -18,14 +18,18 @@ namespace Menu_Agility.Forms {
             // When access is true, Invoke queues the update at Background priority and waits until
             // the UI thread applies it.
             if (access)
-                ProgressBar.Dispatcher.Invoke((Func<double>)(() =>
-                        ProgressBar.Value = progressPercentage),
+                ProgressBar.Dispatcher.Invoke((Action)(() =>
+                        {
+                            ProgressBar.Value = progressPercentage;
+                            ProcessLabel.Content = labelContent;
+                        }),
                     DispatcherPriority.Background
                 );
             else
+            {
                 ProgressBar.Value = progressPercentage;
-
-            ProcessLabel.Content = labelContent  ;
+                ProcessLabel.Content = labelContent  ;
+            }
 
         }
     }
