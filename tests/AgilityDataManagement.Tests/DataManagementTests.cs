@@ -45,6 +45,7 @@ namespace AgilityDataManagement.Tests
             Assert.True(connection.IsValidResponse(string.Empty, "HASH1", out var cached));
             Assert.Same(vault, cached);
 
+            Assert.True(connection.IsValidResponse("{\"Success\":true,\"Code\":\"SUCCESS\"}", "HASH3", out _));
             Assert.False(connection.IsValidResponse("{\"Success\":false,\"Code\":\"DENIED\"}", "HASH2", out _));
             Assert.False(connection.IsValidResponse("not json", "HASH2", out _));
             Assert.Equal(string.Empty, connection.GetData(new PasswordVault { data = ControlRoomEncryption.Encrypt("[broken") }));
@@ -55,7 +56,7 @@ namespace AgilityDataManagement.Tests
         {
             var invoices = new Automation { Id = 7, Name = "Invoices", FileName = "Invoices.agt" };
             var payroll = new Automation { Id = 8, Name = "Payroll", FileName = "Payroll.agt" };
-            var machine = new Machine { Groups = new List<Group> { new Group { Automations = new List<Automation> { invoices, payroll } } } };
+            var machine = new Machine { Groups = new List<Group> { new Group(), new Group { Automations = new List<Automation> { invoices, payroll } } } };
 
             Assert.Same(payroll, machine.GetAutomation("Invoices.agt", 8));
             Assert.Same(invoices, machine.GetAutomation("Invoices.agt", 0));

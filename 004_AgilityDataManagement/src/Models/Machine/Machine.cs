@@ -33,7 +33,7 @@ namespace AgilityDataManagement.Models.Machine
             var list = new List<Automation>();
             if (Groups == null) return list;
 
-            Groups.ForEach(g => { list.AddRange(g.Automations); });
+            Groups.ForEach(g => { if (g.Automations != null) list.AddRange(g.Automations); });
 
             return list;
         }

@@ -31,7 +31,7 @@ namespace AgilityDataManagement.Models.User
                 throw new ArgumentNullException("Automation hash is mandatory!");
             }
 
-            var existingVault = AvailableVaults.FirstOrDefault(v => v.AutomationHash == automationHash || v.data.Contains(automationHash));
+            var existingVault = AvailableVaults.FirstOrDefault(v => v.AutomationHash == automationHash || v.data?.Contains(automationHash) == true);
 
             if (string.IsNullOrWhiteSpace(response) && existingVault != null)
             {
