@@ -6,7 +6,7 @@ namespace AgilityTransversal
     public struct ExecutionDetails
     {
         [MarshalAs(UnmanagedType.LPStr)]
-        [FieldOffset(3)]
+        [FieldOffset(0)]
         public string AutomationName;
     }
 }

@@ -1,0 +1,11 @@
+using AgilityTransversal;
+using Xunit;
+
+public class ExecutionDetailsTests
+{
+    [Fact]
+    public void ExecutionDetails_LoadsAndKeepsTheAutomationName()
+    {
+        Assert.Equal("Invoices", new ExecutionDetails { AutomationName = "Invoices" }.AutomationName);
+    }
+}
