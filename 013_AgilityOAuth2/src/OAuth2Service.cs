@@ -100,7 +100,7 @@ namespace AgilityOAuth2
 			{
 				// A browser launch failure is only logged; polling still starts and runs until it
 				// times out.
-				Log.LogEvent("SSO Login", "Unable to open browser to authenticate the user" + url, ex.Message, Log.LogSeverity.Error);
+				Log.LogEvent("SSO Login", "Unable to open browser to authenticate the user" + _connection.ConnectionAddress, ex.Message, Log.LogSeverity.Error);
 			}
 		}
 

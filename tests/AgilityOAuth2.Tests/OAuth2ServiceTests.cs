@@ -34,8 +34,9 @@ public class OAuth2ServiceTests
     }
 
     [Fact]
-    public async Task LoginAsync_PollsTheServerUntilItHandsTheUser()
+    public async Task LoginAsync_PollsTheServerUntilItHandsTheUser_AndLogsNoTokenWhenNoBrowserOpens()
     {
+        var log = new AgilityLog.Log(AgilityLog.Log.AgilityApplication.System, false, System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.Guid.NewGuid().ToString("N")));
         using (var server = new ControlRoomStandIn((request, body) =>
                    request.RawUrl.StartsWith("/visitor") ? "{\"success\":true,\"Username\":\"ana\",\"Token\":\"t\"}" : string.Empty))
         {
@@ -44,6 +45,9 @@ public class OAuth2ServiceTests
             Assert.True(user.success);
             Assert.Equal("ana", user.Username);
             Assert.Single(server.Requests, r => r.StartsWith("GET /visitoragilitystudio"));
+            // No browser here: the failed launch is logged, without the login token.
+            Assert.Contains(server.Address, System.IO.File.ReadAllText(log.LastLogName));
+            Assert.DoesNotContain("visitor", System.IO.File.ReadAllText(log.LastLogName));
         }
     }
 }
