@@ -300,9 +300,9 @@ namespace AgilityLogin
 
             using (var writer = new StreamWriter(AuthUtility.AgilityRememberPath))
             {
-                //Write all credentials
+                //Write all credentials; the password only when remembered
                 username = ServiceEncryption.InternalEncryption.Encrypt(username);
-                password = ServiceEncryption.InternalEncryption.Encrypt(password);
+                password = ServiceEncryption.InternalEncryption.Encrypt(remember || autoLogin ? password : string.Empty);
 
                 await writer.WriteLineAsync(username);
                 await writer.WriteLineAsync(password);
@@ -515,7 +515,9 @@ namespace AgilityLogin
             }
             finally
             {
-                _taskControlSession?.Dispose();
+                // A session check that did not stop in time still runs: a task can be disposed only once it has ended.
+                if (_taskControlSession?.IsCompleted == true)
+                    _taskControlSession.Dispose();
                 _tokenControlSessionSource?.Dispose();
                 _taskControlSession = null;
                 _tokenControlSessionSource = null;

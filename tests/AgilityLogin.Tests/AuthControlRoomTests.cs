@@ -1,10 +1,12 @@
 using System;
 using System.IO;
 using System.Reflection;
+using System.Threading.Tasks;
 using AgilityDataManagement;
 using AgilityFramework;
 using AgilityFramework.Utility;
 using AgilityLogin;
+using AgilityTransversal.Cryptograpy;
 using Newtonsoft.Json.Linq;
 using Xunit;
 
@@ -57,5 +59,22 @@ public class AuthControlRoomTests
         using (server = new ControlRoomStandIn((request, body) => string.Empty)) { }
 
         Assert.Equal(LoginResult.CannotConnect, ClassicLogin(SignInService(server), "ana", "pw"));
+    }
+
+    // The remember file keeps the password only when remember or auto-login is on. SaveCredentials is called with a
+    // language: with none it reads the current one, which needs WPF.
+    [Theory]
+    [InlineData(false, "")]
+    [InlineData(true, "pw")]
+    public async Task SaveCredentials_KeepsThePasswordOnDiskOnlyWhenRemembered(bool remember, string stored)
+    {
+        AuthUtility.AgilityRememberPath = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"), "remember");
+        var auth = new AuthControlRoom();
+        await (Task)typeof(AuthControlRoom).GetMethod("SaveCredentials", BindingFlags.Instance | BindingFlags.NonPublic)
+            .Invoke(auth, new object[] { "ana", "pw", remember, false, "En" });
+
+        var lines = File.ReadAllLines(AuthUtility.AgilityRememberPath);
+        Assert.Equal("ana", ServiceEncryption.InternalEncryption.Decrypt(lines[0]));
+        Assert.Equal(stored, ServiceEncryption.InternalEncryption.Decrypt(lines[1]));
     }
 }
