@@ -85,13 +85,12 @@ using System.Xml.Serialization;
                 if ((object)other == null)
                     return false;
 
-                int localHash = this.GetHashCode();
-                return localHash.Equals(other.GetHashCode());
+                return SequenceGuid == other.SequenceGuid && StepGuid == other.StepGuid && PropertyName == other.PropertyName;
             }
 
             public bool Equals(AliasId x, AliasId y)
             {
-                return x.GetHashCode().Equals(y.GetHashCode());
+                return x.Equals(y);
             }
 
             public int GetHashCode(AliasId obj)

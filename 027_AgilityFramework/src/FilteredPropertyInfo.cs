@@ -55,7 +55,7 @@ namespace AgilityFramework {
 
                 var type = PropertyTypeAsString;
 
-                if (type != null && !type.Equals(value.FullName))
+                if (value != null && !value.FullName.Equals(type))
                     PropertyTypeAsString = value.FullName;
             }
         }
@@ -73,7 +73,7 @@ namespace AgilityFramework {
 
                 var type = PropertyType;
 
-                if (type != null && !type.FullName.Equals(value))
+                if (value != null && !value.Equals(type?.FullName))
                     PropertyType = Type.GetType(value);
             }
         }

@@ -120,7 +120,7 @@ namespace AgilityFramework {
 
                 var processFilePath = Process.GetCurrentProcess().MainModule.FileName;
                 processFilePath = processFilePath.Substring(0,
-                    processFilePath.LastIndexOf(@"Scripts\", StringComparison.CurrentCulture) + 1);
+                    processFilePath.LastIndexOf(@"\Scripts\", StringComparison.CurrentCulture) + 1);
 
                 installationStatus = installationPath.Equals(processFilePath, StringComparison.CurrentCultureIgnoreCase)
                     ? AgilityInstallationStatus.InstalledRunning

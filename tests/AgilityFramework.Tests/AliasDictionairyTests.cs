@@ -1,5 +1,7 @@
 using System;
 using System.Collections.Generic;
+using System.IO;
+using System.Xml.Serialization;
 using Xunit;
 
 namespace AgilityFramework.Tests
@@ -67,6 +69,24 @@ namespace AgilityFramework.Tests
             Assert.Equal("total", ((IDictionary<AliasId, string>)map)[new AliasId(alias.SequenceGuid, alias.StepGuid, "Output")]);
             Assert.Equal(alias, ((IDictionary<string, AliasId>)map)["total"]);
             Assert.Throws<ArgumentException>(() => map.Add(new KeyValuePair<AliasId, string>(new AliasId(null, null, "Other"), "total")));
+
+            // The same guid as sequence of one alias and as step of another gives the same hash: still two aliases.
+            var swapped = new AliasId(null, alias.SequenceGuid, "Output");
+            map.Add(new KeyValuePair<AliasId, string>(new AliasId(alias.SequenceGuid, null, "Output"), "first"));
+            map.Add(new KeyValuePair<AliasId, string>(swapped, "second"));
+            Assert.Equal("second", ((IDictionary<AliasId, string>)map)[swapped]);
+        }
+
+        [Fact]
+        public void FilteredPropertyInfo_SavedAndLoaded_KeepsThePropertyType()
+        {
+            var serializer = new XmlSerializer(typeof(FilteredPropertyInfo));
+            var text = new StringWriter();
+            serializer.Serialize(text, new FilteredPropertyInfo(typeof(CountStep).GetProperty(nameof(CountStep.Result)), new CountStep { Result = "42" }));
+
+            var loaded = (FilteredPropertyInfo)serializer.Deserialize(new StringReader(text.ToString()));
+
+            Assert.Equal(new object[] { "Result", "42", typeof(string) }, new object[] { loaded.Name, loaded.Value, loaded.PropertyType });
         }
     }
 }

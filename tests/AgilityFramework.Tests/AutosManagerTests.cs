@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Threading;
 using System.Xml;
 using AgilityDataManagement;
@@ -45,6 +46,46 @@ namespace AgilityFramework.Tests
             manager.RunByName("Tool", connection, "test", true, string.Empty, "first second");
 
             Assert.Equal("first second", WaitFor(output));
+        }
+
+        [Fact]
+        public void HashCheckedAutomation_WithTheFileListItsDownloadSaved_Runs()
+        {
+            var folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N")) + Path.DirectorySeparatorChar;
+            var output = Script(folder + "Checked/Checked.jar", folder + "ran.txt", string.Empty);
+            ConstantsUtility.DataManagement = new DataManagement(folder + "AgilityConfiguration.CFG");
+            var connection = new AgilityConnection(null, new string[0], true);
+            var menu = new XmlDocument();
+            menu.LoadXml("<Menu><Group Group=\"3\" Cid=\"9\" Name=\"Tools\"><Auto Name=\"Checked\"><File>Checked.jar</File>" +
+                         "<Type>Hidden</Type><Version>0CC175B9</Version></Auto></Group></Menu>");
+            typeof(AutosManager).GetMethod("SaveToConfigurationFile", BindingFlags.NonPublic | BindingFlags.Static)
+                .Invoke(null, new object[] { "Checked.jar", "0CC175B9" });
+
+            var manager = new AutosManager(folder, connection);
+            manager.InitializeFromXml(menu, connection, false);
+            manager.RunByName("Checked", connection, "test", true, string.Empty, "checked");
+
+            Assert.Equal("checked", WaitFor(output));
+        }
+
+        [Fact]
+        public void AutomationDescribedByItsFile_StartsWithTheLauncherItNames()
+        {
+            var folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N")) + Path.DirectorySeparatorChar;
+            Directory.CreateDirectory(folder + "Report");
+            File.WriteAllText(folder + "Report/Report.dll", "<Auto><Filename>2.00.000</Filename><RunFile>v4300.exe</RunFile></Auto>");
+            ConstantsUtility.DataManagement = new DataManagement(folder + "AgilityConfiguration.CFG");
+            var connection = new AgilityConnection(null, new string[0], true);
+            var menu = new XmlDocument();
+            menu.LoadXml("<Menu><Group Group=\"3\" Cid=\"9\" Name=\"Tools\"><Auto Name=\"Report\" VersionShow=\"2.00.000\">" +
+                         "<File>Report.dll</File><Type>Hidden</Type></Auto></Group></Menu>");
+
+            var manager = new AutosManager(folder, connection);
+            manager.InitializeFromXml(menu, connection, false);
+            var output = Script(ConstantsUtility.BaseAutosFolder + "v4300.exe/chromedriver.exe", folder + "ran.txt", string.Empty);
+            manager.RunByName("Report", connection, "test", true, string.Empty, "first");
+
+            Assert.Equal(folder + "Report/Report.dll first", WaitFor(output));
         }
 
         private static string Script(string path, string output, string text)

@@ -56,6 +56,28 @@ namespace AgilityFramework.Tests
             Assert.Equal("POST|Bearer abc|application/json; charset=utf-8|{\"id\":1}", answer);
         }
 
+        /// <summary>
+        /// A proxy that this machine's addresses go through too (a WebProxy passes them by).
+        /// </summary>
+        private class LocalProxy : WebProxy, IWebProxy
+        {
+            public LocalProxy(string address) : base(address) { }
+
+            Uri IWebProxy.GetProxy(Uri destination) => Address;
+
+            bool IWebProxy.IsBypassed(Uri host) => false;
+        }
+
+        [Fact]
+        public void Request_WithAProxy_GoesThroughTheProxy()
+        {
+            // Nothing listens on port 1: only the proxy can answer.
+            var answer = Serve(proxy => HttpClientManager.Request("http://127.0.0.1:1/api/item", string.Empty, "GET", "text/plain", 5000,
+                null, new LocalProxy(proxy)));
+
+            Assert.Equal("GET|||", answer);
+        }
+
         [Fact]
         public void Request_FailingStatus_ThrowsHttpRequestException()
         {

@@ -40,11 +40,12 @@ namespace AgilityFramework.Tests
             var pipeName = "Agility.Test." + Guid.NewGuid().ToString("N");
             using (var server = new PipeServer(pipeName))
             {
-                server.PipeAction += args => server.Response("Hello " + args["Name"]);
+                server.PipeAction += args => server.Response("Hello " + (args["Name"] == "Long" ? new string('a', 10000) : args["Name"]));
                 server.Listen();
 
                 Assert.Equal("Hello Ana", Exchange(pipeName, new Dictionary<string, string> { { "Name", "Ana" } }));
                 Assert.Equal("Hello Bo", Exchange(pipeName, new Dictionary<string, string> { { "Name", "Bo" } }));
+                Assert.Equal("Hello " + new string('a', 10000), Exchange(pipeName, new Dictionary<string, string> { { "Name", "Long" } }));
             }
         }
 

@@ -799,6 +799,7 @@ namespace AgilityFramework.Automation
                 }
                 else
                 {
+                    _downloadCompleted.Reset();
                     Application.Current.Dispatcher.Invoke(System.Windows.Threading.DispatcherPriority.Normal, new Action(
                         delegate ()
                         {

@@ -4,7 +4,6 @@ using System.IO;
 using System.Net;
 using System.Net.Http;
 using System.Net.Http.Headers;
-using System.Reflection;
 using System.Text;
 using System.Threading;
 
@@ -47,9 +46,10 @@ namespace AgilityFramework.ConnectionManager {
             Dictionary<string, string> headers, WebProxy proxy = null) {
             HttpRequestMessage request = null;
             CancellationTokenSource timeoutCancellationTokenSource = null;
+            HttpClient client = null;
 
             try {
-                PrepareProxy(proxy);
+                client = PrepareProxy(proxy);
 
                 request = new HttpRequestMessage(HttpMethod.Post, url) {
                     Content = dataContent
@@ -59,7 +59,7 @@ namespace AgilityFramework.ConnectionManager {
 
                 timeoutCancellationTokenSource = new CancellationTokenSource(TimeSpan.FromMilliseconds(timeout));
 
-                var response = Client()
+                var response = client
                     .SendAsync(request, timeoutCancellationTokenSource.Token)
                     .GetAwaiter()
                     .GetResult();
@@ -78,6 +78,7 @@ namespace AgilityFramework.ConnectionManager {
                 request?.Dispose();
                 timeoutCancellationTokenSource?.Dispose();
                 dataContent?.Dispose();
+                if (client != Client()) client?.Dispose();
             }
         }
 
@@ -85,16 +86,17 @@ namespace AgilityFramework.ConnectionManager {
             Dictionary<string, string> headers = null, WebProxy proxy = null, FileStream fileStream = null) {
             HttpRequestMessage request = null;
             CancellationTokenSource timeoutCancellationTokenSource = null;
+            HttpClient client = null;
 
             try {
                 request = PrepareHttpRequestMessage(url, method, contentType, postData, fileStream);
 
                 PrepareHeaders(request, headers);
 
-                PrepareProxy(proxy);
+                client = PrepareProxy(proxy);
 
                 timeoutCancellationTokenSource = new CancellationTokenSource(TimeSpan.FromMilliseconds(timeout));
-                var response = Client()
+                var response = client
                     .SendAsync(request, timeoutCancellationTokenSource.Token)
                     .GetAwaiter()
                     .GetResult();
@@ -112,6 +114,7 @@ namespace AgilityFramework.ConnectionManager {
             finally {
                 request?.Dispose();
                 timeoutCancellationTokenSource?.Dispose();
+                if (client != Client()) client?.Dispose();
             }
         }
 
@@ -147,17 +150,16 @@ namespace AgilityFramework.ConnectionManager {
                 request.Headers.TryAddWithoutValidation(header.Key, header.Value);
         }
 
-        private static void PrepareProxy(WebProxy proxy) {
-            if (proxy == null) return;
+        private static HttpClient PrepareProxy(WebProxy proxy) {
+            if (proxy == null) return Client();
 
             {
-                var handlerFiled = Client().GetType()
-                    .GetField("_handler", BindingFlags.Instance | BindingFlags.NonPublic);
-                var handler = (HttpClientHandler) handlerFiled?.GetValue(Client());
-                if (handler == null) return;
+                // A request through a proxy has a handler of its own: the shared client's handler is not changed.
+                var handler = new HttpClientHandler();
 
                 handler.UseProxy = true;
                 handler.Proxy = proxy;
+                return new HttpClient(handler);
             }
         }
 

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.IO;
 using System.IO.Pipes;
 using System.Text;
 using AgilityLog;
@@ -126,14 +127,15 @@ namespace AgilityFramework.PipeManager
             try
             {
                 this.Args.Clear();
-                byte[] buffer = new byte[PipeServer.BufferLength];
-                int length = this._stream.Read(buffer, 0, buffer.Length);
+                // The server writes its whole reply and then closes the pipe: read until the end of the stream.
+                var buffer = new MemoryStream();
+                this._stream.CopyTo(buffer, PipeServer.BufferLength);
                 this._stream.Flush();
                 this._stream.Close();
                 this._stream.Dispose();
                 this._stream = null;
 
-                response = Encoding.UTF8.GetString(buffer, 0, length);
+                response = Encoding.UTF8.GetString(buffer.ToArray());
             }
             catch (Exception e)
             {

@@ -38,7 +38,8 @@ namespace AgilityFramework.PipeManager
         public static void Start(string processName, string assemblyName)
         {
             var procesos = Process.GetProcessesByName(Path.GetFileNameWithoutExtension(PipeProcesses[processName]));
-            if (procesos.Any(p => p.Id != -1 && p.Responding)) return;
+            // Only the host this program started is reached on its pipe (name + its id): another program's host is not.
+            if (procesos.Any(p => p.Id == Processes[processName] && p.Responding)) return;
 
             try
             {
