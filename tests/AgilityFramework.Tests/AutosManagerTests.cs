@@ -112,7 +112,7 @@ namespace AgilityFramework.Tests
             ConstantsUtility.DataManagement = new DataManagement(folder + "AgilityConfiguration.CFG");
             var connection = new AgilityConnection(null, new string[0], true);
             var machine = new Machine { Groups = new List<Group> { new Group { Id = 3, CompanyId = 9, Name = "Office",
-                Automations = names.Select(n => new AgilityDataManagement.Models.Machine.Automation { Name = n, FileName = n + ".jar", Version = "1.00.000", AutomationType = AutomationType.Hidden }).ToList() } } };
+                Automations = names.Select(n => new AgilityDataManagement.Models.Machine.Automation { Name = n, FileName = n + ".jar", Version = "1.00.000", AutomationType = AutomationType.Hidden }).ToList() }, new Group { Name = "Empty" } } };
 
             var manager = new AutosManager(folder, connection);
             manager.InitializeFromMachine(machine, connection);

@@ -248,7 +248,7 @@ namespace AgilityFramework.Automation
                 groupNode.SetAttribute("Cid", group.CompanyId.ToString());
                 groupNode.SetAttribute("Name", group.Name);
 
-                foreach (var automation in group.Automations)
+                foreach (var automation in group.Automations ?? new List<AgilityDataManagement.Models.Machine.Automation>())
                 {
                     var node = (XmlElement)groupNode.AppendChild(tree.CreateElement("Auto"));
                     node.SetAttribute("Name", automation.Name);
