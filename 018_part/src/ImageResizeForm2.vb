@@ -121,11 +121,11 @@ Public Class ImageResizeForm2
         SourceComboBox.Items.AddRange({"Custom", "Black", "White", "Red", "Blue", "Green"})
         For Each filePath In IO.Directory.GetFiles(dataFolder, "*.png")
             ' Keeps only the file name without ".png", e.g. "C:\data\logo.png" gives "logo".
-            SourceComboBox.Items.Add(filePath.Substring(filePath.LastIndexOf("\") + 1, filePath.LastIndexOf(".png") - filePath.LastIndexOf("\") - 1))
+            SourceComboBox.Items.Add(filePath.Substring(filePath.LastIndexOf("\") + 1, filePath.LastIndexOf(".png", StringComparison.OrdinalIgnoreCase) - filePath.LastIndexOf("\") - 1))
         Next
         ToggleFolderPath()
         For Each otherPath In IO.Directory.GetFiles(dataFolder, "*.png")
-            SourceComboBox.Items.Add(otherPath.Substring(otherPath.LastIndexOf("\") + 1, otherPath.LastIndexOf(".png") - otherPath.LastIndexOf("\") - 1))
+            SourceComboBox.Items.Add(otherPath.Substring(otherPath.LastIndexOf("\") + 1, otherPath.LastIndexOf(".png", StringComparison.OrdinalIgnoreCase) - otherPath.LastIndexOf("\") - 1))
         Next
         ' The second toggle puts dataFolder back where it started.
         ToggleFolderPath()
@@ -185,6 +185,7 @@ Public Class ImageResizeForm2
         If KeepAspectCheckBox.Checked And syncEnabled Then
             syncEnabled = False
             Dim newWidth As Double = HeightUpDown.Value * aspectRatio
+            If newWidth < 1 Then newWidth = 1
             If newWidth > WidthUpDown.Maximum Then
                 syncEnabled = True
                 WidthUpDown.Value = WidthUpDown.Maximum

@@ -225,6 +225,7 @@ Partial Public Class ScreenCaptureOverlay
                 Dim taildisp As Size = TextRenderer.MeasureText(affzone, tmpfont)
                 e.Graphics.FillRectangle(Brushes.Black, actualx + 1, actualy + 1, taildisp.Width + 1, taildisp.Height + 3)
                 e.Graphics.DrawString(affzone, tmpfont, Brushes.White, actualx + 2, actualy + 2)
+                tmpfont.Dispose()
                 gdisinfobox = New Rectangle(CInt(actualx - 1), CInt(actualy - 1), taildisp.Width + 5, taildisp.Height + 7)
             End If
         End If
@@ -239,6 +240,7 @@ Partial Public Class ScreenCaptureOverlay
             ' An 18x18 source block is stretched to 125x125, about 6.9 times. Only the 106x106
             ' part that fits the bitmap is kept.
             gr.DrawImage(front, New RectangleF(-2.5, -2.5, candsizeloupe + 19, candsizeloupe + 19), New RectangleF(positionsouris.X - 9, positionsouris.Y - 9, 18, 18), GraphicsUnit.Pixel)
+            gr.Dispose()
             Dim diffbas = Me.Height - (candsizeloupe + 19)
             ' The magnifier sits 14 px right of and below the cursor. It flips to the left or
             ' above when it would pass the form edge.
@@ -247,6 +249,7 @@ Partial Public Class ScreenCaptureOverlay
             Dim lpy As Integer = If(decy = True, positionsouris.Y + 14, positionsouris.Y - (candsizeloupe + 14))
             Dim lpx As Integer = If(decx = True, positionsouris.X + 14, positionsouris.X - (candsizeloupe + 14))
             e.Graphics.DrawImage(loupe, lpx, lpy)
+            loupe.Dispose()
             e.Graphics.DrawImage(img_loupe, lpx, lpy, candsizeloupe, candsizeloupe)
             gdif = New Rectangle(lpx - 3, lpy - 3, (candsizeloupe + 6), candsizeloupe + 6)
         End If

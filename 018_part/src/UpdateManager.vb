@@ -237,7 +237,7 @@ Module UpdateManager
 
         If info.Host = "-1" Then Return RM_Resources.dg
         ' Nothing means no message: the running version is current or newer.
-        If info.Host = currentVersion OrElse info.Port = -1 Then Return Nothing
+        If CompareVersions(info.Host, currentVersion) = 0 OrElse info.Port = -1 Then Return Nothing
 
         Dim changes As String = String.Empty
         For line As Integer = 0 To UBound(info.Addresses)

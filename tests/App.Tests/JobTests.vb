@@ -110,6 +110,12 @@ Public Class JobTests
                          Assert.Equal(original, editor.ClipImage.Size)
                          dialog.SourceComboBox.SelectedIndex = 4
                          Assert.Equal(4, editor.ClipSourceIndex)
+                         ' Custom without a picked file keeps the clip: a tall, narrow one keeps its width at the minimum.
+                         editor.ClipImage = New Bitmap(10, 400)
+                         editor.OriginalClipImage = New Bitmap(10, 400)
+                         dialog.SourceComboBox.SelectedIndex = 0
+                         dialog.HeightUpDown.Value = 20
+                         Assert.Equal(New Size(1, 20), editor.ClipImage.Size)
                          dialog.CloseButton.PerformClick()
                          Assert.True(dialog.IsDisposed)
                      End Sub)
@@ -149,6 +155,8 @@ Public Class JobTests
         UiThread.Run(Sub()
                          SettingsAccessor.Settings.waittime = 150
                          SettingsAccessor.Settings.fileformat = 2
+                         MyModule.Forms.MainWindow.Show()
+                         MyModule.Forms.MainWindow.Location = New Point(100, 120)
                          Dim dialog = MyModule.Forms.OptionsForm
                          dialog.Show()
                          Assert.Equal(531, dialog.Width)
@@ -168,6 +176,8 @@ Public Class JobTests
                          Assert.Equal(321, SettingsAccessor.Settings.waittime)
                          Assert.Equal(4, SettingsAccessor.Settings.fileformat)
                          Assert.True(dialog.IsDisposed)
+                         ' The main window moved aside while the dialog was open and is back where it was.
+                         Assert.Equal(New Point(100, 120), MyModule.Forms.MainWindow.Location)
                      End Sub)
     End Sub
 
@@ -261,10 +271,12 @@ Public Class JobTests
                          Dim listener = UpdateServer("99.1.0.0#new~")
                          Answering(Sub() item.PerformClick(), DialogResult.OK)
                          listener.Stop()
-                         listener = UpdateServer(MyModule.Application.Info.Version.ToString() & "#same~")
-                         ' No box opens, so the OK is left unused.
-                         Assert.Throws(Of Sdk.EmptyException)(Sub() Answering(Sub() item.PerformClick(), DialogResult.OK))
-                         listener.Stop()
+                         ' The same version, also with three parts only: no box opens, so the OK is left unused.
+                         For Each same In {MyModule.Application.Info.Version.ToString(), MyModule.Application.Info.Version.ToString(3)}
+                             listener = UpdateServer(same & "#same~")
+                             Assert.Throws(Of Sdk.EmptyException)(Sub() Answering(Sub() item.PerformClick(), DialogResult.OK))
+                             listener.Stop()
+                         Next
                      End Sub)
     End Sub
 
