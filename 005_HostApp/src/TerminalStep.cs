@@ -72,6 +72,7 @@ public sealed class TerminalStep : AgilityFramework.PipeManager.PipeProcessStep,
                 {
                     As400TerminalExecutor.DisconnectToSession(aguments[Properties.Resources.session]);
                     As400TerminalExecutor.DisposeObjects();
+                    CurrentSession = string.Empty;
                     break;
                 }
             case Properties.Resources.GetCursorPosition:

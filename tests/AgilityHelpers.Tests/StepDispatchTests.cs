@@ -69,6 +69,15 @@ namespace AgilityHelpers.Tests
         }
 
         [Fact]
+        public void Disconnect_ForgetsTheCurrentSession()
+        {
+            Terminal("GetCursorPosition", "session", "S1");
+            Assert.Equal("S1", TerminalStep.CurrentSession);
+            Terminal("disconnect", "session", "S1");
+            Assert.Equal(string.Empty, TerminalStep.CurrentSession);
+        }
+
+        [Fact]
         public void WaitScreen_PollsInSecondsUntilTheTimeout()
         {
             FakeTerminal.Screen = FakeTerminal.MakeScreen("SIGN ON");

@@ -60,20 +60,21 @@ namespace HostApp
             }
             catch (Exception ex)
             {
-                pipe.IsSuccess = false;
-                pipe.Log += ex.Message;
+                pipe?.IsSuccess = false;
+                pipe?.Log += ex.Message;
             }
             finally
             {
                 // Reply keys are the ones PipeClient.SendPipeProcess reads: IsSucceed, Response and Log.
+                // A request that names no registered step gets a failed reply.
                 var response = new Dictionary<string, string>
                 {
-                    { "IsSucceed", pipe.IsSuccess.ToString() },
-                    { "Response", pipe.DataResponse },
-                    { nameof(pipe.Log), pipe.Log },
+                    { "IsSucceed", (pipe?.IsSuccess ?? false).ToString() },
+                    { "Response", pipe?.DataResponse ?? string.Empty },
+                    { nameof(pipe.Log), pipe?.Log ?? string.Empty },
                 };
-                pipe.JsonResponse = JsonConvert.SerializeObject(response);
-                serverBot.Response(pipe.JsonResponse);
+                pipe?.JsonResponse = JsonConvert.SerializeObject(response);
+                serverBot.Response(JsonConvert.SerializeObject(response));
             }
         }
 
