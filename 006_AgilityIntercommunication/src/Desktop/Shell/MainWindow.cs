@@ -31,8 +31,8 @@ namespace Desktop.Shell
             // The proxy configuration is only produced while the connection is built, so
             // InitializeConnection must run before StartCoordinator.
             string proxyConfiguration;
-            InitializeConnection(out proxyConfiguration);
-            StartCoordinator(proxyConfiguration);
+            if (InitializeConnection(out proxyConfiguration))
+                StartCoordinator(proxyConfiguration);
         }
         
         private AgilityConnection GetConnection()
@@ -55,7 +55,7 @@ namespace Desktop.Shell
             _coordinator = value;
         }
         
-        private void InitializeConnection(out string proxyConfiguration)
+        private bool InitializeConnection(out string proxyConfiguration)
         {
             SetConnection(new AgilityConnection(AgilityConnection.GetProxyConfiguration(out proxyConfiguration),
                 AgilityConnection.GetConnectionAddresses(), false));
@@ -65,7 +65,9 @@ namespace Desktop.Shell
             if (!GetConnection().GetMachineConfiguration())
             {
                 Close();
+                return false;
             }
+            return true;
         }
         
         private void StartCoordinator(string proxyConfiguration)
