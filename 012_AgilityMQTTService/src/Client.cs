@@ -103,15 +103,15 @@ namespace AgilityMQTTService
         {
             try
             { 
-                // The payload must be UTF-8 JSON matching AgilityBroadcast. Any failure is rethrown
-                // with only its message.
+                // The payload must be UTF-8 JSON matching AgilityBroadcast. Any failure is logged
+                // and the message dropped, since this runs on the library's receiving thread.
                 string message = Encoding.UTF8.GetString(e.Message);
                 AgilityBroadcast SocketBroadcast = Newtonsoft.Json.JsonConvert.DeserializeObject<AgilityBroadcast>(message);
                 RaiseIncomingBroadcast(SocketBroadcast);
             }
             catch (Exception ex)
             {                
-                throw new Exception(ex.Message.ToString());
+                Log.StaticError("AgilityBroadcast", "MqttMsgPublishReceived", ex.ToString(), "");
             }
         }
         /// <summary>

@@ -42,6 +42,7 @@ namespace AgilityMQTTService.Tests
 				Assert.Contains("AgilitySchedule (QoS 1)", broker.Log);
 				Assert.Contains("SCHEDULE.test.one (QoS 2)", broker.Log);
 				broker.Publish("Other", "{\"Cmd\":0,\"Event\":\"ignored\"}");
+				broker.Publish("AgilitySchedule", "not json");
 				broker.Publish("AgilitySchedule", "{\"Cmd\":5,\"Event\":\"Nightly\",\"Args\":\"a\"}");
 				broker.Publish("SCHEDULE.test.one", "{\"Cmd\":\"START_AUTO\",\"Event\":\"Single\"}");
 				Assert.True(WaitForCount(received, 2));
