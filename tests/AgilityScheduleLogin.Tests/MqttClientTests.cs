@@ -55,6 +55,23 @@ namespace AgilityScheduleLogin.Tests
 			}
 		}
 
+		[Fact]
+		public void A_broker_unreachable_at_the_start_is_connected_by_the_restart_loop()
+		{
+			new DataManagement().AgilityConfiguration.MenuSettings = new MenuSettings { MqttServer = "127.0.0.2" };
+			Type type = typeof(ScheduleValidation).Assembly.GetType("AgilityService.Mqtt.MqttClient");
+			object mqttClient = Activator.CreateInstance(type, Folder + "lastAction.agt");
+			type.GetMethod("InitializeMqttService").Invoke(mqttClient, null);
+			using (var broker = new Mosquitto(false, "AgilityBroadcast", "AgilityBroadcastOwner"))
+			{
+				new DataManagement().AgilityConfiguration.MenuSettings = new MenuSettings { MqttServer = broker.Address };
+				for (int attempt = 0; attempt < 150 && type.GetField("MqttService").GetValue(mqttClient) == null; attempt++) Thread.Sleep(100);
+				var service = (Client)type.GetField("MqttService").GetValue(mqttClient);
+				Assert.NotNull(service);
+				service.Disconnect();
+			}
+		}
+
 		public void Dispose()
 		{
 			foreach (string file in new[] { ".startup", "SessionStatus.agt", "AgilityConfiguration.CFG" })

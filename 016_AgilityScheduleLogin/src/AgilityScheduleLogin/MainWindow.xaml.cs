@@ -108,7 +108,7 @@ namespace AgilityScheduleLogin
 
         private void CloseServices(object sender, System.ComponentModel.CancelEventArgs e)
         {
-            mqttClient.MqttService.Disconnect();
+            mqttClient.MqttService?.Disconnect();
         }
     }
 }
