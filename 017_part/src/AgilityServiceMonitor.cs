@@ -126,11 +126,11 @@ public sealed class MonitorService : System.ServiceProcess.ServiceBase {
         // called only on a process that is still running.
         primaryProcess.Refresh();
         secondaryProcess.Refresh();
-        bool primaryRunning = !primaryProcess.HasExited;
+        bool primaryRunning = !HasExited(primaryProcess);
         if (primaryRunning) {
             primaryProcess.Kill();
         }
-        bool secondaryRunning = !secondaryProcess.HasExited;
+        bool secondaryRunning = !HasExited(secondaryProcess);
         if (secondaryRunning) {
             secondaryProcess.Kill();
         }
@@ -142,12 +142,12 @@ public sealed class MonitorService : System.ServiceProcess.ServiceBase {
     protected override void OnStop() {
         eventLog.WriteEntry(ServiceSupport.GetString(-647610049), System.Diagnostics.EventLogEntryType.Warning, 7);
         primaryProcess.Refresh();
-        bool primaryRunning = !primaryProcess.HasExited;
+        bool primaryRunning = !HasExited(primaryProcess);
         if (primaryRunning) {
             primaryProcess.Kill();
         }
         secondaryProcess.Refresh();
-        bool secondaryRunning = !secondaryProcess.HasExited;
+        bool secondaryRunning = !HasExited(secondaryProcess);
         if (secondaryRunning) {
             secondaryProcess.Kill();
         }
@@ -192,7 +192,7 @@ public sealed class MonitorService : System.ServiceProcess.ServiceBase {
         // running, one tick writes a FailureAudit, then Information 101 on a successful restart,
         // then the SuccessAudit.
         primaryProcess.Refresh();
-        bool primaryExited = primaryProcess.HasExited;
+        bool primaryExited = HasExited(primaryProcess);
         if (primaryExited) {
             eventLog.WriteEntry(ServiceSupport.GetString(-647610238), System.Diagnostics.EventLogEntryType.FailureAudit, 100);
             try {
@@ -205,7 +205,7 @@ public sealed class MonitorService : System.ServiceProcess.ServiceBase {
             }
         }
         secondaryProcess.Refresh();
-        bool secondaryExited = secondaryProcess.HasExited;
+        bool secondaryExited = HasExited(secondaryProcess);
         if (secondaryExited) {
             eventLog.WriteEntry(ServiceSupport.GetString(-647609384), System.Diagnostics.EventLogEntryType.FailureAudit, 100);
             try {
@@ -217,6 +217,17 @@ public sealed class MonitorService : System.ServiceProcess.ServiceBase {
         } else {
             // This SuccessAudit depends only on the secondary process still running.
             eventLog.WriteEntry(ServiceSupport.GetString(-647609543), System.Diagnostics.EventLogEntryType.SuccessAudit, 100);
+        }
+    }
+    /// <summary>
+    /// A Process whose last Start failed has no process associated with it, and HasExited then
+    /// throws; such a program counts as exited, so the next tick starts it again.
+    /// </summary>
+    private static bool HasExited(System.Diagnostics.Process process) {
+        try {
+            return process.HasExited;
+        } catch (System.InvalidOperationException) {
+            return true;
         }
     }
     private void PrimaryProcess_Exited(object sender, System.EventArgs e) {

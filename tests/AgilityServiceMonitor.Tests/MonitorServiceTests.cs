@@ -106,6 +106,47 @@ namespace AgilityServiceMonitor.Tests
 		}
 
 		[Fact]
+		public void Timer_restarts_a_program_whose_restart_failed_once_and_stop_still_kills_both()
+		{
+			const BindingFlags flags = BindingFlags.NonPublic | BindingFlags.Instance;
+			string folder = AppDomain.CurrentDomain.BaseDirectory.TrimEnd('/') + "/";
+			Func<string, int[]> pids = program => File.Exists(folder + program + ".pids") ? File.ReadAllLines(folder + program + ".pids").Select(int.Parse).ToArray() : new int[0];
+			foreach (string program in Programs)
+				File.WriteAllText(folder + program, "#!/bin/sh\necho $$ >> \"$0.pids\"\nexec sleep 300\n");
+			var service = new MonitorService();
+			MethodInfo tick = typeof(MonitorService).GetMethod("Timer_Elapsed", flags);
+			try
+			{
+				Shell("chmod +x '" + folder + Programs[0] + "' '" + folder + Programs[1] + "'");
+				typeof(MonitorService).GetMethod("OnStart", flags).Invoke(service, new object[] { null });
+				Assert.True(WaitFor(() => Programs.All(program => pids(program).Length == 1), 10), "both programs started");
+				// The first program exits, and a tick cannot start it again.
+				Action exitAndFailRestart = () =>
+				{
+					Shell("chmod -x '" + folder + Programs[0] + "'; kill " + pids(Programs[0]).Last());
+					Assert.True(WaitFor(() => !Directory.Exists("/proc/" + pids(Programs[0]).Last()), 10));
+					tick.Invoke(service, new object[] { null, null });
+					Shell("chmod +x '" + folder + Programs[0] + "'");
+				};
+				exitAndFailRestart();
+				tick.Invoke(service, new object[] { null, null });
+				Assert.True(WaitFor(() => pids(Programs[0]).Length == 2, 10), "the next tick starts it again");
+				exitAndFailRestart();
+				typeof(MonitorService).GetMethod("OnStop", flags).Invoke(service, null);
+				Assert.True(WaitFor(() => !IsAlive(pids(Programs[1]).Single()), 10), "stop kills the other program");
+			}
+			finally
+			{
+				foreach (int pid in Programs.SelectMany(pids).Where(IsAlive)) Shell("kill " + pid);
+				foreach (string program in Programs)
+				{
+					File.Delete(folder + program);
+					File.Delete(folder + program + ".pids");
+				}
+			}
+		}
+
+		[Fact]
 		public void Session_change_writes_its_state_into_the_state_file_beside_the_service()
 		{
 			var service = new MonitorService();
