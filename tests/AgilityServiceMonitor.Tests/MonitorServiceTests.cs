@@ -23,12 +23,7 @@ namespace AgilityServiceMonitor.Tests
 			{
 				Directory.CreateDirectory(Folder);
 				File.Copy(typeof(MonitorService).Assembly.Location, Path.Combine(Folder, "AgilityServiceMonitor.exe"));
-				foreach (string program in Programs)
-				{
-					string path = Path.Combine(Folder, program);
-					File.WriteAllText(path, "#!/bin/sh\necho $$ >> \"$0.pids\"\nexec sleep 300\n");
-					Shell("chmod +x '" + path + "'");
-				}
+				foreach (string program in Programs) WriteProgram(Path.Combine(Folder, program));
 				var info = new ProcessStartInfo("mono-service", "-l:" + Path.Combine(Folder, "lock") + " -d:" + Folder + " AgilityServiceMonitor.exe") { UseShellExecute = false, WorkingDirectory = Folder };
 				info.EnvironmentVariables["MONO_EVENTLOG_TYPE"] = "local:" + Path.Combine(Folder, "eventlog");
 				Process.Start(info).WaitForExit();
@@ -37,8 +32,7 @@ namespace AgilityServiceMonitor.Tests
 
 			public int[] Pids(string program)
 			{
-				string path = Path.Combine(Folder, program + ".pids");
-				return File.Exists(path) ? File.ReadAllLines(path).Where(line => line.Length > 0).Select(int.Parse).ToArray() : new int[0];
+				return MonitorServiceTests.Pids(Folder, program);
 			}
 
 			public void Signal(string signal)
@@ -52,6 +46,19 @@ namespace AgilityServiceMonitor.Tests
 				foreach (int pid in Programs.SelectMany(Pids).Where(IsAlive)) Shell("kill " + pid);
 				Directory.Delete(Folder, true);
 			}
+		}
+
+		// A program that logs its pid beside itself and sleeps.
+		private static void WriteProgram(string path)
+		{
+			File.WriteAllText(path, "#!/bin/sh\necho $$ >> \"$0.pids\"\nexec sleep 300\n");
+			Shell("chmod +x '" + path + "'");
+		}
+
+		private static int[] Pids(string folder, string program)
+		{
+			string path = Path.Combine(folder, program + ".pids");
+			return File.Exists(path) ? File.ReadAllLines(path).Where(line => line.Length > 0).Select(int.Parse).ToArray() : new int[0];
 		}
 
 		private static void Shell(string command)
@@ -110,14 +117,12 @@ namespace AgilityServiceMonitor.Tests
 		{
 			const BindingFlags flags = BindingFlags.NonPublic | BindingFlags.Instance;
 			string folder = AppDomain.CurrentDomain.BaseDirectory.TrimEnd('/') + "/";
-			Func<string, int[]> pids = program => File.Exists(folder + program + ".pids") ? File.ReadAllLines(folder + program + ".pids").Select(int.Parse).ToArray() : new int[0];
-			foreach (string program in Programs)
-				File.WriteAllText(folder + program, "#!/bin/sh\necho $$ >> \"$0.pids\"\nexec sleep 300\n");
+			Func<string, int[]> pids = program => Pids(folder, program);
 			var service = new MonitorService();
 			MethodInfo tick = typeof(MonitorService).GetMethod("Timer_Elapsed", flags);
 			try
 			{
-				Shell("chmod +x '" + folder + Programs[0] + "' '" + folder + Programs[1] + "'");
+				foreach (string program in Programs) WriteProgram(folder + program);
 				typeof(MonitorService).GetMethod("OnStart", flags).Invoke(service, new object[] { null });
 				Assert.True(WaitFor(() => Programs.All(program => pids(program).Length == 1), 10), "both programs started");
 				// The first program exits, and a tick cannot start it again.
