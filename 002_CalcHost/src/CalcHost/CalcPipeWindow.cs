@@ -78,8 +78,9 @@ namespace CalcHost
                     { StringHelper.StringDecrypt(@"069/47ox5o#7x1649/48841"), exceProcess?.Log ?? string.Empty },
                 };
 
-                exceProcess?.JsonResponse = JsonConvert.SerializeObject(packResponse);
-                pipeServer.Response(JsonConvert.SerializeObject(packResponse));
+                string json = JsonConvert.SerializeObject(packResponse);
+                exceProcess?.JsonResponse = json;
+                pipeServer.Response(json);
             }
         }
 

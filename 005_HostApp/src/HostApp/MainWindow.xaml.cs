@@ -73,8 +73,9 @@ namespace HostApp
                     { "Response", pipe?.DataResponse ?? string.Empty },
                     { nameof(pipe.Log), pipe?.Log ?? string.Empty },
                 };
-                pipe?.JsonResponse = JsonConvert.SerializeObject(response);
-                serverBot.Response(JsonConvert.SerializeObject(response));
+                string json = JsonConvert.SerializeObject(response);
+                pipe?.JsonResponse = json;
+                serverBot.Response(json);
             }
         }
 

@@ -62,9 +62,10 @@ namespace OfficeBridge
                 toJson.Add("Response",     pipe?.DataResponse ?? string.Empty);
                 toJson.Add("Log",          pipe?.Log ?? string.Empty);
 
-                pipe?.JsonResponse = Newtonsoft.Json.JsonConvert.SerializeObject(toJson);
+                string json = Newtonsoft.Json.JsonConvert.SerializeObject(toJson);
+                pipe?.JsonResponse = json;
 
-                server.Response(Newtonsoft.Json.JsonConvert.SerializeObject(toJson));
+                server.Response(json);
             }
 
 
