@@ -43,6 +43,8 @@ public sealed class SystemMonitor
 			}
 			catch (Exception)
 			{
+				this.readings.Clear();
+				Thread.Sleep(5000);
 			}
 		}
 		Application.Current.Shutdown(0);

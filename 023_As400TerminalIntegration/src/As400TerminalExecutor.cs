@@ -77,6 +77,8 @@ namespace As400TerminalIntegration
         public static void DisconnectToSession(string sessionId)
         {
             ExecuteAction(As400TerminalActions.DisconnectSession, new StringBuilder(sessionId), 4);
+            // Forgotten so that a restart does not reconnect to it and the same id connects again.
+            connectedSessionId = string.Empty;
         }
         /// <summary>
         /// Envia texto para uma determinada posição da tela (se passada) ou de onde estiver o cursor

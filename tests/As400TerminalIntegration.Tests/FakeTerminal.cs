@@ -16,6 +16,7 @@ namespace As400TerminalIntegration.Tests
         public static string Screen;
         public static int Cursor;
         public static string Keys;
+        public static string Session;
         public static int ReturnCode;
 
         /// <summary>Rows are padded to 80 columns; missing rows are blank.</summary>
@@ -46,6 +47,7 @@ namespace As400TerminalIntegration.Tests
         {
             switch (function)
             {
+                case 1: Session = data.ToString(); break;
                 case 5: data.Append(Screen); break;
                 case 6: length = Screen.IndexOf(data.ToString()) + 1; break;
                 case 7: length = Cursor; break;

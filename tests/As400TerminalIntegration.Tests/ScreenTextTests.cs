@@ -73,6 +73,21 @@ namespace As400TerminalIntegration.Tests
             Assert.Equal(As400TerminalErrors.ErrorsDictionary[9], error.Message);
         }
 
+        [Fact]
+        public void Client_WithTheSessionJustDisconnected_ConnectsAgain()
+        {
+            As400TerminalExecutor.ConnectToSession("A");
+            As400TerminalExecutor.DisconnectToSession("A");
+            FakeTerminal.Session = null;
+            As400TerminalExecutor.Client = new Client();
+            Assert.Equal("A", FakeTerminal.Session);
+        }
+
+        class Client : IAs400ClientExecutor
+        {
+            public string SessionId => "A";
+        }
+
         static As400ScreenRecognition Screen(string name, int row1, string text1, int row2, string text2)
         {
             return new As400ScreenRecognition

@@ -29,8 +29,8 @@ namespace AgilityMonitor.Checker
 
         /// <summary>
         /// Runs on the UI thread and blocks it until the main application's process disappears,
-        /// then shuts down. Exceptions are swallowed, and when one is thrown the five-second sleep
-        /// is skipped.
+        /// then shuts down. Exceptions are swallowed; a cycle that throws drops its notices and still
+        /// sleeps five seconds.
         /// </summary>
         public void RunChecker()
         {
@@ -47,8 +47,8 @@ namespace AgilityMonitor.Checker
 
                         DiskChecker();
 
-                        // The list is cleared only after a send, so notices never carry over
-                        // between cycles.
+                        // The list is cleared after a send, or when the cycle throws, so notices
+                        // never carry over between cycles.
                         if (NotifyList.Count != 0)
                         {
                             notifier.SendNotifications(NotifyList);
@@ -65,6 +65,8 @@ namespace AgilityMonitor.Checker
                 catch (Exception)
                 {
                     //ignore
+                    NotifyList.Clear();
+                    Thread.Sleep(5000);
                 }
             }
 
