@@ -26,7 +26,7 @@ namespace AgilityUiTheme.Windows
             Visibility = visibility ? Visibility.Visible : Visibility.Hidden;
         }
 
-        private void SetValugeProgress(int value)
+        private void SetProgressValue(int value)
         {
             for (int i = 0; i < value; i++)
             {
@@ -44,7 +44,7 @@ namespace AgilityUiTheme.Windows
         {
             TitleLabel.Content = title;
             NameLabel.Content = nameProgress;
-            ThreadPool.QueueUserWorkItem(_ => SetValugeProgress(value));
+            ThreadPool.QueueUserWorkItem(_ => SetProgressValue(value));
         }
 
         public void ShowProgress(bool value)
