@@ -21,8 +21,7 @@ namespace PathSelector
         {
             get
             {
-                string str = (string)GetValue(PathProjectProperty);
-                return str;
+                return (string)GetValue(PathProjectProperty);
             }
             set
             {
@@ -34,8 +33,7 @@ namespace PathSelector
         {
             get
             {
-                ICommand command = (ICommand)GetValue(SearchPathProperty);
-                return command;
+                return (ICommand)GetValue(SearchPathProperty);
             }
             set
             {
@@ -47,8 +45,7 @@ namespace PathSelector
         {
             get
             {
-                ICommand command = (ICommand)GetValue(ButtonOkProperty);
-                return command;
+                return (ICommand)GetValue(ButtonOkProperty);
             }
             set
             {
@@ -60,8 +57,7 @@ namespace PathSelector
         {
             get
             {
-                ICommand command = (ICommand)GetValue(ButtonCancelProperty);
-                return command;
+                return (ICommand)GetValue(ButtonCancelProperty);
             }
             set
             {
