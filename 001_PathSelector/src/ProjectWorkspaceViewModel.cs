@@ -34,8 +34,7 @@ public sealed class ProjectWorkspaceViewModel : BindableBase
         get { return _projectname; }
         set
         {
-            var toTrimbk = new[] { '\\', ' ' };
-               value = value.TrimStart(toTrimbk);
+               value = value.TrimStart('\\', ' ');
                value = value.Replace(".aes", string.Empty);
             
             SetProperty(ref _projectname, value);
