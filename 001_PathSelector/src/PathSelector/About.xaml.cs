@@ -150,13 +150,12 @@ namespace PathSelector
                 }
                 else
                 {
-                    bool startLogin = StartRecoveryProcess;
-                    if (startLogin)
+                    if (StartRecoveryProcess)
                     {
                         UserLabel.Content = string.Empty;
 
                         string outputPath = string.Format("{0}{1}.html", System.IO.Path.GetTempPath(), new Random().Next());
-                        bool isCancel = AgilityUiTheme.Windows.MessageBox.Show(
+                        bool restoreSession = AgilityUiTheme.Windows.MessageBox.Show(
                             Application.Current.MainWindow,
                             LanguageManager.GetString("IDS_MSG_RESTORE_SESSION"),
                             LanguageManager.GetString("IDS_TITLE_RESTORE_SESSION"),
@@ -165,7 +164,7 @@ namespace PathSelector
                             MessageBoxResult.None,
                             0) == MessageBoxResult.Yes;
                         
-                        this.OnDisconnection?.Invoke(isCancel, outputPath);
+                        this.OnDisconnection?.Invoke(restoreSession, outputPath);
                         this.Shutdown();
                     }
                     else
