@@ -40,9 +40,9 @@ namespace PathSelector
         void Search()
         {
             string extension = "*.awfproj";
-            var directories = Directory.GetFiles(PathTextBox.Text, extension).Where(f => (System.IO.File.GetAttributes(f) & System.IO.FileAttributes.Hidden) == 0).Select(System.IO.Path.GetFileNameWithoutExtension).ToArray();
+            var workspaceNames = Directory.GetFiles(PathTextBox.Text, extension).Where(f => (System.IO.File.GetAttributes(f) & System.IO.FileAttributes.Hidden) == 0).Select(System.IO.Path.GetFileNameWithoutExtension).ToArray();
             NameWorkSpaces.Clear();
-            NameWorkSpaces.AddRange(directories);
+            NameWorkSpaces.AddRange(workspaceNames);
 
             SelectedItem = System.IO.Path.GetFileNameWithoutExtension(PathTextBox.Text);
 
