@@ -84,8 +84,8 @@ namespace AgilityLogViewer.Controls
                         var log = newLine[0].Split(' ');
 
                         logFilter.Date = log[0].Substring(1);
-                        logFilter.Level = log[4].ToString();
-                        logFilter.Word = newLine[1].ToString();
+                        logFilter.Level = log[4];
+                        logFilter.Word = newLine[1];
                     }
                     else if (logFilter != null && !line.StartsWith("PELSARA") && !string.IsNullOrWhiteSpace(line))
                     {
