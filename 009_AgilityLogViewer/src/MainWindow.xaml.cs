@@ -223,12 +223,12 @@ namespace AgilityLogViewer
         /// <param name="e">RoutedEventArgs</param>
         private void ButtonBase_OnClick(object sender, RoutedEventArgs e)
         {
-            var obj = (sender as System.Windows.Controls.Button)?.DataContext as ActionTabItem;
+            var tabItem = (sender as System.Windows.Controls.Button)?.DataContext as ActionTabItem;
             if (FilterTabControl.Items.Count < 1)
                 return;
 
             // get selected tab index
-            var selected = FilterTabControl.Items.IndexOf(obj);
+            var selected = FilterTabControl.Items.IndexOf(tabItem);
 
             // if last tab was selected then select newly last tab
             if (selected == FilterTabControl.Items.Count - 1)

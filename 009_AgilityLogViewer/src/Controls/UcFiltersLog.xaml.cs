@@ -171,14 +171,14 @@ namespace AgilityLogViewer.Controls
         private void BtnRefreshLog_OnClick(object sender, RoutedEventArgs e)
         {
             string fullPath = NewTabItem ? PathLogOpenFile : PathLogArgument;
-            List<string> listWhitFilter = LoadedLogViewer(fullPath);
+            List<string> listWithFilter = LoadedLogViewer(fullPath);
 
             if (!string.IsNullOrEmpty(filter))
             {
                 lbLogviewer.ItemsSource = listLogViewer.Where(x => x.Contains(filter));
                 return;
             }
-            lbLogviewer.ItemsSource = listWhitFilter;
+            lbLogviewer.ItemsSource = listWithFilter;
         }
 
         private void BtnClearFilters_OnClick(object sender, RoutedEventArgs e)
