@@ -43,7 +43,7 @@ namespace AgilityService.Mqtt
                     "Enabling restart connection process");
 
 
-                var task = Task.Run((Action) RestartConnection);
+                Task.Run(RestartConnection);
 
                 return;
             }
