@@ -57,8 +57,8 @@ namespace AgilityScheduleLogin
                 var decryptContent = InternalEncryption.Decrypt(content).Split(';');
                 if (decryptContent.Length < 3) throw new Exception("File has not required parameters");
 
-                var lastAction = Enum.TryParse(decryptContent[0],true, out MqttActions action);
-                if (!lastAction) throw new Exception("Cannot cast argument to a valid action");
+                var isKnownAction = Enum.TryParse(decryptContent[0],true, out MqttActions action);
+                if (!isKnownAction) throw new Exception("Cannot cast argument to a valid action");
                 
                 log.LogTrace(nameof(FinishLastAction), "Get last Action", $"Last action was: {action}");
 
