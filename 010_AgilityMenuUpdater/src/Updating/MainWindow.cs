@@ -119,8 +119,8 @@ namespace Updating
 
         private WebProxy GetProxy()
         {
-            string text = System.Configuration.ConfigurationManager.AppSettings["DefaultModemLine"];
-            if (!string.IsNullOrEmpty(text) && text.ToLower() == "dial")
+            string modemLine = System.Configuration.ConfigurationManager.AppSettings["DefaultModemLine"];
+            if (!string.IsNullOrEmpty(modemLine) && modemLine.ToLower() == "dial")
             {
                 return null;
             }
@@ -136,13 +136,13 @@ namespace Updating
             {
                 return null;
             }
-            string text2 = Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Internet Settings", "UpdateServerProxy", string.Empty).ToString();
-            if (string.IsNullOrEmpty(text2))
+            string proxyServer = Registry.GetValue("HKEY_LOCAL_MACHINE\\SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Internet Settings", "UpdateServerProxy", string.Empty).ToString();
+            if (string.IsNullOrEmpty(proxyServer))
             {
                 return null;
             }
-            this.proxyAddress = text2;
-            return new WebProxy(text2)
+            this.proxyAddress = proxyServer;
+            return new WebProxy(proxyServer)
             {
                 UseDefaultCredentials = true
             };
