@@ -32,7 +32,7 @@ namespace AgilityMenuUpdater
 
         private Task Update()
         {
-            var task = Task.Run(() =>
+            return Task.Run(() =>
             {
                 Log("Proceso de Actualización Iniciado...");
                 try
@@ -77,7 +77,6 @@ namespace AgilityMenuUpdater
                     #endregion
                 }
             });
-            return task;
         }
         private void Log(string data)
         {
