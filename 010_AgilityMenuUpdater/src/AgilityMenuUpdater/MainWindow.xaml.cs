@@ -147,14 +147,14 @@ namespace AgilityMenuUpdater
                 ProxyUrl = ConfigurationManager.AppSettings["ProxyServer"];
                 return new WebProxy(ProxyUrl) { UseDefaultCredentials = true };
             }
-            string _isProxyEnabled = Registry.GetValue("HKEY_CURRENT_USER\\Software\\Microsoft\\Windows\\CurrentVersion\\Internet Settings", "ProxyEnable", 0)?.ToString();
-            if (_isProxyEnabled != "1")
+            string isProxyEnabled = Registry.GetValue("HKEY_CURRENT_USER\\Software\\Microsoft\\Windows\\CurrentVersion\\Internet Settings", "ProxyEnable", 0)?.ToString();
+            if (isProxyEnabled != "1")
                 return null;
-            string _proxyServer = Registry.GetValue(@"HKEY_CURRENT_USER\Software\Microsoft\Windows\CurrentVersion\Internet Settings", "ProxyServer", "")?.ToString();
-            if (string.IsNullOrEmpty(_proxyServer))
+            string proxyServer = Registry.GetValue(@"HKEY_CURRENT_USER\Software\Microsoft\Windows\CurrentVersion\Internet Settings", "ProxyServer", "")?.ToString();
+            if (string.IsNullOrEmpty(proxyServer))
                 return null;
-            ProxyUrl = _proxyServer;
-            return new WebProxy(_proxyServer) { UseDefaultCredentials = true };
+            ProxyUrl = proxyServer;
+            return new WebProxy(proxyServer) { UseDefaultCredentials = true };
         }
     }
 }
