@@ -14,7 +14,7 @@ namespace Shell
         private void OnDispatcherUnhandledException(object sender, System.Windows.Threading.DispatcherUnhandledExceptionEventArgs e)
         {
             var lang = StackGuard.bi(1770920782);
-            var _log = new AgilityLog.Log((AgilityLog.Log.AgilityApplication)1, false, null, string.Empty);
+            var _log = new AgilityLog.Log(AgilityLog.Log.AgilityApplication.RunAgility, false, null, string.Empty);
             var _ex = e.Exception;
             AgilityFramework.Playback.ControlRoomConnection.UpdateStatus(StackGuard.bi(1770920824) + _ex.Message, false);
             var _msg = string.Format(StackGuard.bi(1770920729), sender.ToString(),
