@@ -14,18 +14,18 @@ namespace Shell
         private void OnDispatcherUnhandledException(object sender, System.Windows.Threading.DispatcherUnhandledExceptionEventArgs e)
         {
             var lang = StackGuard.bi(1770920782);
-            var _log = new AgilityLog.Log(AgilityLog.Log.AgilityApplication.RunAgility, false, null, string.Empty);
-            var _ex = e.Exception;
-            AgilityFramework.Playback.ControlRoomConnection.UpdateStatus(StackGuard.bi(1770920824) + _ex.Message, false);
-            var _msg = string.Format(StackGuard.bi(1770920729), sender.ToString(),
-                System.Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(_ex.ToString())), _ex.Message,
-                System.Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(_ex.StackTrace)));
-            _log.LogError(StackGuard.bi(1770920702), StackGuard.bi(1770920599), _msg);
-            var _logName = _log.LastLogName;
+            var logger = new AgilityLog.Log(AgilityLog.Log.AgilityApplication.RunAgility, false, null, string.Empty);
+            var exception = e.Exception;
+            AgilityFramework.Playback.ControlRoomConnection.UpdateStatus(StackGuard.bi(1770920824) + exception.Message, false);
+            var details = string.Format(StackGuard.bi(1770920729), sender.ToString(),
+                System.Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(exception.ToString())), exception.Message,
+                System.Convert.ToBase64String(System.Text.Encoding.UTF8.GetBytes(exception.StackTrace)));
+            logger.LogError(StackGuard.bi(1770920702), StackGuard.bi(1770920599), details);
+            var logName = logger.LastLogName;
             AgilityUiTheme.Windows.MessageBox.Show(string.Format(AgilityLanguage.LanguageManager.GetString(StackGuard.bi(1770920625)),
-                _logName, StackGuard.bi(1770920533), StackGuard.bi(1770920567), StackGuard.bi(1770920549), lang),
+                logName, StackGuard.bi(1770920533), StackGuard.bi(1770920567), StackGuard.bi(1770920549), lang),
                 StackGuard.bi(1770920567), System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Hand);
-            _log.LogFatal(StackGuard.bi(1770920702), StackGuard.bi(1770920470), StackGuard.bi(1770920507));
+            logger.LogFatal(StackGuard.bi(1770920702), StackGuard.bi(1770920470), StackGuard.bi(1770920507));
             e.Handled = true;
             System.Windows.Application.Current.Shutdown(exitCode: 1);
         }
