@@ -6,7 +6,7 @@ namespace Shell
 
         public MainApplication()
         {
-            DispatcherUnhandledException += new System.Windows.Threading.DispatcherUnhandledExceptionEventHandler(OnDispatcherUnhandledException);
+            DispatcherUnhandledException += OnDispatcherUnhandledException;
             System.AppContext.SetSwitch(StackGuard.bi(1770920927), true);
             System.AppContext.SetSwitch(StackGuard.bi(1770920855), true);
         }
