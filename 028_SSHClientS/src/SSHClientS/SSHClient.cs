@@ -32,10 +32,10 @@ namespace SSHClientS
 			{
 				Timeout = System.TimeSpan.FromSeconds(60.0)
 			};
-			SSHClient owner = this;
-			Renci.SshNet.SshClient sshClient = new Renci.SshNet.SshClient(connectionInfo);
-			sshClient.KeepAliveInterval = System.TimeSpan.FromSeconds(120.0);
-			owner.client = sshClient;
+			client = new Renci.SshNet.SshClient(connectionInfo)
+			{
+				KeepAliveInterval = System.TimeSpan.FromSeconds(120.0)
+			};
 			try
 			{
 				client.Connect();
