@@ -13,10 +13,10 @@ sealed class StepRegistration
         Registry.Add(new StepRegistration(Properties.Resources.HostAction, new TerminalStep()));
     }
 
-    protected StepRegistration(string name, PipeProcessStep jobs)
+    protected StepRegistration(string name, PipeProcessStep step)
     {
         Name = name;
-        Step = jobs;
+        Step = step;
     }
     public static List<StepRegistration> Registry = new List<StepRegistration>();
     public string Name;

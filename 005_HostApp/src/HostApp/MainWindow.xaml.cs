@@ -108,13 +108,13 @@ namespace HostApp
             while (true)
             {
                 // Drops the extension, so "host.exe" becomes "host".
-                var processFindIndex = Process.GetProcessesByName(System.IO.Path.GetFileNameWithoutExtension(cmd));
+                var hostProcesses = Process.GetProcessesByName(System.IO.Path.GetFileNameWithoutExtension(cmd));
                 try
                 {
 
                     // The host has closed: the session is released on the UI thread before the
                     // process exits.
-                    if (!processFindIndex.Any())
+                    if (!hostProcesses.Any())
                     {
                         TerminalStep as400Helpers = StepRegistration.Registry.FirstOrDefault(x => x.Step is TerminalStep)?.Step as TerminalStep;
                         if (as400Helpers == null)
