@@ -2,8 +2,7 @@ using System;
 using System.Windows;
 
 /// <summary>
-/// Start of the helper host: this part came without an Application class, so this opens
-/// HostApp.MainWindow.
+/// Start of the helper host: opens HostApp.MainWindow.
 /// </summary>
 public sealed class HostApplication : Application
 {

@@ -1,9 +1,8 @@
 namespace AgilityHelpers.Properties
 {
     /// <summary>
-    /// Request keys, action names and texts of the helper host. The resource file behind them did
-    /// not come with this part, so they are kept here in their plainest form: a key or an action
-    /// is its own name. They are constants because TerminalStep uses them as case labels.
+    /// Request keys, action names and texts of the helper host: a key or an action is its own
+    /// name. They are constants because TerminalStep uses them as case labels.
     /// </summary>
     internal static class Resources
     {
