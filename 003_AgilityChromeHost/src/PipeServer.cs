@@ -65,8 +65,7 @@ internal sealed class PipeServer
 		{
 			newvalue = current;
 
-			PipeMessageHandler tmp = (PipeMessageHandler)Delegate.Combine(newvalue, callback);
-			current = Interlocked.CompareExchange(ref _readcallback, tmp, newvalue);
+			current = Interlocked.CompareExchange(ref _readcallback, (PipeMessageHandler)Delegate.Combine(newvalue, callback), newvalue);
 
 		} while ((object)current != (object)newvalue);
 	}
@@ -79,8 +78,7 @@ internal sealed class PipeServer
 		{
 			newvalue = current;
 
-			PipeMessageHandler tmp = (PipeMessageHandler)Delegate.Remove(newvalue, callback);
-			current = Interlocked.CompareExchange(ref _readcallback, tmp, newvalue);
+			current = Interlocked.CompareExchange(ref _readcallback, (PipeMessageHandler)Delegate.Remove(newvalue, callback), newvalue);
 
 		} while ((object)current != (object)newvalue);
 	}
