@@ -106,11 +106,11 @@ internal sealed class PipeServer
 			// while the old one is open. That is why the old stream is closed first.
 			_pipestream = new NamedPipeServerStream(_pipename, PipeDirection.InOut, 1,
 							PipeTransmissionMode.Byte, PipeOptions.Asynchronous, 1024, 1024, _pipesecurity);
-			_pipestream.BeginWaitForConnection(new AsyncCallback(Init), _pipestream);
+			_pipestream.BeginWaitForConnection(new AsyncCallback(OnClientConnected), _pipestream);
 		}
 	}
 
-	private void Init(IAsyncResult result)
+	private void OnClientConnected(IAsyncResult result)
 	{
 		var read = string.Empty;
 		try
