@@ -47,8 +47,8 @@ public sealed class MenuAgilityCoordinator
         DdeServer.IsLicensed = connection.AgilityDataManagement.AgilityConfiguration.MachineSettings.HasLicense;
         DdeServer.Version = GetVersion();
         PipeHandler = PipeCommandHandler.Create(Log, ref server);
-        DdeServer.ExitRequested += OnReloadRequested;
-        PipeHandler.ExitRequested += OnReloadRequested;
+        DdeServer.ReloadRequested += OnReloadRequested;
+        PipeHandler.ReloadRequested += OnReloadRequested;
         if (connection.AgilityDataManagement.AgilityConfiguration.MenuSettings?.MultiInstance != true)
         {
             DdeServer.ActionReceived += OnActionReceived;
@@ -66,8 +66,8 @@ public sealed class MenuAgilityCoordinator
         {
             throw new Exception(StringResolver.Decode(-896876348));
         }
-        DdeServer.ExitRequested -= OnReloadRequested;
-        PipeHandler.ExitRequested -= OnReloadRequested;
+        DdeServer.ReloadRequested -= OnReloadRequested;
+        PipeHandler.ReloadRequested -= OnReloadRequested;
         if (connection.AgilityDataManagement.AgilityConfiguration.MenuSettings?.MultiInstance != true)
         {
             DdeServer.ActionReceived -= OnActionReceived;

@@ -17,7 +17,7 @@ public sealed class MenuDdeServer : DdeServer
     public bool IsLicensed;
     public readonly bool IsMultiInstance;
     public EventHandler<ActionEventArgs> ActionReceived;
-    public EventHandler<EventArgs> ExitRequested;
+    public EventHandler<EventArgs> ReloadRequested;
     public string Version = string.Empty;
     public string Alias = string.Empty;
 
@@ -53,7 +53,7 @@ public sealed class MenuDdeServer : DdeServer
             }
             else if (conversation.Topic == StringResolver.Decode(-896875682))
             {
-                ExitRequested?.Invoke(this, EventArgs.Empty);
+                ReloadRequested?.Invoke(this, EventArgs.Empty);
             }
             else
             {

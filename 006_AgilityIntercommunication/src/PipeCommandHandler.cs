@@ -15,7 +15,7 @@ public sealed class PipeCommandHandler : IDisposable
     private readonly MenuDdeServer ddeServer;
     public EventHandler<ActionEventArgs> ActionRequested;
     public Log Log;
-    public EventHandler<EventArgs> ExitRequested;
+    public EventHandler<EventArgs> ReloadRequested;
 
     private PipeCommandHandler(PipeServer server, Log log, ref MenuDdeServer ddeServer)
     {
@@ -158,7 +158,7 @@ public sealed class PipeCommandHandler : IDisposable
         }
         else if (command == StringResolver.Decode(-896875682))
         {
-            ExitRequested?.Invoke(this, EventArgs.Empty);
+            ReloadRequested?.Invoke(this, EventArgs.Empty);
         }
         else if (!HandleServiceCommand(command))
         {
