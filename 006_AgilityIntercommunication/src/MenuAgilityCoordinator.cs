@@ -18,15 +18,15 @@ public sealed class MenuAgilityCoordinator
     private readonly ServerPipe2<IFunctionPipeServer> functionPipe;
     private bool isStarted;
     private AutosManager autos;
-    private readonly string alias;
+    private readonly string proxyUrl;
     private readonly AgilityConnection connection;
     private readonly string storageDirectory = string.Concat(ConstantsUtility.BaseDirectoryLocation, StringResolver.Decode(-896876460));
     private readonly string encryptionKey = string.Concat(StringResolver.Decode(-896876445), ConstantsUtility.MachineName);
 
-    public MenuAgilityCoordinator(Log log, AutosManager autos, string alias, AgilityConnection connection)
+    public MenuAgilityCoordinator(Log log, AutosManager autos, string proxyUrl, AgilityConnection connection)
     {
         this.autos = autos;
-        this.alias = alias;
+        this.proxyUrl = proxyUrl;
         this.connection = connection;
         Log = log;
         functionPipe = new ServerPipe2<IFunctionPipeServer>(PipeServerName.ServerMenuAgility + StringResolver.Decode(-896876406), Log, new FunctionPipeServer(Log, this.connection, this.autos));
@@ -43,7 +43,7 @@ public sealed class MenuAgilityCoordinator
         var server = new MenuDdeServer(ConstantsUtility.MenuAgilityDdeServer, ref autos, connection);
         DdeServer = server;
         DdeServer.Register();
-        DdeServer.Alias = alias;
+        DdeServer.ProxyUrl = proxyUrl;
         DdeServer.IsLicensed = connection.AgilityDataManagement.AgilityConfiguration.MachineSettings.HasLicense;
         DdeServer.Version = GetVersion();
         PipeHandler = PipeCommandHandler.Create(Log, ref server);

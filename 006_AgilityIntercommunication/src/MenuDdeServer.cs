@@ -19,7 +19,7 @@ public sealed class MenuDdeServer : DdeServer
     public EventHandler<ActionEventArgs> ActionReceived;
     public EventHandler<EventArgs> ReloadRequested;
     public string Version = string.Empty;
-    public string Alias = string.Empty;
+    public string ProxyUrl = string.Empty;
 
     public static readonly ObservableDictionary<string, string> StoredValues = new ObservableDictionary<string, string>();
 
@@ -138,7 +138,7 @@ public sealed class MenuDdeServer : DdeServer
         }
         if (key == StringResolver.Decode(-896875414))
         {
-            return new RequestResult(Encoding.Unicode.GetBytes(Alias + StringResolver.Decode(-896875378)));
+            return new RequestResult(Encoding.Unicode.GetBytes(ProxyUrl + StringResolver.Decode(-896875378)));
         }
         if (key == StringResolver.Decode(-896875398))
         {

@@ -98,7 +98,7 @@ public sealed class PipeCommandHandler : IDisposable
         }
         if (key == StringResolver.Decode(-896875414))
         {
-            return ddeServer.Alias;
+            return ddeServer.ProxyUrl;
         }
         if (key == StringResolver.Decode(-896875398))
         {
