@@ -139,8 +139,8 @@ namespace AgilityIntercommunication.Services
                 case "AGT_OPENAUTO":
                     var actionArgs = new ActionEventArgs(AgilityActions.ExecuteAutomation) { Name = args["Automation"], Command = args["Topic"] };
                     var strArgs = "";
-                    var x = 0;
-                    while ( args.ContainsKey($"Arg{x}") ) strArgs += $" {args[$"Arg{x++}"]}";
+                    var index = 0;
+                    while ( args.ContainsKey($"Arg{index}") ) strArgs += $" {args[$"Arg{index++}"]}";
                     actionArgs.Args = strArgs;
                     OnActionReceived?.Invoke(this, actionArgs);
                     break;
