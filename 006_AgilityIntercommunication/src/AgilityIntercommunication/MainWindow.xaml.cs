@@ -28,10 +28,10 @@ namespace AgilityIntercommunication
             log.LogStart();
 
             Directory.SetCurrentDirectory(AppDomain.CurrentDomain.BaseDirectory);
-            if ( GetTree(out string proxyUrl) ) CreateEngine(proxyUrl);
+            if ( InitializeConnection(out string proxyUrl) ) CreateEngine(proxyUrl);
         }
 
-        private bool GetTree(out string proxyUrl)
+        private bool InitializeConnection(out string proxyUrl)
         {
             AgilityConnection = new AgilityConnection(AgilityConnection.GetProxyConfiguration(out proxyUrl), AgilityConnection.GetConnectionAddresses(), false);
             if ( AgilityConnection.GetMachineConfiguration() ) return true;
