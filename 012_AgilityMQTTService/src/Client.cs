@@ -106,8 +106,8 @@ namespace AgilityMQTTService
                 // The payload must be UTF-8 JSON matching AgilityBroadcast. Any failure is logged
                 // and the message dropped, since this runs on the library's receiving thread.
                 string message = Encoding.UTF8.GetString(e.Message);
-                AgilityBroadcast SocketBroadcast = Newtonsoft.Json.JsonConvert.DeserializeObject<AgilityBroadcast>(message);
-                RaiseIncomingBroadcast(SocketBroadcast);
+                AgilityBroadcast broadcast = Newtonsoft.Json.JsonConvert.DeserializeObject<AgilityBroadcast>(message);
+                RaiseIncomingBroadcast(broadcast);
             }
             catch (Exception ex)
             {                
