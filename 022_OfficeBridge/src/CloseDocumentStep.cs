@@ -6,7 +6,7 @@ internal sealed class CloseDocumentStep : AgilityFramework.PipeManager.PipeProce
 {
     #region Atributos
     private string pipeRequest;
-    private string pipeAction;
+    private string pipeSave;
     private string pipeParameter;
     private string pipeMethod;
     private OfficeSession qLibreOffice;
@@ -28,7 +28,7 @@ internal sealed class CloseDocumentStep : AgilityFramework.PipeManager.PipeProce
 
 
             this.pipeRequest    = pipeValues["command"];
-            this.pipeAction     = pipeValues["save"];
+            this.pipeSave       = pipeValues["save"];
             this.pipeParameter  = pipeValues["parameter"];
             this.pipeMethod     = pipeValues["method"];
 
@@ -38,7 +38,7 @@ internal sealed class CloseDocumentStep : AgilityFramework.PipeManager.PipeProce
                 this.qLibreOffice.OpenDocument(this.pipeRequest, false);
 
 
-            if(this.pipeAction.ToLower() == "selected")
+            if(this.pipeSave.ToLower() == "selected")
             {
                 this.qLibreOffice.SaveDocument(String.Empty, String.Empty);
             }

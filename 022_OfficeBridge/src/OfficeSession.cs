@@ -97,20 +97,20 @@ public sealed class OfficeSession
 
     public void CreateNewDocument()
     {
-        string sTern = "private:factory/swriter";
+        string url = "private:factory/swriter";
         PropertyValue[] propertyValues = new PropertyValue[1];
 
         propertyValues[0] = new PropertyValue();
         propertyValues[0].Value = new uno.Any(true);
         propertyValues[0].Name = "Hidden";
-        this.activeComponent = componentLoader.loadComponentFromURL(sTern, "_blank", 0, propertyValues);
+        this.activeComponent = componentLoader.loadComponentFromURL(url, "_blank", 0, propertyValues);
         this.activeDocument = (XTextDocument)this.activeComponent;
 
     }
 
-    public void OpenDocument(string parameter, bool closes)
+    public void OpenDocument(string parameter, bool createNew)
     {
-        if(string.IsNullOrWhiteSpace(parameter) & closes)
+        if(string.IsNullOrWhiteSpace(parameter) & createNew)
         {
             CreateNewDocument();
             return;
