@@ -6,7 +6,7 @@ internal static class ProcessHelper
     /// <summary>
     /// False when the owner process is gone, so its helper closes too.
     /// </summary>
-    public static bool CloseProcessOwner(Process[] processes)
+    public static bool IsProcessOwnerRunning(Process[] processes)
     {
         return processes.Any();
     }

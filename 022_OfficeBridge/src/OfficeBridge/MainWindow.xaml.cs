@@ -91,7 +91,7 @@ namespace OfficeBridge
         {
             while (true)
             {
-                if (ProcessHelper.CloseProcessOwner(Process.GetProcessesByName(this.processName.Substring(0, this.processName.LastIndexOf('.')))) == false)
+                if (ProcessHelper.IsProcessOwnerRunning(Process.GetProcessesByName(this.processName.Substring(0, this.processName.LastIndexOf('.')))) == false)
                 {
                     Environment.Exit(0);
                 }
