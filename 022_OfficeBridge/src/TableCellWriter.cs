@@ -67,7 +67,7 @@ internal sealed class TableCellWriter : PipeProcessStep
                     {
                         break;
                     }
-                    XTextRange resultTextCell = ((XTextRange)((XText)cellRange.getCellByPosition(column, row)).createTextCursor()).getText();
+                    XTextRange resultTextCell = ((XText)cellRange.getCellByPosition(column, row)).createTextCursor().getText();
                     resultTextCell.setString(items[index]);
                     index ++;
                 }

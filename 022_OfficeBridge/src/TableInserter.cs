@@ -50,7 +50,7 @@ internal sealed class TableInserter : PipeProcessStep
             documentManager.OpenDocument(this.componentName, true);
             XTextTable table = (XTextTable)((XMultiServiceFactory)documentManager.activeDocument).createInstance("com.sun.star.text.TextTable");
             table.initialize(this.rowCount, this.columnCount);
-            XTextCursor cursor = ((XSimpleText)documentManager.activeDocument.getText()).createTextCursor();
+            XTextCursor cursor = documentManager.activeDocument.getText().createTextCursor();
             documentManager.activeDocument.getText().insertTextContent(cursor, table, false);
             ((XNamed)table).setName(this.tableName);
 
