@@ -335,13 +335,13 @@ internal sealed class OfficeSession
     /// <summary>
     /// Produces addresses such as "A1:A1;C3:C3", with no separator after the last one.
     /// </summary>
-    public string JoinRangeAddresses(XIndexAccess xCollection, char sparator)
+    public string JoinRangeAddresses(XIndexAccess xCollection, char separator)
     {
         string cellAddress = string.Empty;
         int cellCount = xCollection.getCount();
         for (int cell = 0; cell < cellCount; cell++)
         {
-            if (cell > 0) { cellAddress += sparator.ToString(); }
+            if (cell > 0) { cellAddress += separator.ToString(); }
             XSheetCellRange sheetCell = (XSheetCellRange)xCollection.getByIndex(cell).Value;
             cellAddress += GetRangeAddressText(sheetCell, false);
         }
@@ -355,9 +355,9 @@ internal sealed class OfficeSession
             XNamed name = (XNamed)sheetCell.getSpreadsheet();
             strAddress += name.getName() + ".";
         }
-        XCellRangeAddressable XCellRangeAddressable;
-        XCellRangeAddressable = (XCellRangeAddressable)sheetCell;
-        strAddress += GetCellRef(XCellRangeAddressable.getRangeAddress());
+        XCellRangeAddressable addressable;
+        addressable = (XCellRangeAddressable)sheetCell;
+        strAddress += GetCellRef(addressable.getRangeAddress());
         return strAddress;
     }
     private void CheckForSheet(XSpreadsheets oSpreadsheets, string name)
