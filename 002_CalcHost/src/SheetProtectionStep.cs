@@ -26,23 +26,23 @@ internal sealed class SheetProtectionStep : PipeProcessStep
     }
 
     /// <inheritdoc/>
-    public override void ExecuteProcess(Dictionary<string, string> sender)
+    public override void ExecuteProcess(Dictionary<string, string> parameters)
     {
         try
         {
             // An empty dictionary is rejected like null, so the step logs a message instead of
             // reaching the key lookups below.
-            if (sender == null || sender.Count() == 0)
+            if (parameters == null || parameters.Count() == 0)
             {
                 throw new ArgumentNullException(StringHelper.StringDecrypt(@"3%1z.9(838m&530r%9247ozruf$5q$0y%2ro#s$$2,,0ryxou!3262mx87682*.,37873mzoul"));
             }
 
             // All four keys must be present. A missing key makes the indexer throw, and the catch
             // turns that into a log entry.
-            filePath = sender[StringHelper.StringDecrypt(@"3%1z.9(838m&530r%9247ozruf$5q$0y%2ro#s$$2,,0ryxou!3262mx87682*.,37873myxo9l")];
-            sheetName = sender[StringHelper.StringDecrypt(@"3%1z.9(838m&530r%9247ozruf$5q$0y%2ro#s$$2,,0ryxou!3262mx87682*.,37!7873mr726987330!7838my64765")];
-            actionType = sender[StringHelper.StringDecrypt(@"069/47ox5o#7x1649/4870!3263mx877790046720z5u#l0x-(3%1393q$4%f06976")];
-            actionArg = sender[StringHelper.StringDecrypt(@"069/47ox5o#7x164907z090(34t%1q$o93)69s$0r%2p#q$o82%efr464z$2y3r72q&680#7v2-.29-v&.8,2r!4-9%18849z$11s!1569p")];
+            filePath = parameters[StringHelper.StringDecrypt(@"3%1z.9(838m&530r%9247ozruf$5q$0y%2ro#s$$2,,0ryxou!3262mx87682*.,37873myxo9l")];
+            sheetName = parameters[StringHelper.StringDecrypt(@"3%1z.9(838m&530r%9247ozruf$5q$0y%2ro#s$$2,,0ryxou!3262mx87682*.,37!7873mr726987330!7838my64765")];
+            actionType = parameters[StringHelper.StringDecrypt(@"069/47ox5o#7x1649/4870!3263mx877790046720z5u#l0x-(3%1393q$4%f06976")];
+            actionArg = parameters[StringHelper.StringDecrypt(@"069/47ox5o#7x164907z090(34t%1q$o93)69s$0r%2p#q$o82%efr464z$2y3r72q&680#7v2-.29-v&.8,2r!4-9%18849z$11s!1569p")];
 
             officeSession = SingletonHelper<OfficeSession>.Instance;
             // The sheet must be selected or created first, because the cast and the protect call

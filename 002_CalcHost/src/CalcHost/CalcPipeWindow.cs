@@ -16,7 +16,7 @@ namespace CalcHost
     /// </summary>
     public sealed partial class CalcPipeWindow : Window
     {
-        public delegate void RequestHandler(Dictionary<string, string> sender);
+        public delegate void RequestHandler(Dictionary<string, string> request);
 
         private StepRegistration stepRegistration;
         private PipeServer pipeServer;
@@ -39,47 +39,47 @@ namespace CalcHost
             pipeServer.Listen();
         }
 
-        private void HandleRequest(Dictionary<string, string> sender)
+        private void HandleRequest(Dictionary<string, string> request)
         {
-            PipeProcessStep exceProcess = null;
+            PipeProcessStep step = null;
 
             try
             {
                 // The registration whose StepName equals the request's command value supplies the
                 // step. The first match wins.
-                exceProcess = StepRegistration.Registry.Where(x => x.StepName.Equals(sender[StringHelper.StringDecrypt(@"069/47ox5o#7x164/35130(5$s8x13g1/6$")])).FirstOrDefault()?.Step;
+                step = StepRegistration.Registry.Where(x => x.StepName.Equals(request[StringHelper.StringDecrypt(@"069/47ox5o#7x164/35130(5$s8x13g1/6$")])).FirstOrDefault()?.Step;
 
-                if (exceProcess != null)
+                if (step != null)
                 {
                     // Steps are shared between requests, so the previous reply is cleared.
-                    exceProcess.IsSuccess = false;
-                    exceProcess.Log = string.Empty;
-                    exceProcess.DataResponse = string.Empty;
+                    step.IsSuccess = false;
+                    step.Log = string.Empty;
+                    step.DataResponse = string.Empty;
                     // Invoke runs the step on the UI thread and blocks until it returns, so the
                     // reply below reads its final state.
                     this.Dispatcher.Invoke(()
                    =>
-                    exceProcess.ExecuteProcess(sender)
+                    step.ExecuteProcess(request)
                     );
                 }
             }
             catch (Exception ex)
             {
-                exceProcess?.IsSuccess = false;
-                exceProcess?.Log += ex.Message.ToString();
+                step?.IsSuccess = false;
+                step?.Log += ex.Message.ToString();
             }
             finally
             {
                 // Because this is in finally, a reply is built even when the step threw.
                 var packResponse = new Dictionary<string, string>
                 {
-                    { StringHelper.StringDecrypt(@"069/47ox5o#7x1649/4884"), (exceProcess?.IsSuccess ?? false).ToString() },
-                    { StringHelper.StringDecrypt(@"069/47ox5o#7x1649/48"), exceProcess?.DataResponse ?? string.Empty },
-                    { StringHelper.StringDecrypt(@"069/47ox5o#7x1649/48841"), exceProcess?.Log ?? string.Empty },
+                    { StringHelper.StringDecrypt(@"069/47ox5o#7x1649/4884"), (step?.IsSuccess ?? false).ToString() },
+                    { StringHelper.StringDecrypt(@"069/47ox5o#7x1649/48"), step?.DataResponse ?? string.Empty },
+                    { StringHelper.StringDecrypt(@"069/47ox5o#7x1649/48841"), step?.Log ?? string.Empty },
                 };
 
                 string json = JsonConvert.SerializeObject(packResponse);
-                exceProcess?.JsonResponse = json;
+                step?.JsonResponse = json;
                 pipeServer.Response(json);
             }
         }
