@@ -81,11 +81,11 @@ sealed class ClipboardRangeCopyStep : PipeManager.PipeProcessStep
         DataResponse = string.Empty;
 
         CellRangeAddress tRangeAddress;
-        int withIndex;
-        string convertTOtab;
+        int rowIndex;
+        string tab;
 
-        string cromSpace = Environment.NewLine;
-        convertTOtab = "\t";
+        string newLine = Environment.NewLine;
+        tab = "\t";
 
         _calc.currentRange = _calc.currentSheet.getCellRangeByName(rangeName);
         tRangeAddress = (_calc.currentRange as XCellRangeAddressable).getRangeAddress();
@@ -100,7 +100,7 @@ sealed class ClipboardRangeCopyStep : PipeManager.PipeProcessStep
         // inside it.
         _calc.LoadRowsOfRange();
 
-        withIndex = 0;
+        rowIndex = 0;
         foreach (Any[] valueTable in cellData.getDataArray())
         {
             foreach (Any value in valueTable)
@@ -113,7 +113,7 @@ sealed class ClipboardRangeCopyStep : PipeManager.PipeProcessStep
                     case "String":
                         // With the String data type, cells in hidden rows add nothing but their
                         // tab, so the column count of each line stays the same.
-                        if (_calc.IsRowVisible(withIndex))
+                        if (_calc.IsRowVisible(rowIndex))
                         {
                             DataResponse += string.Format("{0}", value.Value);
                         }
@@ -123,17 +123,17 @@ sealed class ClipboardRangeCopyStep : PipeManager.PipeProcessStep
                         break;
                 }
 
-                DataResponse += convertTOtab;
+                DataResponse += tab;
 
 
             }
 
             //- remover la útlima tabulación y colocar un salto de línea
-            DataResponse = DataResponse.Remove(DataResponse.LastIndexOf(convertTOtab)) + cromSpace;
+            DataResponse = DataResponse.Remove(DataResponse.LastIndexOf(tab)) + newLine;
  
-            // withIndex counts rows relative to the start of the range, which is the index
+            // rowIndex counts rows relative to the start of the range, which is the index
             // IsRowVisible receives.
-            withIndex++;
+            rowIndex++;
 
         }
     }

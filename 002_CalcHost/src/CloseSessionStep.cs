@@ -13,9 +13,9 @@ sealed class CloseSessionStep : PipeManager.PipeProcessStep
     string _filePath;
     string _sheetName;
 
-    string _cells;
-    string _rows;
-    string _clipboard;
+    string _save;
+    string _close;
+    string _terminate;
 
     public CloseSessionStep()
     {
@@ -34,9 +34,9 @@ sealed class CloseSessionStep : PipeManager.PipeProcessStep
             _filePath = parameters["filePath"];
             _sheetName = parameters["sheetName"];
 
-            _cells = parameters["cells"];
-            _rows = parameters["rows"];
-            _clipboard = parameters["clipboard"];
+            _save = parameters["cells"];
+            _close = parameters["rows"];
+            _terminate = parameters["clipboard"];
 
             calc = SingletonHelper<OfficeSession>.Instance;
             // Passing false here, unlike the other steps, is used when the session is being closed
@@ -45,17 +45,17 @@ sealed class CloseSessionStep : PipeManager.PipeProcessStep
 
             // The cells, rows and clipboard parameters serve as save, close and terminate flags,
             // each compared case-insensitively with "true".
-            if (_cells.ToLower() == "true")
+            if (_save.ToLower() == "true")
             {
                 calc.SaveDocumentAs(string.Empty);
             }
 
-            if (_rows.ToLower() == "true")
+            if (_close.ToLower() == "true")
             {
                 calc.CloseDocument();
             }
 
-            if (_clipboard.ToLower() == "true")
+            if (_terminate.ToLower() == "true")
             {
                 // After terminating the desktop, the singleton is cleared so that the next step
                 // gets a new OfficeSession instance.

@@ -86,9 +86,9 @@ sealed class FormulaReadStep : PipeManager.PipeProcessStep
 
         _calc.LoadRowsOfRange();
 
-        string DataResponse = string.Empty;
+        string rangeText = string.Empty;
         string cellText = string.Empty;
-        int withIndex = 0;
+        int rowIndex = 0;
 
         foreach (Any[] valueTable in cellData.getDataArray())
         {
@@ -105,22 +105,22 @@ sealed class FormulaReadStep : PipeManager.PipeProcessStep
                 }
                 else
                 {
-                    // Positions are relative to currentRange, so columnIndex and withIndex match
+                    // Positions are relative to currentRange, so columnIndex and rowIndex match
                     // the indexes in the data array.
-                    cellText = _calc.currentRange.getCellByPosition(columnIndex, withIndex).getFormula() + columnSeparator;
+                    cellText = _calc.currentRange.getCellByPosition(columnIndex, rowIndex).getFormula() + columnSeparator;
                 }
 
                 switch (_dataType)
                 {
                     case "String":
-                        if (_calc.IsRowVisible(withIndex))
+                        if (_calc.IsRowVisible(rowIndex))
                         {
-                            DataResponse += cellText;
+                            rangeText += cellText;
                             hasValues = true;
                         }
                         break;
                     default:
-                        DataResponse += cellText;
+                        rangeText += cellText;
                         hasValues = true;
                         break;
                 }
@@ -131,15 +131,15 @@ sealed class FormulaReadStep : PipeManager.PipeProcessStep
             //- remover el último separador de columna y colocar el separador de fila
             if (hasValues)
             {
-                DataResponse = DataResponse.Remove(DataResponse.LastIndexOf(columnSeparator)) + rowSeparator;
+                rangeText = rangeText.Remove(rangeText.LastIndexOf(columnSeparator)) + rowSeparator;
             }
 
-            withIndex++;
+            rowIndex++;
         }
 
-        int lastRowSeparator = DataResponse.LastIndexOf(rowSeparator);
+        int lastRowSeparator = rangeText.LastIndexOf(rowSeparator);
 
         // Removes the trailing row separator, so "a\tb\r\nc\td\r\n" becomes "a\tb\r\nc\td".
-        return lastRowSeparator < 0 ? DataResponse : DataResponse.Remove(lastRowSeparator);
+        return lastRowSeparator < 0 ? rangeText : rangeText.Remove(lastRowSeparator);
     }
 }

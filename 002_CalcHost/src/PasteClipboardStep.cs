@@ -57,7 +57,7 @@ using System.Linq;
                 // separator, so the text becomes a flat list of cell values filled row by row.
                 // Empty entries are removed, so blank cells shift later values left.
                 sSpreadSplit = System.Text.RegularExpressions.Regex.Replace(sClipboard, global::System.Environment.NewLine, StringTable.GetString(1622785851)).Split(new string[] { StringTable.GetString(1622784209) }, StringSplitOptions.RemoveEmptyEntries);
-                int iAvialableCells = sSpreadSplit.Count();
+                int iAvailableCells = sSpreadSplit.Count();
                 iPasteCells = 0;
                 cellListValues = new System.Collections.Generic.List<uno.Any[]>();
 
@@ -69,7 +69,7 @@ using System.Linq;
                     {
                         // Once the clipboard values run out, the remaining slots stay unset and
                         // the loop continues with the next rows.
-                        if (iPasteCells >= iAvialableCells)
+                        if (iPasteCells >= iAvailableCells)
                         {
                             break;
                         }

@@ -40,7 +40,7 @@ sealed class RangeValueWriteStep : PipeManager.PipeProcessStep
 
     string _color_Fill;
 
-    string _border_Width;
+    string _horizontalAlignment;
 
     OfficeSession _calc;
 
@@ -77,14 +77,14 @@ sealed class RangeValueWriteStep : PipeManager.PipeProcessStep
           
             _color_Fill = parameters["color_Fill"];
 
-            _border_Width = parameters["border_Width"];
+            _horizontalAlignment = parameters["border_Width"];
 
 
             _calc =SingletonHelper<OfficeSession>.Instance;           
             _calc.SelectOrCreateSheet(_filePath, _sheetName, true);
 
             int numberOfRows;
-            string[] a;
+            string[] values;
 
             int rows;
 
@@ -112,7 +112,7 @@ sealed class RangeValueWriteStep : PipeManager.PipeProcessStep
 
                 int current = 0;
 
-                a = CellValue.Split(new char[] { ';' }, StringSplitOptions.RemoveEmptyEntries);
+                values = CellValue.Split(new char[] { ';' }, StringSplitOptions.RemoveEmptyEntries);
 
                 for (int r = 0; r <= rows; r++)
                 {
@@ -135,7 +135,7 @@ sealed class RangeValueWriteStep : PipeManager.PipeProcessStep
                                         // Text that parses as a number is stored as a double so
                                         // Calc treats it as a number; anything else is stored as
                                         // text.
-                                        var nr = double.TryParse(a[current], out double result) ? new Any(Convert.ToDouble(a[current])) : new Any(a[current]);
+                                        var nr = double.TryParse(values[current], out double result) ? new Any(Convert.ToDouble(values[current])) : new Any(values[current]);
                                         oArray[c] = nr;
 
                                     }
@@ -144,7 +144,7 @@ sealed class RangeValueWriteStep : PipeManager.PipeProcessStep
 
                             default:
                                 {
-                                    var nr = double.TryParse(a[current], out double result) ? new Any(Convert.ToDouble(a[current])) : new Any(a[current]);
+                                    var nr = double.TryParse(values[current], out double result) ? new Any(Convert.ToDouble(values[current])) : new Any(values[current]);
                                     oArray[c]= nr;
                                     break;
                                 }
@@ -320,7 +320,7 @@ sealed class RangeValueWriteStep : PipeManager.PipeProcessStep
 
         // Horizontal alignment comes from the border_Width parameter; any value other than CENTER,
         // LEFT or RIGHT leaves the alignment unchanged.
-        switch (_border_Width)
+        switch (_horizontalAlignment)
         {
             case "CENTER":
                 xPropertySet.setPropertyValue("HoriJustify", new Any((int)CellHoriJustify.CENTER));

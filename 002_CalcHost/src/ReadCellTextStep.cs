@@ -18,8 +18,8 @@ sealed class ReadCellTextStep : PipeManager.PipeProcessStep
     string _filePath;
     string _sheetName;
 
+    string _range;
     string _cell;
-    string _cell1;
     OfficeSession _calc;
 
     public ReadCellTextStep()
@@ -39,22 +39,22 @@ sealed class ReadCellTextStep : PipeManager.PipeProcessStep
 
             _filePath = parameters["filePath"];
             _sheetName = parameters["sheetName"];
-            _cell = parameters["range"];
-            _cell1= parameters["cell"];
+            _range = parameters["range"];
+            _cell= parameters["cell"];
 
             _calc = SingletonHelper<OfficeSession>.Instance;
             _calc.SelectOrCreateSheet(_filePath, _sheetName, true);
 
-            if (!String.IsNullOrEmpty(_cell) && !String.IsNullOrEmpty(_cell1))
+            if (!String.IsNullOrEmpty(_range) && !String.IsNullOrEmpty(_cell))
             {
-                DataResponse = getSheetSize(_cell, _cell1);
+                DataResponse = getSheetSize(_range, _cell);
 
             }
-            else if (!String.IsNullOrEmpty(_cell))
+            else if (!String.IsNullOrEmpty(_range))
             {
                 // With a single value such as "B", the range is the whole column from row 1 to
                 // 1048576.
-                DataResponse = getSheetSize(_cell).ToString();
+                DataResponse = getSheetSize(_range).ToString();
 
             }
             else
@@ -75,20 +75,20 @@ sealed class ReadCellTextStep : PipeManager.PipeProcessStep
     /// <summary>
     /// Método que obtiene el número de la última fila con información dentro del rango indicado.
     /// </summary>
-    /// <param name="type">Celda inicial del rango</param>
-    /// <param name="type1">Celda final del rango</param>
+    /// <param name="startCell">Celda inicial del rango</param>
+    /// <param name="endCell">Celda final del rango</param>
     /// <returns>Conteo de filas.</returns>
-    private string getSheetSize(string type, string type1)
+    private string getSheetSize(string startCell, string endCell)
     {
         string result = string.Empty;
 
-        _calc.currentRange = _calc.currentSheet.getCellRangeByName(type + ":" + type1);
+        _calc.currentRange = _calc.currentSheet.getCellRangeByName(startCell + ":" + endCell);
 
         CellRangeAddress tRangeAddress = (_calc.currentRange as XCellRangeAddressable).getRangeAddress();
 
         _calc.currentRange = _calc.currentSheet.getCellRangeByPosition(tRangeAddress.StartColumn, tRangeAddress.StartRow, tRangeAddress.EndColumn, tRangeAddress.EndRow);
 
-        result = getSheetData().ToString();
+        result = getLastFilledRow().ToString();
         // A count of 0 is returned as an empty string.
         result = result == "0" ? string.Empty : result;
 
@@ -96,11 +96,11 @@ sealed class ReadCellTextStep : PipeManager.PipeProcessStep
         return result;
     }
 
-    private string getSheetSize(string type)
+    private string getSheetSize(string column)
     {
         string result = string.Empty;
 
-        _calc.currentRange = _calc.currentSheet.getCellRangeByName(type + "1:" + type +"1048576");
+        _calc.currentRange = _calc.currentSheet.getCellRangeByName(column + "1:" + column +"1048576");
 
         CellRangeAddress tRangeAddress = (_calc.currentRange as XCellRangeAddressable).getRangeAddress();
 
@@ -110,7 +110,7 @@ sealed class ReadCellTextStep : PipeManager.PipeProcessStep
         _calc.currentRange = _calc.currentSheet.getCellRangeByPosition(tRangeAddress.StartColumn, 0, tRangeAddress.EndColumn, rows);
 
         //- Retorna la última fila con información del rango, a partir de la fila 0.
-        result = getSheetData().ToString();
+        result = getLastFilledRow().ToString();
         result = result == "0" ? string.Empty : result;
 
         return result;
@@ -132,14 +132,14 @@ sealed class ReadCellTextStep : PipeManager.PipeProcessStep
     /// Returns the one-based index of the last row holding a non-blank value, or 0 when no such row
     /// exists.
     /// </summary>
-    private int getSheetData()
+    private int getLastFilledRow()
     {
         XCellRangeData cellData = _calc.currentRange as XCellRangeData;
 
-        int lastcolumns = -1;
+        int lastRow = -1;
 
 
-        int withIndex = 0;
+        int rowIndex = 0;
 
         foreach (Any[] valueTable in cellData.getDataArray())
         {
@@ -147,19 +147,19 @@ sealed class ReadCellTextStep : PipeManager.PipeProcessStep
             {
                 if ((value.Value).ToString().Trim() != string.Empty)
                 {
-                    lastcolumns = withIndex;
+                    lastRow = rowIndex;
                 }
 
             }
-            withIndex++;
+            rowIndex++;
 
 
         }
 
-        // No non-blank value leaves lastcolumns at -1, and that case returns 0.
-        if (lastcolumns == -1){ return 0; }
+        // No non-blank value leaves lastRow at -1, and that case returns 0.
+        if (lastRow == -1){ return 0; }
 
-        return lastcolumns + 1;
+        return lastRow + 1;
 
     }
 
