@@ -231,7 +231,7 @@ internal sealed class OfficeSession
             try
             {
                 Any xEleAsCompo = xComponentEnum.nextElement();
-                XSpreadsheetDocument curSpreadSheetDoc = (XSpreadsheetDocument)(XComponent)xEleAsCompo.Value;
+                XSpreadsheetDocument curSpreadSheetDoc = (XSpreadsheetDocument)xEleAsCompo.Value;
 
                 string curFilePath = ((XModel)curSpreadSheetDoc).getURL();
                 if (string.IsNullOrWhiteSpace(curFilePath))
@@ -329,7 +329,7 @@ internal sealed class OfficeSession
     /// </summary>
     public bool IsRowVisible(int RangeRowNumber)
     {
-        Any row = ((XIndexAccess)rows).getByIndex(RangeRowNumber);
+        Any row = rows.getByIndex(RangeRowNumber);
         return (bool)((XPropertySet)row.Value).getPropertyValue("IsVisible").Value;
     }
     /// <summary>

@@ -341,7 +341,7 @@ sealed class RangeValueWriteStep : PipeManager.PipeProcessStep
     /// </summary>
     private int GetSystemColorLongFromARGB(string htmlRgb)
     {
-        System.Windows.Media.Color colorRGB = System.Windows.Media.Color.FromRgb((byte)0, (byte)0, (byte)0);
+        System.Windows.Media.Color colorRGB = System.Windows.Media.Color.FromRgb(0, 0, 0);
         if (!string.IsNullOrEmpty(htmlRgb))
         {
             int r = int.Parse(htmlRgb.Substring(1, 2), NumberStyles.HexNumber);

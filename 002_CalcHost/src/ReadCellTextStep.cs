@@ -124,7 +124,7 @@ sealed class ReadCellTextStep : PipeManager.PipeProcessStep
 
         // The number of rows from the cursor start to the end of the used area, for example 10
         // when the data ends at row 10.
-        return (((xUsedAreaCursor as XColumnRowRange).getRows()) as XIndexAccess).getCount();
+        return (xUsedAreaCursor as XColumnRowRange).getRows().getCount();
     }
 
 

@@ -41,7 +41,7 @@ using System.Linq;
                 // The format list comes from the document, so the key returned is valid only for
                 // that document.
                 var numberformatsup = (unoidl.com.sun.star.util.XNumberFormatsSupplier)this.session.currentDocument;
-                var numberformats = (unoidl.com.sun.star.util.XNumberFormatTypes)(object)numberformatsup.getNumberFormats();
+                var numberformats = (unoidl.com.sun.star.util.XNumberFormatTypes)numberformatsup.getNumberFormats();
                 var numberFormat = 0;
 
                 // Each name maps to a NumberFormat type constant, and getStandardFormat returns
