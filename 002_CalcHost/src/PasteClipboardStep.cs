@@ -73,10 +73,9 @@ using System.Linq;
                         {
                             break;
                         }
-                        var result = double.TryParse(sSpreadSplit[iPasteCells], out double number);
                         // Numbers are written as doubles so the sheet stores numeric cells;
                         // anything else is written as text.
-                        cellValues[iCellCol] = (result) ? new uno.Any(Convert.ToDouble(sSpreadSplit[iPasteCells])) : new uno.Any(sSpreadSplit[iPasteCells]);
+                        cellValues[iCellCol] = double.TryParse(sSpreadSplit[iPasteCells], out double number) ? new uno.Any(Convert.ToDouble(sSpreadSplit[iPasteCells])) : new uno.Any(sSpreadSplit[iPasteCells]);
                         iPasteCells++;
                     }
 

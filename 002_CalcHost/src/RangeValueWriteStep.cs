@@ -135,8 +135,7 @@ sealed class RangeValueWriteStep : PipeManager.PipeProcessStep
                                         // Text that parses as a number is stored as a double so
                                         // Calc treats it as a number; anything else is stored as
                                         // text.
-                                        var nr = double.TryParse(values[current], out double result) ? new Any(Convert.ToDouble(values[current])) : new Any(values[current]);
-                                        oArray[c] = nr;
+                                        oArray[c] = double.TryParse(values[current], out double result) ? new Any(Convert.ToDouble(values[current])) : new Any(values[current]);
 
                                     }
                                     break;
@@ -144,8 +143,7 @@ sealed class RangeValueWriteStep : PipeManager.PipeProcessStep
 
                             default:
                                 {
-                                    var nr = double.TryParse(values[current], out double result) ? new Any(Convert.ToDouble(values[current])) : new Any(values[current]);
-                                    oArray[c]= nr;
+                                    oArray[c] = double.TryParse(values[current], out double result) ? new Any(Convert.ToDouble(values[current])) : new Any(values[current]);
                                     break;
                                 }
                         }
@@ -175,13 +173,11 @@ sealed class RangeValueWriteStep : PipeManager.PipeProcessStep
 
                                 if (_calc.IsRowVisible(r))
                                 {
-                                    var nr = double.TryParse(CellValue, out double result) ? new Any(Convert.ToDouble(CellValue)) : new Any(CellValue);
-                                    oArray[c] = nr;
+                                    oArray[c] = double.TryParse(CellValue, out double result) ? new Any(Convert.ToDouble(CellValue)) : new Any(CellValue);
                                 }
                                 break;
                             default:
-                                var nr1 = double.TryParse(CellValue, out double result1) ? new Any(Convert.ToDouble(CellValue)) : new Any(CellValue);
-                                oArray[c] = nr1;
+                                oArray[c] = double.TryParse(CellValue, out double result1) ? new Any(Convert.ToDouble(CellValue)) : new Any(CellValue);
                                 break;
 
                         }
@@ -353,9 +349,7 @@ sealed class RangeValueWriteStep : PipeManager.PipeProcessStep
             colorRGB = System.Windows.Media.Color.FromRgb((byte)r, (byte)g, (byte)b);
         }
 
-        int result = BitConverter.ToInt32(new byte[] { colorRGB.B, colorRGB.G, colorRGB.R, 0 }, 0);
-
-        return result;
+        return BitConverter.ToInt32(new byte[] { colorRGB.B, colorRGB.G, colorRGB.R, 0 }, 0);
 
     }
 }
