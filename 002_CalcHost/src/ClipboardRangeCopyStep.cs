@@ -9,8 +9,6 @@ using uno;
 using unoidl.com.sun.star.sheet;
 using unoidl.com.sun.star.table;
 
-using IRange = System.Windows.IDataObject;
-
 /// <summary>
 /// Proporciona mecanismos para exportar un rango desde documento LibreOffice Calc al Windows Clipboard.
 /// </summary>

@@ -9,8 +9,6 @@ using uno;
 using unoidl.com.sun.star.sheet;
 using unoidl.com.sun.star.table;
 
-using IRange = System.Windows.IDataObject;
-
 /// <summary>
 /// Proporciona mecanismos para recuperar y concatenar los valores o fórmulas de un rango de salida como un <see cref="string"/> en una hoja LibreOffice Calc.
 /// </summary>

@@ -13,8 +13,6 @@ using unoidl.com.sun.star.sheet;
 using unoidl.com.sun.star.table;
 using unoidl.com.sun.star.util;
 
-using IRange = System.Windows.IDataObject;
-
 /// <summary>
 /// Proporciona mecanismos para exportar los elementos del String de entrada a un spreadsheet por filas y columnas del rango destino.
 /// </summary>
