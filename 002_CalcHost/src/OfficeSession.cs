@@ -262,7 +262,7 @@ internal sealed class OfficeSession
     /// value text equals condition are included; otherwise every cell in the range is. The
     /// separator argument is not used.
     /// </summary>
-    public string CollectMatchingAddresses(XSpreadsheet oSheet, string range, string condition, string nextOperator, char separator)
+    public string CollectMatchingAddresses(XSpreadsheet oSheet, string range, string condition, string filterMode, char separator)
     {
         CellRangeAddress pRangeAddr;
         string cellValue = string.Empty;
@@ -279,7 +279,7 @@ internal sealed class OfficeSession
             int curCol = pRangeAddr.StartColumn;
             foreach (Any column in rows)
             {
-                if (nextOperator == "EXECUTE")
+                if (filterMode == "EXECUTE")
                 {
                     if (column.Value.ToString() == condition)
                     {
