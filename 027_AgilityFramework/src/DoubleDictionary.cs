@@ -8,27 +8,27 @@ using System.Xml.Serialization;
 namespace AgilityFramework
 {
     /// <summary>
-    /// Two-way map between AliasId and text name. dictionary1 and dictionary2 always hold the same
+    /// Two-way map between AliasId and text name. aliasToName and nameToAlias always hold the same
     /// pairs in opposite directions, so each name belongs to one alias and each alias to one name.
     /// Every change goes through Add, Remove or Clear so both stay in step and listeners are told.
     /// </summary>
     public class DoubleDictionary : IDictionary<AliasId, string>,
         IDictionary<string, AliasId>, IXmlSerializable, INotifyCollectionChanged
     {
-        private Dictionary<AliasId, string> dictionary1;
-        private Dictionary<string, AliasId> dictionary2;
+        private Dictionary<AliasId, string> aliasToName;
+        private Dictionary<string, AliasId> nameToAlias;
 
         public DoubleDictionary()
         {
-            this.dictionary1 = new Dictionary<AliasId, string>();
-            this.dictionary2 = new Dictionary<string, AliasId>();
+            this.aliasToName = new Dictionary<AliasId, string>();
+            this.nameToAlias = new Dictionary<string, AliasId>();
         }
 
         public List<KeyValuePair<AliasId, string>> DictionaryList
         {
             get
             {
-                List<KeyValuePair<AliasId, string>> items = dictionary1.ToList();
+                List<KeyValuePair<AliasId, string>> items = aliasToName.ToList();
                 return items;
             }
             // Clear raises one Reset, then each pair raises its own Add. A null list leaves the
@@ -48,13 +48,13 @@ namespace AgilityFramework
 
         IEnumerator<KeyValuePair<string, AliasId>> IEnumerable<KeyValuePair<string, AliasId>>.GetEnumerator()
         {
-            IEnumerator<KeyValuePair<string, AliasId>> items = dictionary2.GetEnumerator();
+            IEnumerator<KeyValuePair<string, AliasId>> items = nameToAlias.GetEnumerator();
             return items;
         }
 
         IEnumerator<KeyValuePair<AliasId, string>> IEnumerable<KeyValuePair<AliasId, string>>.GetEnumerator()
         {
-            IEnumerator<KeyValuePair<AliasId, string>> items = dictionary1.GetEnumerator();
+            IEnumerator<KeyValuePair<AliasId, string>> items = aliasToName.GetEnumerator();
             return items;
         }
 
@@ -63,7 +63,7 @@ namespace AgilityFramework
         /// </summary>
         System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator()
         {
-            return dictionary1.GetEnumerator();
+            return aliasToName.GetEnumerator();
         }
         public void Add(KeyValuePair<AliasId, string> item)
         {
@@ -72,9 +72,9 @@ namespace AgilityFramework
             if (string.IsNullOrWhiteSpace(item.Value) || item.Key == null) return;
             // Both sides are checked before either is written, so a duplicate on either side
             // throws with neither dictionary changed.
-            if (dictionary1.ContainsKey(item.Key) || dictionary2.ContainsKey(item.Value)) throw new ArgumentException($"The dictionary already contains an entry with the key '{item.Key}' or '{item.Value}'.");
-                dictionary1.Add(item.Key, item.Value);
-                dictionary2.Add(item.Value, item.Key);
+            if (aliasToName.ContainsKey(item.Key) || nameToAlias.ContainsKey(item.Value)) throw new ArgumentException($"The dictionary already contains an entry with the key '{item.Key}' or '{item.Value}'.");
+                aliasToName.Add(item.Key, item.Value);
+                nameToAlias.Add(item.Value, item.Key);
 
 
             if (CollectionChanged != null)
@@ -91,8 +91,8 @@ namespace AgilityFramework
         void ICollection<KeyValuePair<AliasId, string>>.Clear()
         {
 
-            this.dictionary1.Clear();
-            this.dictionary2.Clear();
+            this.aliasToName.Clear();
+            this.nameToAlias.Clear();
 
             if (CollectionChanged != null)
                 CollectionChanged(this, new NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Reset));
@@ -102,7 +102,7 @@ namespace AgilityFramework
             // True when either the name or the alias is present. The two do not need to be paired
             // with each other.
             if (string.IsNullOrWhiteSpace(item.Key) || item.Value == null) { return false; }
-            if (dictionary1.ContainsKey(item.Value) || dictionary2.ContainsKey(item.Key))
+            if (aliasToName.ContainsKey(item.Value) || nameToAlias.ContainsKey(item.Key))
             {
                 return true;
             }
@@ -118,19 +118,19 @@ namespace AgilityFramework
         }
         public void CopyTo(KeyValuePair<string, AliasId>[] array, int arrayIndex)
         {
-            ((ICollection<KeyValuePair<string, AliasId>>)this.dictionary2).CopyTo(array, arrayIndex);
+            ((ICollection<KeyValuePair<string, AliasId>>)this.nameToAlias).CopyTo(array, arrayIndex);
         }
         public void CopyTo(KeyValuePair<AliasId, string>[] array, int arrayIndex)
         {
-            ((ICollection<KeyValuePair<AliasId, string>>)this.dictionary1).CopyTo(array, arrayIndex);
+            ((ICollection<KeyValuePair<AliasId, string>>)this.aliasToName).CopyTo(array, arrayIndex);
         }
         int ICollection<KeyValuePair<string, AliasId>>.Count
         {
-            get { return this.dictionary2.Count; }
+            get { return this.nameToAlias.Count; }
         }
         int ICollection<KeyValuePair<AliasId, string>>.Count
         {
-            get { return this.dictionary1.Count; }
+            get { return this.aliasToName.Count; }
         }
         bool ICollection<KeyValuePair<string, AliasId>>.IsReadOnly
         {
@@ -152,12 +152,12 @@ namespace AgilityFramework
 
         public bool ContainsKey(AliasId key)
         {
-            return this.dictionary1.ContainsKey(key) || this.dictionary2.ContainsValue(key);
+            return this.aliasToName.ContainsKey(key) || this.nameToAlias.ContainsValue(key);
         }
 
         public bool ContainsKey(string key)
         {
-            return this.dictionary2.ContainsKey(key) || this.dictionary1.ContainsValue(key);
+            return this.nameToAlias.ContainsKey(key) || this.aliasToName.ContainsValue(key);
         }
         public void Add(AliasId key, string value)
         {
@@ -170,10 +170,10 @@ namespace AgilityFramework
         public bool Remove(AliasId key)
         {
             string value;
-            if (!this.dictionary1.TryGetValue(key, out value) || string.IsNullOrWhiteSpace(value)) return false;
+            if (!this.aliasToName.TryGetValue(key, out value) || string.IsNullOrWhiteSpace(value)) return false;
 
-            this.dictionary1.Remove(key);
-            this.dictionary2.Remove(value);
+            this.aliasToName.Remove(key);
+            this.nameToAlias.Remove(value);
 
             // The event always carries the pair alias-first, whichever side was removed.
             if (CollectionChanged != null)
@@ -183,33 +183,33 @@ namespace AgilityFramework
 
         public bool Remove(string key)
         {
-            AliasId a;
+            AliasId alias;
             // The name is looked up first, so a null key throws from TryGetValue before the
             // whitespace test is reached.
-            if (!this.dictionary2.TryGetValue(key, out a) || string.IsNullOrWhiteSpace(key)) return false;
+            if (!this.nameToAlias.TryGetValue(key, out alias) || string.IsNullOrWhiteSpace(key)) return false;
 
-            this.dictionary2.Remove(key);
-            this.dictionary1.Remove(a);
+            this.nameToAlias.Remove(key);
+            this.aliasToName.Remove(alias);
 
             if (CollectionChanged != null)
-                CollectionChanged(this, new NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Remove, new KeyValuePair<AliasId, string>(a, key)));
+                CollectionChanged(this, new NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Remove, new KeyValuePair<AliasId, string>(alias, key)));
 
             return true;
         }
         public bool TryGetValue(AliasId key, out string value)
         {
-            return this.dictionary1.TryGetValue(key, out value);
+            return this.aliasToName.TryGetValue(key, out value);
         }
 
         public bool TryGetValue(string key, out AliasId value)
         {
-            return this.dictionary2.TryGetValue(key, out value);
+            return this.nameToAlias.TryGetValue(key, out value);
         }
         string IDictionary<AliasId, string>.this[AliasId key]
         {
             get
             {
-                string item1 = (this.dictionary1[key]);
+                string item1 = (this.aliasToName[key]);
                 return item1;
             }
             // Remove then Add: the old pair for this alias goes first so its name is free again.
@@ -225,7 +225,7 @@ namespace AgilityFramework
         {
             get
             {
-                AliasId item2 = (this.dictionary2[key]);
+                AliasId item2 = (this.nameToAlias[key]);
                 return item2;
             }
             // Same order as the alias indexer. The old pair for this name is removed before the
@@ -241,7 +241,7 @@ namespace AgilityFramework
         {
             get
             {
-                ICollection<AliasId> keys = this.dictionary1.Keys;
+                ICollection<AliasId> keys = this.aliasToName.Keys;
                 return keys;
             }
         }
@@ -251,7 +251,7 @@ namespace AgilityFramework
         {
             get
             {
-                ICollection<string> values = this.dictionary1.Values;
+                ICollection<string> values = this.aliasToName.Values;
                 return values;
             }
         }
@@ -260,7 +260,7 @@ namespace AgilityFramework
         {
             get
             {
-                ICollection<string> keys = this.dictionary2.Keys;
+                ICollection<string> keys = this.nameToAlias.Keys;
                 return keys;
             }
         }
@@ -269,7 +269,7 @@ namespace AgilityFramework
         {
             get
             {
-                ICollection<AliasId> values = this.dictionary2.Values;
+                ICollection<AliasId> values = this.nameToAlias.Values;
                 return values;
             }
         }
@@ -322,7 +322,7 @@ namespace AgilityFramework
 
         /// <summary>
         /// Writes only the items. The caller has already opened the wrapper element, and ReadXml
-        /// consumes it again. Items come out in dictionary1 key order.
+        /// consumes it again. Items come out in aliasToName key order.
         /// </summary>
         public void WriteXml(XmlWriter writer)
         {
