@@ -28,8 +28,7 @@ namespace AgilityFramework
         {
             get
             {
-                List<KeyValuePair<AliasId, string>> items = aliasToName.ToList();
-                return items;
+                return aliasToName.ToList();
             }
             // Clear raises one Reset, then each pair raises its own Add. A null list leaves the
             // map empty. A duplicate in the list throws partway, and the pairs added before it
@@ -37,9 +36,8 @@ namespace AgilityFramework
             set
             {
                 ((ICollection<KeyValuePair<AliasId, string>>)this).Clear();
-                List<KeyValuePair<AliasId, string>> list = (value);
-                if (list is null) return;
-                foreach (KeyValuePair<AliasId, string> pair in list)
+                if (value is null) return;
+                foreach (KeyValuePair<AliasId, string> pair in value)
                 {
                     Add(pair);
                 }
@@ -48,14 +46,12 @@ namespace AgilityFramework
 
         IEnumerator<KeyValuePair<string, AliasId>> IEnumerable<KeyValuePair<string, AliasId>>.GetEnumerator()
         {
-            IEnumerator<KeyValuePair<string, AliasId>> items = nameToAlias.GetEnumerator();
-            return items;
+            return nameToAlias.GetEnumerator();
         }
 
         IEnumerator<KeyValuePair<AliasId, string>> IEnumerable<KeyValuePair<AliasId, string>>.GetEnumerator()
         {
-            IEnumerator<KeyValuePair<AliasId, string>> items = aliasToName.GetEnumerator();
-            return items;
+            return aliasToName.GetEnumerator();
         }
 
         /// <summary>
@@ -82,7 +78,7 @@ namespace AgilityFramework
         }
         public void Add(KeyValuePair<string, AliasId> item)
         {
-            (this as ICollection<KeyValuePair<AliasId, string>>).Add(new KeyValuePair<AliasId, string>(item.Value, item.Key));
+            Add(new KeyValuePair<AliasId, string>(item.Value, item.Key));
         }
         public void Clear()
         {
@@ -114,7 +110,7 @@ namespace AgilityFramework
         public bool Contains(KeyValuePair<AliasId, string> item)
         {
             if (string.IsNullOrWhiteSpace(item.Value) || item.Key == null) return false;
-            return (this as ICollection<KeyValuePair<string, AliasId>>).Contains(new KeyValuePair<string, AliasId>(item.Value, item.Key));
+            return Contains(new KeyValuePair<string, AliasId>(item.Value, item.Key));
         }
         public void CopyTo(KeyValuePair<string, AliasId>[] array, int arrayIndex)
         {
@@ -209,8 +205,7 @@ namespace AgilityFramework
         {
             get
             {
-                string item1 = (this.aliasToName[key]);
-                return item1;
+                return this.aliasToName[key];
             }
             // Remove then Add: the old pair for this alias goes first so its name is free again.
             // If the new name already belongs to another alias, Add throws once the old pair is
@@ -225,8 +220,7 @@ namespace AgilityFramework
         {
             get
             {
-                AliasId item2 = (this.nameToAlias[key]);
-                return item2;
+                return this.nameToAlias[key];
             }
             // Same order as the alias indexer. The old pair for this name is removed before the
             // new alias is added, so the alias must not already be paired with another name.
@@ -241,8 +235,7 @@ namespace AgilityFramework
         {
             get
             {
-                ICollection<AliasId> keys = this.aliasToName.Keys;
-                return keys;
+                return this.aliasToName.Keys;
             }
         }
 
@@ -251,8 +244,7 @@ namespace AgilityFramework
         {
             get
             {
-                ICollection<string> values = this.aliasToName.Values;
-                return values;
+                return this.aliasToName.Values;
             }
         }
 
@@ -260,8 +252,7 @@ namespace AgilityFramework
         {
             get
             {
-                ICollection<string> keys = this.nameToAlias.Keys;
-                return keys;
+                return this.nameToAlias.Keys;
             }
         }
 
@@ -269,8 +260,7 @@ namespace AgilityFramework
         {
             get
             {
-                ICollection<AliasId> values = this.nameToAlias.Values;
-                return values;
+                return this.nameToAlias.Values;
             }
         }
 
