@@ -115,8 +115,7 @@ namespace AgilityFramework
         {
             get
             {
-                Dictionary<string, string> dic= GlobalVariables;
-                return dic;
+                return GlobalVariables;
             }
         }
 

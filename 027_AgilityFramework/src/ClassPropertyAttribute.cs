@@ -14,8 +14,7 @@ namespace AgilityFramework {
 
         public string Alias {
             get {
-                var alias = AliasField;
-                return alias;
+                return AliasField;
             }
             set => AliasField = value;
         }

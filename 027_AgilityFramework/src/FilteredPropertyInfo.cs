@@ -46,16 +46,13 @@ namespace AgilityFramework {
         /// </summary>
         [XmlIgnore]public Type PropertyType {
             get {
-                var type = propertyType;
-                return type;
+                return propertyType;
             }
 
             set {
                 propertyType = value;
 
-                var type = PropertyTypeAsString;
-
-                if (value != null && !value.FullName.Equals(type))
+                if (value != null && !value.FullName.Equals(PropertyTypeAsString))
                     PropertyTypeAsString = value.FullName;
             }
         }
@@ -65,15 +62,12 @@ namespace AgilityFramework {
         /// </summary>
         public string PropertyTypeAsString {
             get {
-                var type = propertyTypeAsString;
-                return type;
+                return propertyTypeAsString;
             }
             set {
                 propertyTypeAsString = value;
 
-                var type = PropertyType;
-
-                if (value != null && !value.Equals(type?.FullName))
+                if (value != null && !value.Equals(PropertyType?.FullName))
                     PropertyType = Type.GetType(value);
             }
         }

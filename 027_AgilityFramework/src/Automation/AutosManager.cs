@@ -424,8 +424,7 @@ namespace AgilityFramework.Automation
 
                 if (simulateAuto)
                 {
-                    var nameFile = name;
-                    var auto2 = new Auto { Id = 0014, Name = nameFile, Extension = Constants.ExeFileType, Version = nameFile.Replace(@".exe", string.Empty) };
+                    var auto2 = new Auto { Id = 0014, Name = name, Extension = Constants.ExeFileType, Version = name.Replace(@".exe", string.Empty) };
 
                     DownloadAuto(auto2, Connection, false);
                 }
@@ -497,12 +496,10 @@ namespace AgilityFramework.Automation
 
             if (vNumber < 4212)
             {
-                var path = ConstantsUtility.BaseAutosFolder + name + "\\" + name + "\\" + "Chrome Driver" + "\\" + "chromedriver.exe";
-                return path;
+                return ConstantsUtility.BaseAutosFolder + name + "\\" + name + "\\" + "Chrome Driver" + "\\" + "chromedriver.exe";
             }
 
-            var path2 = ConstantsUtility.BaseAutosFolder + name + "\\" + "chromedriver.exe";
-            return path2;
+            return ConstantsUtility.BaseAutosFolder + name + "\\" + "chromedriver.exe";
         }
 
         private bool FileCompare(string name, string path)
@@ -682,9 +679,7 @@ namespace AgilityFramework.Automation
 
         private Auto GetDefaultMonitorAuto()
         {
-            var auto = _autos.FirstOrDefault(a => a.TypeAuto == TypeAuto.RunComponent && a.Name == ConstantsUtility.AgilityMonitorName);
-
-            return auto;
+            return _autos.FirstOrDefault(a => a.TypeAuto == TypeAuto.RunComponent && a.Name == ConstantsUtility.AgilityMonitorName);
         }
 
         private void ClearUnusedDirectories()
@@ -956,18 +951,14 @@ namespace AgilityFramework.Automation
             var currentDirectory = AppDomain.CurrentDomain.BaseDirectory;
             var folderToDecompress = currentDirectory + @"\" + automationName.Substring(0, automationName.Length - 4) + @"\";
             FileUtility.CreateDirectory(folderToDecompress);
-            var paths = new Tuple<string, string>(folderToDecompress, folderToDecompress + automationName);
-
-            return paths;
+            return new Tuple<string, string>(folderToDecompress, folderToDecompress + automationName);
         }
 
         private static Tuple<string, string> GetPaths2(string automationName)
         {
             var currentDirectory = AppDomain.CurrentDomain.BaseDirectory;
             var folderToDecompress = currentDirectory + @"\" + automationName.Substring(0, automationName.Length - 4) + @"\";
-            var paths = new Tuple<string, string>(folderToDecompress, folderToDecompress + automationName);
-
-            return paths;
+            return new Tuple<string, string>(folderToDecompress, folderToDecompress + automationName);
         }
 
         private static void SaveToConfigurationFile(string fileName, string fileHash)
@@ -1040,8 +1031,7 @@ namespace AgilityFramework.Automation
             var xml = new XmlDocument();
             xml.Load(path);
 
-            var filename = xml.SelectSingleNode("//RunFile") != null ? xml.SelectSingleNode("//RunFile").InnerText : string.Empty;
-            return filename;
+            return xml.SelectSingleNode("//RunFile") != null ? xml.SelectSingleNode("//RunFile").InnerText : string.Empty;
         }
 
         private static string GetDataVersion(string value, string path)
@@ -1107,9 +1097,7 @@ namespace AgilityFramework.Automation
             if (value.Length < 3)
                 value += ".0";
 
-            var s = value;
-
-            return s;
+            return value;
         }
 
         private bool HasVersionEqual(string name, string version)
@@ -1164,8 +1152,7 @@ namespace AgilityFramework.Automation
 
         public Auto GetAuto(string name)
         {
-            var auto = _autos.FirstOrDefault(a => a.Name.ToLower() == name.ToLower());
-            return auto;
+            return _autos.FirstOrDefault(a => a.Name.ToLower() == name.ToLower());
         }
 
         private Auto GetMonitorAuto(int mRamWarning, int mRamDanger, int mCpuWarning, int mCpuDanger)
@@ -1251,9 +1238,7 @@ namespace AgilityFramework.Automation
                 }
             }
 
-            var auto = GetMonitorAuto(mRamWarning, mRamDanger, mCpuWarning, mCpuDanger);
-
-            return auto;
+            return GetMonitorAuto(mRamWarning, mRamDanger, mCpuWarning, mCpuDanger);
         }
 
         private static bool ValidBkFiles(string fileName, string fileHash)
@@ -1293,32 +1278,24 @@ namespace AgilityFramework.Automation
 
         private static string GetName(string fileName)
         {
-            var name = ConstantsUtility.ExtArray.Union(new[] { ".agt" }).Any(fileName.EndsWith)
+            return ConstantsUtility.ExtArray.Union(new[] { ".agt" }).Any(fileName.EndsWith)
                 ? fileName.Substring(0, fileName.Length - 4)
                 : fileName;
-
-            return name;
         }
 
         private AutosManager.Auto GetAutoFromPanel(string automationName)
         {
-            var auto = _autos.FirstOrDefault(a => a.Path == automationName);
-
-            return auto;
+            return _autos.FirstOrDefault(a => a.Path == automationName);
         }
 
         public IEnumerable<Auto> GetAutosByType(TypeAuto type)
         {
-            var autos = _autos.Where(a => a.TypeAuto == type);
-
-            return autos;
+            return _autos.Where(a => a.TypeAuto == type);
         }
 
         public List<Auto> GetAutoByGroup(int groupId)
         {
-            var autos = _autos.Where(a => a.GroupId == groupId).ToList();
-
-            return autos;
+            return _autos.Where(a => a.GroupId == groupId).ToList();
         }
 
         private void RemoveAuto(string automationName)

@@ -65,8 +65,7 @@ namespace AgilityFramework.ConnectionManager {
                     .GetResult();
                 response.EnsureSuccessStatusCode();
 
-                var result = response.Content.ReadAsStringAsync().GetAwaiter().GetResult();
-                return result;
+                return response.Content.ReadAsStringAsync().GetAwaiter().GetResult();
             }
             catch (OperationCanceledException) {
                 throw new TimeoutException($"Request canceled. URL: {url}, timeout, {timeout}.");
@@ -102,8 +101,7 @@ namespace AgilityFramework.ConnectionManager {
                     .GetResult();
                 response.EnsureSuccessStatusCode();
 
-                var result = response.Content.ReadAsStringAsync().GetAwaiter().GetResult();
-                return result;
+                return response.Content.ReadAsStringAsync().GetAwaiter().GetResult();
             }
             catch (OperationCanceledException) {
                 throw new TimeoutException($"Request canceled. URL: {url}, timeout, {timeout}.");

@@ -39,8 +39,7 @@ namespace AgilityFramework.PipeManager
                 throw new Exception(!response.ContainsKey("Log") ? "El Pipe no ha logrado ejecutar la función." : response["Log"]);
             }
 
-            string value = response["Response"];
-            return value;
+            return response["Response"];
         }
 
         public static Dictionary<string, string> Send(string serverProcessName, string pipeName, int timeOut,
@@ -63,9 +62,7 @@ namespace AgilityFramework.PipeManager
                 throw new Exception("El pipe no puede abrir la comunicación. " + serverProcessName);
             }
 
-            Dictionary<string, string> response = JsonConvert.DeserializeObject<Dictionary<string, string>>(client.GetResponseServer());
-
-            return response;
+            return JsonConvert.DeserializeObject<Dictionary<string, string>>(client.GetResponseServer());
         }
 
         #region Properties

@@ -72,8 +72,7 @@ namespace AgilityFramework.PipeManager
                 this._args.Clear();
                 byte[] buffer = new byte[BufferLength];
                 int length = this._stream.Read(buffer, 0, BufferLength);
-                var str = Encoding.UTF8.GetString(buffer, 0, length);
-                this._args = JsonConvert.DeserializeObject<Dictionary<string, string>>(str);
+                this._args = JsonConvert.DeserializeObject<Dictionary<string, string>>(Encoding.UTF8.GetString(buffer, 0, length));
                 this.PipeAction?.Invoke(this._args);
             }
             catch (Exception e)
