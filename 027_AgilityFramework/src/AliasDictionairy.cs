@@ -174,9 +174,9 @@ namespace AgilityFramework
                     continue;
 
                 var instanceValue = propertyInfo.GetValue(processStep, null);
-                var var = Variables.FirstOrDefault(x => x?.Name?.Equals(alias.StartsWith(Constants.SigGlobalVarible) ? alias.Substring(1) : alias) == true);
+                var variable = Variables.FirstOrDefault(x => x?.Name?.Equals(alias.StartsWith(Constants.SigGlobalVarible) ? alias.Substring(1) : alias) == true);
 
-                if (!ValidateTypeVariable(var, instanceValue, out string value, out string type))
+                if (!ValidateTypeVariable(variable, instanceValue, out string value, out string type))
                 {
                     AgilityLog.Log.StaticError("Type variabe invalid", "AliasDictionairy.RegisterOutputs2",
                         $"Type invalid,the value's type is not match with varible's type,value:{instanceValue},buy it is {type}, alias [{alias}]", String.Empty);

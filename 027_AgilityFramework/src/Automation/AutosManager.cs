@@ -550,22 +550,22 @@ namespace AgilityFramework.Automation
 
                 if (auto.ControlRoomHasValues)
                 {
-                    var aacc = Connection.AgilityDataManagement.AgilityConfiguration.UserSettings.Autos.FirstOrDefault(t => t.Name == auto.Name);
+                    var userAuto = Connection.AgilityDataManagement.AgilityConfiguration.UserSettings.Autos.FirstOrDefault(t => t.Name == auto.Name);
 
-                    if (aacc == null) throw new Exception("Fail to get data automation, data from backend are null.");
+                    if (userAuto == null) throw new Exception("Fail to get data automation, data from backend are null.");
 
                     if (!Connection.Offline)
                     {
                         var controlRoomUri = Connection.ConnectionAddress + Constants.ApiRestUri + "/" +
-                                             string.Format(Constants.GetAutomationControlRoom_BackendUri, aacc.Id);
+                                             string.Format(Constants.GetAutomationControlRoom_BackendUri, userAuto.Id);
 
                         var jsonResult = Connection.GetContent(controlRoomUri, string.Empty, Constants.HttpGetConstant, string.Empty,
                             new Dictionary<string, string> { { Constants.HttpHeaderAuthorization, Constants.HttpBearerConstant + " " + Connection.AgilityDataManagement.AgilityConfiguration.UserSettings.Token } }, 60000);
 
                         if (Connection.AgilityDataManagement.AgilityConfiguration.ControlRoomConnection.IsValidResponse(jsonResult
-                            , auto.Version, out var cr))
+                            , auto.Version, out var vault))
                         {
-                            var res = Connection.AgilityDataManagement.AgilityConfiguration.ControlRoomConnection.GetData(cr, true);
+                            var res = Connection.AgilityDataManagement.AgilityConfiguration.ControlRoomConnection.GetData(vault, true);
 
                             if (!string.IsNullOrWhiteSpace(res) && res != "ControlRoomConnection.DataNotFound")
                                 args = (string.IsNullOrWhiteSpace(args) ? res : args.TrimEnd() + "|" + res);
