@@ -82,7 +82,7 @@ namespace AgilityFramework.PipeManager
                     Title: "Error",
                     Message: e.Message,
                     Log.LogSeverity.Information);
-                this.Response();
+                this.CloseAndListen();
             }
         }
 
@@ -103,11 +103,11 @@ namespace AgilityFramework.PipeManager
             }
             finally
             {
-                this.Response();
+                this.CloseAndListen();
             }
         }
 
-        private void Response()
+        private void CloseAndListen()
         {
             try
             {
