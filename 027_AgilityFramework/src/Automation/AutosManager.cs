@@ -265,8 +265,8 @@ namespace AgilityFramework.Automation
         }
 
         /// <summary>
-        /// Starts the menu's local components that the suite holds: 006 AgilityIntercommunication and, with the monitor
-        /// on, 011 AgilityMonitor with its levels as --args. One whose exe is absent is logged.
+        /// Starts the menu's local components that the suite holds: AgilityIntercommunication and, with the monitor
+        /// on, AgilityMonitor with its levels as --args. One whose exe is absent is logged.
         /// </summary>
         public void StartComponents()
         {
