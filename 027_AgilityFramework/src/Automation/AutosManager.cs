@@ -424,9 +424,9 @@ namespace AgilityFramework.Automation
 
                 if (simulateAuto)
                 {
-                    var auto2 = new Auto { Id = 0014, Name = name, Extension = Constants.ExeFileType, Version = name.Replace(@".exe", string.Empty) };
+                    var driverAuto = new Auto { Id = 0014, Name = name, Extension = Constants.ExeFileType, Version = name.Replace(@".exe", string.Empty) };
 
-                    DownloadAuto(auto2, Connection, false);
+                    DownloadAuto(driverAuto, Connection, false);
                 }
 
                 SetFilesAppExternalRun(pathNew);
