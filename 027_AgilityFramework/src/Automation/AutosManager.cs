@@ -424,7 +424,7 @@ namespace AgilityFramework.Automation
 
                 if (simulateAuto)
                 {
-                    var driverAuto = new Auto { Id = 0014, Name = name, Extension = Constants.ExeFileType, Version = name.Replace(@".exe", string.Empty) };
+                    var driverAuto = new Auto { Id = 14, Name = name, Extension = Constants.ExeFileType, Version = name.Replace(@".exe", string.Empty) };
 
                     DownloadAuto(driverAuto, Connection, false);
                 }
