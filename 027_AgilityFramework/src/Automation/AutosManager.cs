@@ -472,10 +472,9 @@ namespace AgilityFramework.Automation
                 {
                     var versionInfo = FileVersionInfo.GetVersionInfo(path);
 
-                    var vOld = version;
                     var vNew = new Version(versionInfo.FileVersion);
 
-                    if (vNew == vOld)
+                    if (vNew == version)
                         return true;
 
                     return false;
