@@ -56,9 +56,8 @@ namespace AgilityOAuth2
 			try
 			{
 				string text = "?token=" + token + "";
-				Dictionary<string, string> dictionary = new Dictionary<string, string>();
-				dictionary.Add("Authorization", "Bearer " + token);
-				Dictionary<string, string> headers = dictionary;
+				Dictionary<string, string> headers = new Dictionary<string, string>();
+				headers.Add("Authorization", "Bearer " + token);
 				string content = _connection.GetContent(_connection.ConnectionAddress + "token/revalidate", text, null, null, headers);
 				User user = JsonConvert.DeserializeObject<User>(content);
 				// Any reply without success is passed back whole as the error text.
@@ -70,7 +69,7 @@ namespace AgilityOAuth2
 				{
 					User user2 = new User();
 					user2.success = false;
-					user2.error = content.ToString();
+					user2.error = content;
 					result = Task.FromResult(user2);
 				}
 			}
