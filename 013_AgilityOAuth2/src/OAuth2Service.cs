@@ -27,8 +27,8 @@ namespace AgilityOAuth2
 			User user;
 			try
 			{
-				string text = "source=" + source + "&token=" + token + "&objectId=" + objectId;
-				OpenBrowser(_connection.ConnectionAddress + "?" + text);
+				string query = "source=" + source + "&token=" + token + "&objectId=" + objectId;
+				OpenBrowser(_connection.ConnectionAddress + "?" + query);
 				user = await Polling(source, token, _cts.Token);
 			}
 			catch (Exception ex)
@@ -55,10 +55,10 @@ namespace AgilityOAuth2
 			Task<User> result;
 			try
 			{
-				string text = "?token=" + token + "";
+				string query = "?token=" + token + "";
 				Dictionary<string, string> headers = new Dictionary<string, string>();
 				headers.Add("Authorization", "Bearer " + token);
-				string content = _connection.GetContent(_connection.ConnectionAddress + "token/revalidate", text, null, null, headers);
+				string content = _connection.GetContent(_connection.ConnectionAddress + "token/revalidate", query, null, null, headers);
 				User user = JsonConvert.DeserializeObject<User>(content);
 				// Any reply without success is passed back whole as the error text.
 				if (user.success)
@@ -67,18 +67,18 @@ namespace AgilityOAuth2
 				}
 				else
 				{
-					User user2 = new User();
-					user2.success = false;
-					user2.error = content;
-					result = Task.FromResult(user2);
+					User failure = new User();
+					failure.success = false;
+					failure.error = content;
+					result = Task.FromResult(failure);
 				}
 			}
 			catch (Exception ex)
 			{
-				User user3 = new User();
-				user3.success = false;
-				user3.error = ex.Message;
-				result = Task.FromResult(user3);
+				User failure = new User();
+				failure.success = false;
+				failure.error = ex.Message;
+				result = Task.FromResult(failure);
 			}
 			return result;
 		}
