@@ -47,8 +47,7 @@ namespace ClientEmail
         public static DateTime ParseDateUtc(string dateString)
         {
             // Errors from ParseDateOffset pass through. Example: "10:00 +02:00" gives 08:00 UTC.
-            var dto = ParseDateOffset(dateString);
-            return dto.UtcDateTime;
+            return ParseDateOffset(dateString).UtcDateTime;
         }
     }
 }
