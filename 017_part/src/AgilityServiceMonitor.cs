@@ -41,8 +41,7 @@ public sealed class ServiceInstallerSetup : System.Configuration.Install.Install
     protected override void Dispose(bool disposing) {
         // Managed components are released only on an explicit dispose, never from a finalizer, and
         // only when the container exists.
-        bool disposeComponents = disposing && components != null;
-        if (disposeComponents) {
+        if (disposing && components != null) {
             components.Dispose();
         }
         base.Dispose(disposing);
@@ -84,8 +83,7 @@ public sealed class MonitorService : System.ServiceProcess.ServiceBase {
             eventLog = new System.Diagnostics.EventLog();
             // An event source has to be registered before entries can be written under it, so it
             // is created once if missing and then bound to the log.
-            bool sourceMissing = !System.Diagnostics.EventLog.SourceExists(ServiceSupport.GetString(-647609859));
-            if (sourceMissing) {
+            if (!System.Diagnostics.EventLog.SourceExists(ServiceSupport.GetString(-647609859))) {
                 System.Diagnostics.EventLog.CreateEventSource(ServiceSupport.GetString(-647609859), ServiceSupport.GetString(-647609885));
             }
             eventLog.Source = ServiceSupport.GetString(-647609859);
@@ -114,8 +112,7 @@ public sealed class MonitorService : System.ServiceProcess.ServiceBase {
         secondaryProcess.Start();
         // OnPause disables the timer, so here it is turned back on only when it is not already
         // running.
-        bool timerEnabled = timer.Enabled;
-        if (!timerEnabled) {
+        if (!timer.Enabled) {
             timer.Enabled = true;
             timer.Start();
         }
@@ -126,12 +123,10 @@ public sealed class MonitorService : System.ServiceProcess.ServiceBase {
         // called only on a process that is still running.
         primaryProcess.Refresh();
         secondaryProcess.Refresh();
-        bool primaryRunning = !HasExited(primaryProcess);
-        if (primaryRunning) {
+        if (!HasExited(primaryProcess)) {
             primaryProcess.Kill();
         }
-        bool secondaryRunning = !HasExited(secondaryProcess);
-        if (secondaryRunning) {
+        if (!HasExited(secondaryProcess)) {
             secondaryProcess.Kill();
         }
         // Stopping the timer keeps the next poll from relaunching the programs while the service
@@ -142,13 +137,11 @@ public sealed class MonitorService : System.ServiceProcess.ServiceBase {
     protected override void OnStop() {
         eventLog.WriteEntry(ServiceSupport.GetString(-647610049), System.Diagnostics.EventLogEntryType.Warning, 7);
         primaryProcess.Refresh();
-        bool primaryRunning = !HasExited(primaryProcess);
-        if (primaryRunning) {
+        if (!HasExited(primaryProcess)) {
             primaryProcess.Kill();
         }
         secondaryProcess.Refresh();
-        bool secondaryRunning = !HasExited(secondaryProcess);
-        if (secondaryRunning) {
+        if (!HasExited(secondaryProcess)) {
             secondaryProcess.Kill();
         }
         timer.Stop();
@@ -192,8 +185,7 @@ public sealed class MonitorService : System.ServiceProcess.ServiceBase {
         // running, one tick writes a FailureAudit, then Information 101 on a successful restart,
         // then the SuccessAudit.
         primaryProcess.Refresh();
-        bool primaryExited = HasExited(primaryProcess);
-        if (primaryExited) {
+        if (HasExited(primaryProcess)) {
             eventLog.WriteEntry(ServiceSupport.GetString(-647610238), System.Diagnostics.EventLogEntryType.FailureAudit, 100);
             try {
                 primaryProcess.Start();
@@ -205,8 +197,7 @@ public sealed class MonitorService : System.ServiceProcess.ServiceBase {
             }
         }
         secondaryProcess.Refresh();
-        bool secondaryExited = HasExited(secondaryProcess);
-        if (secondaryExited) {
+        if (HasExited(secondaryProcess)) {
             eventLog.WriteEntry(ServiceSupport.GetString(-647609384), System.Diagnostics.EventLogEntryType.FailureAudit, 100);
             try {
                 secondaryProcess.Start();
@@ -234,13 +225,11 @@ public sealed class MonitorService : System.ServiceProcess.ServiceBase {
         eventLog.WriteEntry(ServiceSupport.GetString(-647610238), System.Diagnostics.EventLogEntryType.Error, 101);
         try {
             primaryProcess.Refresh();
-            bool primaryExited = primaryProcess.HasExited;
-            if (primaryExited) {
+            if (primaryProcess.HasExited) {
                 // Before relaunching, the first running process found under this name is killed,
                 // and only that one; an empty array skips the kill.
                 System.Diagnostics.Process[] running = System.Diagnostics.Process.GetProcessesByName(ServiceSupport.GetString(-647609575));
-                bool anyRunning = running.Length >= 1;
-                if (anyRunning) {
+                if (running.Length >= 1) {
                     running[0].Kill();
                 }
                 primaryProcess.Start();
@@ -255,13 +244,11 @@ public sealed class MonitorService : System.ServiceProcess.ServiceBase {
         eventLog.WriteEntry(ServiceSupport.GetString(-647609384), System.Diagnostics.EventLogEntryType.Error, 101);
         try {
             secondaryProcess.Refresh();
-            bool secondaryExited = secondaryProcess.HasExited;
-            if (secondaryExited) {
+            if (secondaryProcess.HasExited) {
                 // Mirrors the primary handler: kill the first match by name, then start the
                 // secondary again.
                 System.Diagnostics.Process[] running = System.Diagnostics.Process.GetProcessesByName(ServiceSupport.GetString(-647609604));
-                bool anyRunning = running.Length >= 1;
-                if (anyRunning) {
+                if (running.Length >= 1) {
                     running[0].Kill();
                 }
                 secondaryProcess.Start();
@@ -272,8 +259,7 @@ public sealed class MonitorService : System.ServiceProcess.ServiceBase {
         }
     }
     protected override void Dispose(bool disposing) {
-        bool disposeComponents = disposing && components != null;
-        if (disposeComponents) {
+        if (disposing && components != null) {
             components.Dispose();
         }
         base.Dispose(disposing);
