@@ -194,16 +194,16 @@ namespace As400TerminalIntegration
         {
             // Reads from column 1 of startRow for (endRow - startRow) full rows. For example,
             // startRow 3 and endRow 5 read 160 characters, which are rows 3 and 4.
-            var text = SplitRows(GetScreenTextRange(startRow, 1, (endRow - startRow) * MaxColumnNumber));
-            string[] returnString = new string[text.Count()];
+            var rows = SplitRows(GetScreenTextRange(startRow, 1, (endRow - startRow) * MaxColumnNumber));
+            string[] areaLines = new string[rows.Count()];
             int i = 0;
-            foreach (var line in text)
+            foreach (var line in rows)
             {
                 // Column arguments start at 1, so startColumn - 1 is the index into the row. For
                 // example, columns 10 to 20 take 11 characters from index 9.
-                returnString[i++] = line.Substring(startColumn - 1, endColumn - startColumn + 1);
+                areaLines[i++] = line.Substring(startColumn - 1, endColumn - startColumn + 1);
             }
-            return returnString;
+            return areaLines;
         }
         /// <summary>
         /// Finaliza todos os processos, libera recursos alocados e desconecta da sessão atual
