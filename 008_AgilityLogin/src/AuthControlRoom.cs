@@ -37,7 +37,7 @@ namespace AgilityLogin
         public string ConnectionAddress => AgilityConnection.ConnectionAddress;
         private DateTime LastSessionActiveTime { get; set; }
 
-        private string AgilityBaseDirectory { get; } = $@"{Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)}\{AppDomain.CurrentDomain.FriendlyName}\u002Ejson";
+        private string CredentialsConfigFilePath { get; } = $@"{Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)}\{AppDomain.CurrentDomain.FriendlyName}\u002Ejson";
         private Task _taskControlSession;
         private CancellationTokenSource _tokenControlSessionSource;
         private CancellationTokenSource _tokenSource;
@@ -576,12 +576,12 @@ namespace AgilityLogin
         {
             try
             {
-                if (!Directory.Exists(Path.GetDirectoryName(AgilityBaseDirectory)))
+                if (!Directory.Exists(Path.GetDirectoryName(CredentialsConfigFilePath)))
                 {
-                    Directory.CreateDirectory(Path.GetDirectoryName(AgilityBaseDirectory));
+                    Directory.CreateDirectory(Path.GetDirectoryName(CredentialsConfigFilePath));
                 }
 
-                File.WriteAllText(AgilityBaseDirectory, ServiceEncryption.InternalEncryption.Encrypt(JsonConvert.SerializeObject(AuthUtility.UserAuthenticated)));
+                File.WriteAllText(CredentialsConfigFilePath, ServiceEncryption.InternalEncryption.Encrypt(JsonConvert.SerializeObject(AuthUtility.UserAuthenticated)));
             }
             catch (Exception e)
             {
@@ -593,10 +593,10 @@ namespace AgilityLogin
         {
             try
             {
-                if (!File.Exists(AgilityBaseDirectory))
+                if (!File.Exists(CredentialsConfigFilePath))
                     throw new Exception("ConfigurationFileNotFound");
 
-                var result = File.ReadAllText(AgilityBaseDirectory, Encoding.UTF8);
+                var result = File.ReadAllText(CredentialsConfigFilePath, Encoding.UTF8);
                 AuthUtility.UserAuthenticated = JsonConvert.DeserializeObject<User>(ServiceEncryption.InternalEncryption.Decrypt(result));
 
                 return true;
