@@ -85,8 +85,7 @@ namespace AgilityLogin
                     if (!result.success)
                     {
                         MessageBox.Show(LanguageManager.GetString("InformingTokenExpired"), LanguageManager.GetString("login"), System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Information);
-                        var random = Guid.NewGuid();
-                        string visitorId = random.ToString();
+                        string visitorId = Guid.NewGuid().ToString();
                         string serializeHash = HashGenerator.ComputeSha1Hash(username);
                         result = await oauth2.LoginAsync(source, visitorId, serializeHash);
                     }
@@ -222,9 +221,7 @@ namespace AgilityLogin
                     throw new Exception("LoginCannotGetCredentials");
                 }
 
-                var json = response;
-
-                string[] credentials = ServiceEncryption.InternalEncryption.Decrypt(json)
+                string[] credentials = ServiceEncryption.InternalEncryption.Decrypt(response)
                     .Split(new[] { EnumResources.CredentialSeparator }, StringSplitOptions.RemoveEmptyEntries);
 
                 UserName = credentials[0];
@@ -281,9 +278,7 @@ namespace AgilityLogin
             //get the language for remember user and password checked
             if (string.IsNullOrWhiteSpace(language))
             {
-                var systemLanguage = LanguageManager.Language;
-
-                language = systemLanguage.ToString();
+                language = LanguageManager.Language.ToString();
             }
 
             if (!Directory.Exists(Path.GetDirectoryName(AuthUtility.AgilityRememberPath)))
