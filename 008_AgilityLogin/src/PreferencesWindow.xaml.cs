@@ -27,8 +27,7 @@ public partial class PreferencesWindow
     /// </summary>
     private void fillContent()
     {
-        Array languages = Enum.GetValues(typeof(Language));
-        LanguageComboBox.ItemsSource = languages;
+        LanguageComboBox.ItemsSource = Enum.GetValues(typeof(Language));
         LanguageComboBox.Text = DataManagement.AgilityConfiguration.UserSettings.Preferences?.Language ?? string.Empty;
         OAuth2CheckBox.IsChecked = DataManagement.AgilityConfiguration.UserSettings.Preferences.OAuth2;
     }
