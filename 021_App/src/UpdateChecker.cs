@@ -40,7 +40,7 @@ public sealed class UpdateChecker
             var lastVersion = _requestServer.GetContent(string.Format("{0}/app/AgilityClassInstaller/check.aspx?ver={1}", _requestServer.ConnectionAddress, (version[0] + @"." + version[1])), string.Empty, "GET", "application/x-www-form-urlencoded", null, 60000).Trim();
 
             //Is the installed version already up to date?
-            if (IsNewVersionAvailable(lastVersion, version))
+            if (IsInstalledVersionUpToDate(lastVersion, version))
             {
                 _updateWindow.ExitApplication();
             }
@@ -58,7 +58,7 @@ public sealed class UpdateChecker
         }
     }
 
-    private bool IsNewVersionAvailable(string lastVersion, string[] version)
+    private bool IsInstalledVersionUpToDate(string lastVersion, string[] version)
     {
         try
         {
