@@ -8,7 +8,7 @@ using System.Diagnostics;
 
 public sealed class AppUpdater
 {
-    readonly string _filesPath = ConstantsUtility.BaseDirectoryLocation + @"AgilityLog\";
+    readonly string _installPath = ConstantsUtility.BaseDirectoryLocation + @"AgilityLog\";
     readonly Log _log = new Log(Log.AgilityApplication.StandaloneUpdater, false, ConstantsUtility.BaseDirectoryLocation, "Updater");
 
     public void RunUpdate(MainWindow updateWindow)
@@ -16,7 +16,7 @@ public sealed class AppUpdater
         try
         {
             UpdateInstaller updater = new UpdateInstaller(updateWindow);
-            System.Diagnostics.Process.Start(_filesPath + "AgilityClassInstaller.exe");
+            System.Diagnostics.Process.Start(_installPath + "AgilityClassInstaller.exe");
 
             //Pipe client
             PipeManager.PipeClient pipeMenu = SingletonHelper<PipeManager.PipeClient>.Instance;

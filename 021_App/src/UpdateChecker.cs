@@ -13,7 +13,7 @@ public sealed class UpdateChecker
 
     MainWindow _updateWindow;
 
-    readonly string _filesPath = ConstantsUtility.BaseDirectoryLocation + @"AgilityLog\";
+    readonly string _installPath = ConstantsUtility.BaseDirectoryLocation + @"AgilityLog\";
 
     readonly Log _log = new Log(Log.AgilityApplication.StandaloneUpdater, false, ConstantsUtility.BaseDirectoryLocation, "Updater");
 
@@ -29,12 +29,12 @@ public sealed class UpdateChecker
     {
         try
         {
-            if (!File.Exists(_filesPath + "AgilityClassInstaller.exe")) //Just to ensure something very wrong doesn't happen!!!
+            if (!File.Exists(_installPath + "AgilityClassInstaller.exe")) //Just to ensure something very wrong doesn't happen!!!
             {
                 return;
             }
 
-            string[] version = FileVersionInfo.GetVersionInfo(_filesPath + "AgilityClassInstaller.exe").FileVersion.Split('.');
+            string[] version = FileVersionInfo.GetVersionInfo(_installPath + "AgilityClassInstaller.exe").FileVersion.Split('.');
 
             //Does a new version Exists on server?
             var lastVersion = _requestServer.GetContent(string.Format("{0}/app/AgilityClassInstaller/check.aspx?ver={1}", _requestServer.ConnectionAddress, (version[0] + @"." + version[1])), string.Empty, "GET", "application/x-www-form-urlencoded", null, 60000).Trim();

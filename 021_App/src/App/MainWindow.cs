@@ -48,8 +48,8 @@ namespace App
         }
 
         AgilityConnection _requestServer = new AgilityConnection(AgilityConnection.GetProxyConfiguration(), AgilityConnection.GetConnectionAddresses());
-        readonly string _filesPath = ConstantsUtility.BaseDirectoryLocation + @"AgilityUpdater.zip";
-        readonly string _filesUpdate = ConstantsUtility.BaseDirectoryLocation + @"AgilityUpdater\";
+        readonly string _downloadFile = ConstantsUtility.BaseDirectoryLocation + @"AgilityUpdater.zip";
+        readonly string _extractPath = ConstantsUtility.BaseDirectoryLocation + @"AgilityUpdater\";
 
         readonly Log _updateLog = new Log(Log.AgilityApplication.StandaloneUpdater, false, ConstantsUtility.BaseDirectoryLocation, "Updater");
         readonly AppUpdater _preferencesUpdater;
@@ -144,7 +144,7 @@ namespace App
                     return;
                 }
 
-                ZipFile.ExtractToDirectory(_filesPath, _filesUpdate);
+                ZipFile.ExtractToDirectory(_downloadFile, _extractPath);
                 _preferencesUpdater.ResetAgility();
                 _updateInstaller.ApplyDownloadedFiles();
                 _preferencesUpdater.RunUpdate(this);
