@@ -82,8 +82,8 @@ namespace AgilityMonitor.Checker
         {
             // Example: 8192 MB total with 2048 MB available gives 100 - 25 = 75 percent, truncated
             // to an int.
-            var MemoryTotalWitdh = computerInfo.TotalPhysicalMemory / (1024 * 1024.0);
-            var ramUsage = (int) (100 - computerInfo.AvailablePhysicalMemory / (1024 * 1024.0) / MemoryTotalWitdh * 100);
+            var totalMemoryMb = computerInfo.TotalPhysicalMemory / (1024 * 1024.0);
+            var ramUsage = (int) (100 - computerInfo.AvailablePhysicalMemory / (1024 * 1024.0) / totalMemoryMb * 100);
             // Danger is checked first and returns, so one cycle adds at most one RAM notice.
             if (ramUsage >= Monitor.RamMaxLevel)
             {
@@ -116,11 +116,11 @@ namespace AgilityMonitor.Checker
 
         private void DiskChecker()
         {
-            var DiskTotalWidth = AgilityInstalllationDisk.TotalSize / 1048576;
-            var DiskUsage = (int) (100 - AgilityInstalllationDisk.AvailableFreeSpace / 1048576.0 / DiskTotalWidth * 100);
+            var totalDiskMb = AgilityInstalllationDisk.TotalSize / 1048576;
+            var diskUsage = (int) (100 - AgilityInstalllationDisk.AvailableFreeSpace / 1048576.0 / totalDiskMb * 100);
             // Above 94 percent, a modal box appears on every cycle. It blocks the loop until
             // dismissed, and this check does not pass through the notifier's hourly limit.
-            if (DiskUsage > 94)
+            if (diskUsage > 94)
             {
                 MessageBox.Show($"The system disk "+AgilityInstalllationDisk.Name+" has more than 95% usage and will be full soon, Agility will stop working, " +
                                 $"{Environment.NewLine}Please delete some files to get more space in disk",
