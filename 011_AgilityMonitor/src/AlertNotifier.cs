@@ -18,16 +18,16 @@ public sealed partial class AlertNotifier
 		};
 	}
 
-	public void ReportReadings(List<MetricReading> levels)
+	public void ReportReadings(List<MetricReading> readings)
 	{
-		foreach (MetricReading message in levels)
+		foreach (MetricReading reading in readings)
 		{
-			MetricReading previous = Enumerable.FirstOrDefault<MetricReading>(this.lastAlerts, (MetricReading l) => l.GetKind() == message.GetKind());
-			if (this.ShouldAlert(message, previous))
+			MetricReading previous = Enumerable.FirstOrDefault<MetricReading>(this.lastAlerts, (MetricReading l) => l.GetKind() == reading.GetKind());
+			if (this.ShouldAlert(reading, previous))
 			{
-				this.SendAlert("🤖 Server Monitor Alert 🤖", string.Format("{0} is {1} [{2}%]", message.GetKind(), message.GetLevel(), message.GetValue()));
+				this.SendAlert("🤖 Server Monitor Alert 🤖", string.Format("{0} is {1} [{2}%]", reading.GetKind(), reading.GetLevel(), reading.GetValue()));
 				this.lastAlerts.Remove(previous);
-				this.lastAlerts.Add(message);
+				this.lastAlerts.Add(reading);
 			}
 		}
 	}

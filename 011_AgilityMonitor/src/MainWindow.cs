@@ -21,23 +21,23 @@ public sealed class MainWindow : Window, IComponentConnector
 
 	private MonitorSettings LoadSettings()
 	{
-		string text = string.Empty;
-		bool flag = false;
-		foreach (string text2 in Environment.GetCommandLineArgs())
+		string args = string.Empty;
+		bool existArgs = false;
+		foreach (string arg in Environment.GetCommandLineArgs())
 		{
-			if (flag)
+			if (existArgs)
 			{
-				text = text2;
+				args = arg;
 				break;
 			}
-			if (text2 == StringTable.Get(664353376))
+			if (arg == StringTable.Get(664353376))
 			{
-				flag = true;
+				existArgs = true;
 			}
 		}
-		if (flag)
+		if (existArgs)
 		{
-			return JsonConvert.DeserializeObject<MonitorSettings>(text);
+			return JsonConvert.DeserializeObject<MonitorSettings>(args);
 		}
 		MessageBox.Show(StringTable.Get(664353391), StringTable.Get(664353341), MessageBoxButton.OK, MessageBoxImage.Hand);
 		Application.Current.Shutdown();

@@ -8,9 +8,9 @@ using Microsoft.VisualBasic.Devices;
 
 public sealed class SystemMonitor
 {
-	public SystemMonitor(MonitorSettings args)
+	public SystemMonitor(MonitorSettings settings)
 	{
-		this.settings = args;
+		this.settings = settings;
 		this.drive = new DriveInfo(this.GetRootPath());
 	}
 
@@ -58,37 +58,37 @@ public sealed class SystemMonitor
 	private void CheckMemory()
 	{
 		double totalPhysicalMemory = (double)this.computerInfo.TotalPhysicalMemory / 1.048576E+06;
-		int num = (int)(100.0 - (double)this.computerInfo.AvailablePhysicalMemory / 1.048576E+06 / totalPhysicalMemory * 100.0);
-		if (num >= this.GetSettings().RamMaxLevel)
+		int ramUsage = (int)(100.0 - (double)this.computerInfo.AvailablePhysicalMemory / 1.048576E+06 / totalPhysicalMemory * 100.0);
+		if (ramUsage >= this.GetSettings().RamMaxLevel)
 		{
-			this.readings.Add(new MetricReading(MetricKind.Ram, AlertLevel.Danger, num, DateTime.Now));
+			this.readings.Add(new MetricReading(MetricKind.Ram, AlertLevel.Danger, ramUsage, DateTime.Now));
 			return;
 		}
-		if (num >= this.GetSettings().RamMinLevel)
+		if (ramUsage >= this.GetSettings().RamMinLevel)
 		{
-			this.readings.Add(new MetricReading(MetricKind.Ram, AlertLevel.Warning, num, DateTime.Now));
+			this.readings.Add(new MetricReading(MetricKind.Ram, AlertLevel.Warning, ramUsage, DateTime.Now));
 		}
 	}
 
 	private void CheckCpu()
 	{
-		float num = this.cpuCounter.NextValue();
-		if (num >= (float)this.GetSettings().CpuMaxLevel)
+		float cpuUsage = this.cpuCounter.NextValue();
+		if (cpuUsage >= (float)this.GetSettings().CpuMaxLevel)
 		{
-			this.readings.Add(new MetricReading(MetricKind.Cpu, AlertLevel.Danger, (int)num, DateTime.Now));
+			this.readings.Add(new MetricReading(MetricKind.Cpu, AlertLevel.Danger, (int)cpuUsage, DateTime.Now));
 			return;
 		}
-		if (num >= (float)this.GetSettings().CpuMinLevel)
+		if (cpuUsage >= (float)this.GetSettings().CpuMinLevel)
 		{
-			this.readings.Add(new MetricReading(MetricKind.Cpu, AlertLevel.Warning, (int)num, DateTime.Now));
+			this.readings.Add(new MetricReading(MetricKind.Cpu, AlertLevel.Warning, (int)cpuUsage, DateTime.Now));
 		}
 	}
 
 	private void CheckDisk()
 	{
-		long num = this.drive.TotalSize / 1048576L;
-		int num2 = (int)(100.0 - (double)(this.drive.AvailableFreeSpace / 1048576L) / (double)num * 100.0);
-		if (num2 > 94)
+		long totalDiskMb = this.drive.TotalSize / 1048576L;
+		int diskUsage = (int)(100.0 - (double)(this.drive.AvailableFreeSpace / 1048576L) / (double)totalDiskMb * 100.0);
+		if (diskUsage > 94)
 		{
 			MessageBox.Show(StringTable.Get(664353568) + this.drive.Name + StringTable.Get(664353593) + Environment.NewLine + StringTable.Get(664353675), StringTable.Get(664353346), MessageBoxButton.OK, MessageBoxImage.Exclamation);
 		}
