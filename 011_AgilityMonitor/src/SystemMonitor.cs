@@ -57,8 +57,8 @@ public sealed class SystemMonitor
 
 	private void CheckMemory()
 	{
-		double totalPhysicalMemory = (double)this.computerInfo.TotalPhysicalMemory / 1.048576E+06;
-		int ramUsage = (int)(100.0 - (double)this.computerInfo.AvailablePhysicalMemory / 1.048576E+06 / totalPhysicalMemory * 100.0);
+		double totalPhysicalMemory = this.computerInfo.TotalPhysicalMemory / 1.048576E+06;
+		int ramUsage = (int)(100.0 - this.computerInfo.AvailablePhysicalMemory / 1.048576E+06 / totalPhysicalMemory * 100.0);
 		if (ramUsage >= this.GetSettings().RamMaxLevel)
 		{
 			this.readings.Add(new MetricReading(MetricKind.Ram, AlertLevel.Danger, ramUsage, DateTime.Now));
@@ -73,12 +73,12 @@ public sealed class SystemMonitor
 	private void CheckCpu()
 	{
 		float cpuUsage = this.cpuCounter.NextValue();
-		if (cpuUsage >= (float)this.GetSettings().CpuMaxLevel)
+		if (cpuUsage >= this.GetSettings().CpuMaxLevel)
 		{
 			this.readings.Add(new MetricReading(MetricKind.Cpu, AlertLevel.Danger, (int)cpuUsage, DateTime.Now));
 			return;
 		}
-		if (cpuUsage >= (float)this.GetSettings().CpuMinLevel)
+		if (cpuUsage >= this.GetSettings().CpuMinLevel)
 		{
 			this.readings.Add(new MetricReading(MetricKind.Cpu, AlertLevel.Warning, (int)cpuUsage, DateTime.Now));
 		}
@@ -87,7 +87,7 @@ public sealed class SystemMonitor
 	private void CheckDisk()
 	{
 		long totalDiskMb = this.drive.TotalSize / 1048576L;
-		int diskUsage = (int)(100.0 - (double)(this.drive.AvailableFreeSpace / 1048576L) / (double)totalDiskMb * 100.0);
+		int diskUsage = (int)(100.0 - (double)(this.drive.AvailableFreeSpace / 1048576L) / totalDiskMb * 100.0);
 		if (diskUsage > 94)
 		{
 			MessageBox.Show(StringTable.Get(664353568) + this.drive.Name + StringTable.Get(664353593) + Environment.NewLine + StringTable.Get(664353675), StringTable.Get(664353346), MessageBoxButton.OK, MessageBoxImage.Exclamation);
