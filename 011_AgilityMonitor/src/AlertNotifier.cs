@@ -43,8 +43,7 @@ public sealed partial class AlertNotifier
 		{
 			return false;
 		}
-		TimeSpan timeSpan = current.GetTimestamp() - previous.GetTimestamp();
-		return timeSpan > new TimeSpan(1, 0, 0);
+		return current.GetTimestamp() - previous.GetTimestamp() > new TimeSpan(1, 0, 0);
 	}
 
 	private void SendAlert(string title, string message)
