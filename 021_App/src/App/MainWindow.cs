@@ -22,7 +22,7 @@ namespace App
         {
             _updateInstaller = new UpdateInstaller(this);
             UpdateChecker updateChecker = new UpdateChecker(this);
-            _preferencesUpdater = new AppUpdater();
+            _appUpdater = new AppUpdater();
 
             LanguageManager.LoadLanguageFiles(AgilityMode.AgilityUpdater);
 
@@ -52,7 +52,7 @@ namespace App
         readonly string _extractPath = ConstantsUtility.BaseDirectoryLocation + @"AgilityUpdater\";
 
         readonly Log _updateLog = new Log(Log.AgilityApplication.StandaloneUpdater, false, ConstantsUtility.BaseDirectoryLocation, "Updater");
-        readonly AppUpdater _preferencesUpdater;
+        readonly AppUpdater _appUpdater;
         internal readonly AutoResetEvent _downloader = new AutoResetEvent(false);
         private readonly UpdateInstaller _updateInstaller;
 
@@ -145,9 +145,9 @@ namespace App
                 }
 
                 ZipFile.ExtractToDirectory(_downloadFile, _extractPath);
-                _preferencesUpdater.ResetAgility();
+                _appUpdater.ResetAgility();
                 _updateInstaller.ApplyDownloadedFiles();
-                _preferencesUpdater.RunUpdate(this);
+                _appUpdater.RunUpdate(this);
 
                 MessageBox.Show(LanguageManager.GetString(StringRes.Message_Update_Done), "Agility Updater", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Asterisk);
 
@@ -158,7 +158,7 @@ namespace App
                 _updateLog.LogError(MethodBase.GetCurrentMethod().Name, string.Empty, exception.Message);
                 MessageBox.Show("The update could not be completed!", "Agility Updater", System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Hand);
                 _updateInstaller.RestoreFromBackup();
-                _preferencesUpdater.RunUpdate(this);
+                _appUpdater.RunUpdate(this);
                 ExitApplication();
             }
             finally
@@ -186,14 +186,14 @@ namespace App
         private void Btn_Close_Click(object sender, System.Windows.Input.MouseButtonEventArgs e)
         {
             _updateInstaller.RestoreFromBackup();
-            _preferencesUpdater.RunUpdate(this);
+            _appUpdater.RunUpdate(this);
             ExitApplication();
         }
 
         private void Btn_Update_Click(object sender, System.Windows.RoutedEventArgs e)
         {
             _updateInstaller.RestoreFromBackup();
-            _preferencesUpdater.RunUpdate(this);
+            _appUpdater.RunUpdate(this);
             ExitApplication();
         }
 
