@@ -124,7 +124,7 @@ Partial Public NotInheritable Class OptionsForm
     Friend ColorPicker As ColorDialog
     Friend WithEvents AnimationTimer As Timer
 
-    ' Builds the dialog: items, a plain row layout and the handlers of OptionsForm.2.vb.
+    ' Builds the dialog: items, a plain row layout and the handlers of OptionsForm.Settings.vb.
     Private Sub InitializeComponent()
         Me._components = New System.ComponentModel.Container()
         Me.HeaderLabel = New Label()
