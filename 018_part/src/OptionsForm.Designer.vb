@@ -77,13 +77,13 @@ Partial Public NotInheritable Class OptionsForm
     Private _copyrightLabel As Label
     Private _encodingCombo As ComboBox
 
-    Private _isReady As Boolean = True
-    Private _isBusy As Boolean = False
-    Private _isClosing As Boolean
+    Private _isSaved As Boolean = True
+    Private _isLoaded As Boolean = False
+    Private _isOnline As Boolean
     Private _lastLocation As System.Drawing.Point
     Private _collapsedWidth As Int32
     Private _expandedWidth As Int32
-    Private _autoSave As Boolean = True
+    Private _isExpanding As Boolean = True
     Private _animationElapsed As Int32
     Private _animationStep As Int32
     Private _maxItems As Int32

@@ -5,7 +5,7 @@ Partial Public Class OptionsForm
 
 #Region "Init"
     Public Sub LoadSettings()
-        _isBusy = False
+        _isLoaded = False
         Dim my = SettingsAccessor.Settings
         ' Allgemein 
         WaitTimeUpDown.Value = my.waittime
@@ -70,7 +70,7 @@ Partial Public Class OptionsForm
         ReadOnlyCheckBox.Checked = my.strgglass
         ShowSizeComboBox.SelectedIndex = my.showsize
         PreviewPanel.BackColor = my.fhbackground
-        _isBusy = True
+        _isLoaded = True
     End Sub
 
 #End Region
@@ -89,12 +89,12 @@ Partial Public Class OptionsForm
         If online Then
             OnlineFileButton.Image = ImageResources.GetBitmapResource20()
             OnlineFileButton.Text = "Online-Datei"
-            _isClosing = True
+            _isOnline = True
             MainToolTip.SetToolTip(OnlineFileButton, "Klicken um die Sicherungskopie zu überschreiben.")
         Else
             OnlineFileButton.Image = ImageResources.GetBitmapResource19()
             OnlineFileButton.Text = "Lokale Datei"
-            _isClosing = False
+            _isOnline = False
             MainToolTip.SetToolTip(OnlineFileButton, "Klicken um eine Sicherungskopie zu erstellen und die Online-Datei zu überschreiben.")
         End If
 
@@ -132,7 +132,7 @@ Partial Public Class OptionsForm
             .standardrubberq = RubberQualityComboBox.SelectedIndex + 1
             .varmsg = TitleTextBox.Text
 
-            .online = _isClosing
+            .online = _isOnline
 
             .datecol1 = DateColorPanel1.BackColor
             .datecol2 = DateColorPanel2.BackColor
@@ -164,7 +164,7 @@ Partial Public Class OptionsForm
             .fhbackground = PreviewPanel.BackColor
 
             .Save()
-            _isReady = True
+            _isSaved = True
             CancelButton.Enabled = False
         End With
     End Sub
@@ -172,7 +172,7 @@ Partial Public Class OptionsForm
     Public Sub ReloadSettings()
         LoadSettings()
         CancelButton.Enabled = False
-        _isReady = True
+        _isSaved = True
     End Sub
 
 #End Region
@@ -180,14 +180,14 @@ Partial Public Class OptionsForm
 #Region "Fehlermessages - und abfragen"
 
     Private Sub MarkChanged()
-        If Not _isBusy Then Exit Sub
-        _isReady = False
+        If Not _isLoaded Then Exit Sub
+        _isSaved = False
         CancelButton.Enabled = True
     End Sub
 
     Private Overloads Sub OnFormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
 
-        If Not _isReady Then
+        If Not _isSaved Then
             Select Case MsgBox("Achtung Änderungen wurden nicht gespeichert, jetzt speichern?", vbOKCancel Or vbAbortRetryIgnore Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "Warnung")
                 Case MsgBoxResult.Yes
                     Call SaveSettings()
@@ -200,7 +200,7 @@ Partial Public Class OptionsForm
         ' Immer Ausführen, falls Optionen geschlossen werden 
         If Not e.Cancel And MyModule.Forms.MainWindow.Visible Then
             MyModule.Forms.MainWindow.Location = _lastLocation
-            MyModule.Forms.MainWindow.Text = "Einstellungen" & IIf(_isClosing, String.Empty, ": Wichtig! Nicht-Online-Datei!!!")
+            MyModule.Forms.MainWindow.Text = "Einstellungen" & IIf(_isOnline, String.Empty, ": Wichtig! Nicht-Online-Datei!!!")
         End If
 
     End Sub
@@ -214,7 +214,7 @@ Partial Public Class OptionsForm
     End Sub
 
     Private Sub OnFileRenameLinkClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs)
-        If Not _isClosing Then
+        If Not _isOnline Then
             If MsgBox("Soll die Online-Datei überschrieben werden? Es wird eine Sicherungskopie erstellt!", MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "   ""Online-Datei"" nicht verändern?") <> MsgBoxResult.Yes Then Exit Sub
         End If
 
@@ -284,7 +284,7 @@ Partial Public Class OptionsForm
     Private Sub OnAnimationTick(ByVal sender As Object, ByVal e As EventArgs)
         Select Case _animationElapsed
             Case 0 ' Start 
-                _autoSave = Me.Width < _collapsedWidth + 30
+                _isExpanding = Me.Width < _collapsedWidth + 30
                 _lastTickCount = Environment.TickCount
                 _animationStep = 1
             Case Is >= 45
@@ -297,7 +297,7 @@ Partial Public Class OptionsForm
                 _animationStep = 1
         End Select
 
-        If _autoSave Then
+        If _isExpanding Then
             If _expandedWidth - Me.Width + _animationStep <= 50 Then ' Verlangsamen 
                 _animationStep -= 4 - CInt((_expandedWidth - Me.Width + _animationStep) / 15)
                 If _animationStep = 0 Then _animationStep = 1
@@ -343,17 +343,17 @@ Partial Public Class OptionsForm
     End Sub
 
     Private Sub OnOnlineToggleClick(ByVal sender As Object, ByVal e As EventArgs)
-        If _isClosing Then
+        If _isOnline Then
             If MsgBox("Lokale Datei wählen und eine Sicherungskopie der Online-Datei erstellen?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Wirklich lokale Datei verwenden?") <> MsgBoxResult.Yes Then Exit Sub
         End If
-        UpdateOnlineState(Not _isClosing)
+        UpdateOnlineState(Not _isOnline)
     End Sub
 
     Private Sub OnShowDateChanged(ByVal sender As Object, ByVal e As EventArgs)
         MarkChanged()
         If ShowDateCheckBox.Checked Then
             DateGroup.Enabled = True
-            If Me.Width = _collapsedWidth And _isBusy Then ExpandButton.PerformClick()
+            If Me.Width = _collapsedWidth And _isLoaded Then ExpandButton.PerformClick()
         Else
             DateGroup.Enabled = False
         End If
@@ -396,7 +396,7 @@ Partial Public Class OptionsForm
     End Sub
 
     Private Sub OnCloseRequested(ByVal sender As Object, ByVal e As EventArgs)
-        If Not _isReady Then
+        If Not _isSaved Then
             Select Case MsgBox("Einstellungen wurden noch nicht gespeichert, jetzt speichern?", vbOKCancel Or vbAbortRetryIgnore Or MsgBoxStyle.Question Or MsgBoxStyle.DefaultButton2, "Nicht gespeichert")
                 Case MsgBoxResult.Yes
                     Call SaveSettings()
