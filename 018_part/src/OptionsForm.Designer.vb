@@ -134,43 +134,43 @@ Partial Public NotInheritable Class OptionsForm
         Me.ThirdOptionRadio = New RadioButton()
         Me.FourthOptionRadio = New RadioButton()
         Me.FifthOptionRadio = New RadioButton()
-        Me.PrimaryComboBox = New ComboBox()
+        Me.DateFormatComboBox = New ComboBox()
         Me.OptionsGroup = New GroupBox()
         Me.PrimaryLabel = New Label()
-        Me.SecondaryComboBox = New ComboBox()
+        Me.ViewModeComboBox = New ComboBox()
         Me.SecondaryLabel = New Label()
-        Me.TitleTextBox = New TextBox()
+        Me.MessageTextBox = New TextBox()
         Me.EnableCheckBox = New CheckBox()
-        Me.VisibleCheckBox = New CheckBox()
+        Me.ZoomSmallCheckBox = New CheckBox()
         Me.TitleLabel = New Label()
         Me.DescriptionLabel = New Label()
-        Me.TertiaryComboBox = New ComboBox()
-        Me.PathTextBox = New TextBox()
-        Me.AutoStartCheckBox = New CheckBox()
+        Me.PreviewModeComboBox = New ComboBox()
+        Me.StandardDirTextBox = New TextBox()
+        Me.StandardDirCheckBox = New CheckBox()
         Me.OkButton = New Button()
         Me.CancelButton = New Button()
         Me.HelpLinkLabel = New LinkLabel()
-        Me.SupportLinkLabel = New LinkLabel()
+        Me.DateColorLink2 = New LinkLabel()
         Me._resetLink = New LinkLabel()
         Me._aboutLink = New LinkLabel()
         Me.ApplyButton = New Button()
         Me.ExportLabel = New Label()
         Me.HintLabel = New Label()
-        Me.LanguageComboBox = New ComboBox()
-        Me.ShowTipsCheckBox = New CheckBox()
+        Me.PrintButtonComboBox = New ComboBox()
+        Me.FreehandBorderCheckBox = New CheckBox()
         Me.ValueLabel = New Label()
-        Me.LimitUpDown = New NumericUpDown()
+        Me.FreehandBorderUpDown = New NumericUpDown()
         Me.AdvancedGroup = New GroupBox()
         Me.NoteLabel = New Label()
-        Me.ReadOnlyCheckBox = New CheckBox()
+        Me.MagnifierCtrlCheckBox = New CheckBox()
         Me.WarningLabel = New Label()
-        Me.ConfirmCheckBox = New CheckBox()
+        Me.MagnifierCheckBox = New CheckBox()
         Me.ThemeComboBox = New ComboBox()
-        Me.PreviewPanel = New Panel()
+        Me.FreehandBackgroundPanel = New Panel()
         Me.FirstCaptionLabel = New Label()
         Me.SecondCaptionLabel = New Label()
         Me.ThirdCaptionLabel = New Label()
-        Me.SizeComboBox = New ComboBox()
+        Me.SprintButtonComboBox = New ComboBox()
         Me.WaitTimeUpDown = New NumericUpDown()
         Me.SmoothingUpDown = New NumericUpDown()
         Me.DateTransparencyUpDown = New NumericUpDown()
@@ -213,23 +213,23 @@ Partial Public NotInheritable Class OptionsForm
         Me.FileFormatComboBox.Items.AddRange(New Object() {"PNG", "JPG", "GIF", "BMP", "TIFF"})
         Me.RubberQualityComboBox.Items.AddRange(New Object() {"1", "2", "3", "4", "5", "6", "7"})
         Me.AutoSaveDateComboBox.Items.AddRange(New Object() {"", "-jmm", "-jjj", "-ttm", "-mmt", "-jjm", "-mmj"})
-        Me.PrimaryComboBox.Items.AddRange(New Object() {"1", "2", "3", "4", "5", "6"})
-        Me.SecondaryComboBox.Items.AddRange(New Object() {"1", "2", "3"})
-        Me.TertiaryComboBox.Items.AddRange(New Object() {"1", "2", "3"})
+        Me.DateFormatComboBox.Items.AddRange(New Object() {"1", "2", "3", "4", "5", "6"})
+        Me.ViewModeComboBox.Items.AddRange(New Object() {"1", "2", "3"})
+        Me.PreviewModeComboBox.Items.AddRange(New Object() {"1", "2", "3"})
         Me.ShowSizeComboBox.Items.AddRange(New Object() {"0", "1", "2"})
-        Me.LanguageComboBox.Items.AddRange(New Object() {"0", "1", "2", "3", "4"})
-        Me.SizeComboBox.Items.AddRange(Me.LanguageComboBox.Items.Cast(Of Object).ToArray())
-        For Each box As ComboBox In {Me.FileFormatComboBox, Me.RubberQualityComboBox, Me.AutoSaveDateComboBox, Me.PrimaryComboBox, Me.SecondaryComboBox, Me.TertiaryComboBox, Me.ShowSizeComboBox, Me.LanguageComboBox, Me.SizeComboBox}
+        Me.PrintButtonComboBox.Items.AddRange(New Object() {"0", "1", "2", "3", "4"})
+        Me.SprintButtonComboBox.Items.AddRange(Me.PrintButtonComboBox.Items.Cast(Of Object).ToArray())
+        For Each box As ComboBox In {Me.FileFormatComboBox, Me.RubberQualityComboBox, Me.AutoSaveDateComboBox, Me.DateFormatComboBox, Me.ViewModeComboBox, Me.PreviewModeComboBox, Me.ShowSizeComboBox, Me.PrintButtonComboBox, Me.SprintButtonComboBox}
             box.DropDownStyle = ComboBoxStyle.DropDownList
         Next
         Me.WaitTimeUpDown.Maximum = 1000
         Me.SmoothingUpDown.Maximum = 250
-        Me.LimitUpDown.Maximum = 100
+        Me.FreehandBorderUpDown.Maximum = 100
         Me.DateColorPanel1.BorderStyle = BorderStyle.FixedSingle
         Me.DateColorPanel2.BorderStyle = BorderStyle.FixedSingle
-        Me.PreviewPanel.BorderStyle = BorderStyle.FixedSingle
+        Me.FreehandBackgroundPanel.BorderStyle = BorderStyle.FixedSingle
         Me.AutoSaveFolderTextBox.ReadOnly = True
-        Me.PathTextBox.ReadOnly = True
+        Me.StandardDirTextBox.ReadOnly = True
         Me.AnimationTimer.Interval = 10
         '
         ' Layout: one row per control; the general options left of the collapsed width 531, the
@@ -242,16 +242,16 @@ Partial Public NotInheritable Class OptionsForm
             {Me.AutoSaveCheckBox, "Automatisch speichern"}, {Me.NoTaskCheckBox, "Ohne Taskleiste"},
             {Me.AutoSaveFolderTextBox, "Ordner"}, {Me.FilePrefixTextBox, "Dateiname vor"}, {Me.FileSuffixTextBox, "Dateiname nach"},
             {Me.AutoSaveDateComboBox, "Datum im Namen"}, {Me.ShowDateCheckBox, "Datum anzeigen"},
-            {Me.DateColorPanel1, Me.DateColorLink1}, {Me.DateColorPanel2, Me.SupportLinkLabel},
-            {Me.DateTransparencyUpDown, "Transparenz"}, {Me.PrimaryComboBox, "Datumsformat"},
+            {Me.DateColorPanel1, Me.DateColorLink1}, {Me.DateColorPanel2, Me.DateColorLink2},
+            {Me.DateTransparencyUpDown, "Transparenz"}, {Me.DateFormatComboBox, "Datumsformat"},
             {Me.ShowErrorCheckBox, "Fehler anzeigen"}, {Me.VersionErrorCheckBox, "Versionsfehler anzeigen"},
             {Me.NoMessageVersionTextBox, "Keine Meldung für Version"}, {Me.RubberQualityComboBox, "Radierer-Qualität"},
-            {Me.TitleTextBox, "Meldung"}, {Me.OnlineFileButton, Me.FileLinkLabel},
-            {Me.SecondaryComboBox, "Ansicht"}, {Me.LanguageComboBox, "Druck-Taste"}, {Me.SizeComboBox, "Umschalt + Druck-Taste"},
-            {Me.OneScreenCheckBox, "Nur ein Bildschirm"}, {Me.VisibleCheckBox, "Klein zoomen"}, {Me.TertiaryComboBox, "Vorschau"},
-            {Me.AutoStartCheckBox, "Eigener Standardordner"}, {Me.PathTextBox, "Standardordner"},
-            {Me.ConfirmCheckBox, "Lupe anzeigen"}, {Me.ReadOnlyCheckBox, "Lupe mit Strg"}, {Me.ShowSizeComboBox, "Größe anzeigen"},
-            {Me.ShowTipsCheckBox, "Freihand-Rand anzeigen"}, {Me.LimitUpDown, "Freihand-Rand"}, {Me.PreviewPanel, "Freihand-Hintergrund"},
+            {Me.MessageTextBox, "Meldung"}, {Me.OnlineFileButton, Me.FileLinkLabel},
+            {Me.ViewModeComboBox, "Ansicht"}, {Me.PrintButtonComboBox, "Druck-Taste"}, {Me.SprintButtonComboBox, "Umschalt + Druck-Taste"},
+            {Me.OneScreenCheckBox, "Nur ein Bildschirm"}, {Me.ZoomSmallCheckBox, "Klein zoomen"}, {Me.PreviewModeComboBox, "Vorschau"},
+            {Me.StandardDirCheckBox, "Eigener Standardordner"}, {Me.StandardDirTextBox, "Standardordner"},
+            {Me.MagnifierCheckBox, "Lupe anzeigen"}, {Me.MagnifierCtrlCheckBox, "Lupe mit Strg"}, {Me.ShowSizeComboBox, "Größe anzeigen"},
+            {Me.FreehandBorderCheckBox, "Freihand-Rand anzeigen"}, {Me.FreehandBorderUpDown, "Freihand-Rand"}, {Me.FreehandBackgroundPanel, "Freihand-Hintergrund"},
             {Me.FourthOptionRadio, "Datum oben links"}, {Me.ThirdOptionRadio, "Datum oben rechts"}, {Me.SecondOptionRadio, "Datum unten links"},
             {Me.FirstOptionRadio, "Datum unten rechts"}, {Me.FifthOptionRadio, "Datum Mitte"}}
         For row As Integer = 0 To rows.GetUpperBound(0)
@@ -272,7 +272,7 @@ Partial Public NotInheritable Class OptionsForm
         Next
         Me.FileLinkLabel.Text = "  &ändern..."
         Me.DateColorLink1.Text = "Datumsfarbe"
-        Me.SupportLinkLabel.Text = "Datumshintergrund"
+        Me.DateColorLink2.Text = "Datumshintergrund"
         Me.OkButton.Text = "OK"
         Me.CancelButton.Text = "Abbrechen"
         Me.ApplyButton.Text = "Übernehmen"
@@ -308,39 +308,39 @@ Partial Public NotInheritable Class OptionsForm
         AddHandler Me.OnlineFileButton.Click, AddressOf OnOnlineToggleClick
         AddHandler Me.ShowDateCheckBox.CheckedChanged, AddressOf OnShowDateChanged
         AddHandler Me.DateColorLink1.LinkClicked, AddressOf OnDateColorLinkClicked
-        AddHandler Me.SupportLinkLabel.LinkClicked, AddressOf OnBackgroundColorLinkClicked
-        AddHandler Me.AutoStartCheckBox.CheckedChanged, AddressOf OnStandardDirToggled
-        AddHandler Me.PathTextBox.Click, AddressOf OnStandardDirBrowseClick
-        AddHandler Me.PreviewPanel.Click, AddressOf OnBackgroundColorClick
+        AddHandler Me.DateColorLink2.LinkClicked, AddressOf OnBackgroundColorLinkClicked
+        AddHandler Me.StandardDirCheckBox.CheckedChanged, AddressOf OnStandardDirToggled
+        AddHandler Me.StandardDirTextBox.Click, AddressOf OnStandardDirBrowseClick
+        AddHandler Me.FreehandBackgroundPanel.Click, AddressOf OnBackgroundColorClick
         AddHandler Me.WaitTimeUpDown.ValueChanged, AddressOf OnWaitTimeChanged
         AddHandler Me.CopyClipboardCheckBox.CheckedChanged, AddressOf OnClipboardChanged
         AddHandler Me.FileFormatComboBox.SelectedIndexChanged, AddressOf OnFileFormatChanged
         AddHandler Me.AutoSaveDateComboBox.SelectedIndexChanged, AddressOf OnAutoSaveOptionChanged
         AddHandler Me.RubberQualityComboBox.SelectedIndexChanged, AddressOf OnRubberChanged
-        AddHandler Me.SecondaryComboBox.SelectedIndexChanged, AddressOf OnViewModeChanged
-        AddHandler Me.LanguageComboBox.SelectedIndexChanged, AddressOf OnPrintButtonChanged
-        AddHandler Me.SizeComboBox.SelectedIndexChanged, AddressOf OnPrintButtonChanged
+        AddHandler Me.ViewModeComboBox.SelectedIndexChanged, AddressOf OnViewModeChanged
+        AddHandler Me.PrintButtonComboBox.SelectedIndexChanged, AddressOf OnPrintButtonChanged
+        AddHandler Me.SprintButtonComboBox.SelectedIndexChanged, AddressOf OnPrintButtonChanged
         AddHandler Me.SmoothingUpDown.ValueChanged, AddressOf OnDelayChanged
-        AddHandler Me.PrimaryComboBox.SelectedIndexChanged, AddressOf OnDateFormatChanged
+        AddHandler Me.DateFormatComboBox.SelectedIndexChanged, AddressOf OnDateFormatChanged
         AddHandler Me.DateTransparencyUpDown.ValueChanged, AddressOf OnDateTransparencyChanged
         For Each radio As RadioButton In {Me.FirstOptionRadio, Me.SecondOptionRadio, Me.ThirdOptionRadio, Me.FourthOptionRadio, Me.FifthOptionRadio}
             AddHandler radio.CheckedChanged, AddressOf OnDatePositionChanged
         Next
         AddHandler Me.ShowErrorCheckBox.CheckedChanged, AddressOf OnShowErrorChanged
         AddHandler Me.VersionErrorCheckBox.CheckedChanged, AddressOf OnVersionErrorChanged
-        AddHandler Me.VisibleCheckBox.CheckedChanged, AddressOf OnZoomChanged
+        AddHandler Me.ZoomSmallCheckBox.CheckedChanged, AddressOf OnZoomChanged
         AddHandler Me.OneScreenCheckBox.CheckedChanged, AddressOf OnScreenChanged
         AddHandler Me.ShowSizeComboBox.SelectedIndexChanged, AddressOf OnSizeChanged
-        AddHandler Me.ConfirmCheckBox.CheckedChanged, AddressOf OnMagnifierChanged
-        AddHandler Me.ShowTipsCheckBox.CheckedChanged, AddressOf OnRandomChanged
-        AddHandler Me.PreviewPanel.BackColorChanged, AddressOf OnBackgroundChanged
-        AddHandler Me.PathTextBox.TextChanged, AddressOf OnStandardDirChanged
-        AddHandler Me.TertiaryComboBox.SelectedIndexChanged, AddressOf OnPreviewModeChanged
+        AddHandler Me.MagnifierCheckBox.CheckedChanged, AddressOf OnMagnifierChanged
+        AddHandler Me.FreehandBorderCheckBox.CheckedChanged, AddressOf OnRandomChanged
+        AddHandler Me.FreehandBackgroundPanel.BackColorChanged, AddressOf OnBackgroundChanged
+        AddHandler Me.StandardDirTextBox.TextChanged, AddressOf OnStandardDirChanged
+        AddHandler Me.PreviewModeComboBox.SelectedIndexChanged, AddressOf OnPreviewModeChanged
         AddHandler Me.FreehandSmoothCheckBox.CheckedChanged, AddressOf OnFormatChanged
         AddHandler Me.FreehandPreviewCheckBox.CheckedChanged, AddressOf OnSaveModeChanged
-        AddHandler Me.LimitUpDown.ValueChanged, AddressOf OnTimerChanged
-        AddHandler Me.ReadOnlyCheckBox.CheckedChanged, AddressOf OnTooltipChanged
-        AddHandler Me.TitleTextBox.TextChanged, AddressOf OnHelpTextChanged
+        AddHandler Me.FreehandBorderUpDown.ValueChanged, AddressOf OnTimerChanged
+        AddHandler Me.MagnifierCtrlCheckBox.CheckedChanged, AddressOf OnTooltipChanged
+        AddHandler Me.MessageTextBox.TextChanged, AddressOf OnHelpTextChanged
         AddHandler Me.NoMessageVersionTextBox.TextChanged, AddressOf OnAboutChanged
         AddHandler Me.AutoSaveFolderTextBox.TextChanged, AddressOf OnStartupChanged
         AddHandler Me.FilePrefixTextBox.TextChanged, AddressOf OnPrefixChanged

@@ -46,30 +46,30 @@ Partial Public Class OptionsForm
                 rb = FirstOptionRadio
         End Select
         rb.Checked = True
-        PrimaryComboBox.SelectedIndex = my.dateformat
+        DateFormatComboBox.SelectedIndex = my.dateformat
         ShowErrorCheckBox.Checked = my.showerror
         VersionErrorCheckBox.Checked = my.versionerror
         NoMessageVersionTextBox.Text = my.nomsgver
         RubberQualityComboBox.SelectedIndex = my.standardrubberq - 1
-        TitleTextBox.Text = my.varmsg
+        MessageTextBox.Text = my.varmsg
         UpdateOnlineState(my.online)
         ' Erweitert 
-        SecondaryComboBox.SelectedIndex = my.viewmode
-        LanguageComboBox.SelectedIndex = my.printbutton
-        SizeComboBox.SelectedIndex = my.sprintbutton
+        ViewModeComboBox.SelectedIndex = my.viewmode
+        PrintButtonComboBox.SelectedIndex = my.printbutton
+        SprintButtonComboBox.SelectedIndex = my.sprintbutton
         OneScreenCheckBox.Checked = my.onescreen
         OneScreenCheckBox.Enabled = Screen.AllScreens.Length > 1
-        VisibleCheckBox.Checked = my.zoomsmall
-        TertiaryComboBox.SelectedIndex = my.prevmode
+        ZoomSmallCheckBox.Checked = my.zoomsmall
+        PreviewModeComboBox.SelectedIndex = my.prevmode
         Dim str = my.standarddir
-        AutoStartCheckBox.Checked = str <> "%D"
-        PathTextBox.Text = CStr(IIf(str = "%D", "Bilder", str))
-        ConfirmCheckBox.Checked = my.showmglass
-        ShowTipsCheckBox.Checked = my.fhshowrand
-        LimitUpDown.Value = my.fhrand
-        ReadOnlyCheckBox.Checked = my.strgglass
+        StandardDirCheckBox.Checked = str <> "%D"
+        StandardDirTextBox.Text = CStr(IIf(str = "%D", "Bilder", str))
+        MagnifierCheckBox.Checked = my.showmglass
+        FreehandBorderCheckBox.Checked = my.fhshowrand
+        FreehandBorderUpDown.Value = my.fhrand
+        MagnifierCtrlCheckBox.Checked = my.strgglass
         ShowSizeComboBox.SelectedIndex = my.showsize
-        PreviewPanel.BackColor = my.fhbackground
+        FreehandBackgroundPanel.BackColor = my.fhbackground
         _isLoaded = True
     End Sub
 
@@ -130,7 +130,7 @@ Partial Public Class OptionsForm
             End If
 
             .standardrubberq = RubberQualityComboBox.SelectedIndex + 1
-            .varmsg = TitleTextBox.Text
+            .varmsg = MessageTextBox.Text
 
             .online = _isOnline
 
@@ -139,29 +139,29 @@ Partial Public Class OptionsForm
             .datetransp = CInt(DateTransparencyUpDown.Value)
 
             .datepos = If(FourthOptionRadio.Checked, 0, If(ThirdOptionRadio.Checked, 1, If(SecondOptionRadio.Checked, 2, If(FirstOptionRadio.Checked, 3, 4))))
-            .dateformat = PrimaryComboBox.SelectedIndex
+            .dateformat = DateFormatComboBox.SelectedIndex
 
             ' Erweiterte Einstellungen 
-            .viewmode = SecondaryComboBox.SelectedIndex
-            .printbutton = LanguageComboBox.SelectedIndex
-            .sprintbutton = SizeComboBox.SelectedIndex
-            PrintScreenHook.SetEnabled(LanguageComboBox.SelectedIndex > 0 Or SizeComboBox.SelectedIndex > 0)
+            .viewmode = ViewModeComboBox.SelectedIndex
+            .printbutton = PrintButtonComboBox.SelectedIndex
+            .sprintbutton = SprintButtonComboBox.SelectedIndex
+            PrintScreenHook.SetEnabled(PrintButtonComboBox.SelectedIndex > 0 Or SprintButtonComboBox.SelectedIndex > 0)
 
-            .zoomsmall = VisibleCheckBox.Checked
+            .zoomsmall = ZoomSmallCheckBox.Checked
             .onescreen = OneScreenCheckBox.Checked
 
-            .prevmode = TertiaryComboBox.SelectedIndex
+            .prevmode = PreviewModeComboBox.SelectedIndex
 
-            .standarddir = CStr(IIf(AutoStartCheckBox.Checked, PathTextBox.Text, "%D"))
+            .standarddir = CStr(IIf(StandardDirCheckBox.Checked, StandardDirTextBox.Text, "%D"))
 
-            .showmglass = ConfirmCheckBox.Checked
+            .showmglass = MagnifierCheckBox.Checked
 
-            .fhshowrand = ShowTipsCheckBox.Checked
-            .fhrand = CInt(LimitUpDown.Value)
+            .fhshowrand = FreehandBorderCheckBox.Checked
+            .fhrand = CInt(FreehandBorderUpDown.Value)
 
-            .strgglass = ReadOnlyCheckBox.Checked
+            .strgglass = MagnifierCtrlCheckBox.Checked
             .showsize = ShowSizeComboBox.SelectedIndex
-            .fhbackground = PreviewPanel.BackColor
+            .fhbackground = FreehandBackgroundPanel.BackColor
 
             .Save()
             _isSaved = True
@@ -271,7 +271,7 @@ Partial Public Class OptionsForm
 
         If FolderDialog.ShowDialog = DialogResult.OK Then
             AutoSaveFolderTextBox.Text = FolderDialog.SelectedPath + CStr(IIf(FolderDialog.SelectedPath.EndsWith("\"), String.Empty, "\"))
-            If PathTextBox.Enabled And PathTextBox.Text = "Bilder" Then PathTextBox.Text = AutoSaveFolderTextBox.Text
+            If StandardDirTextBox.Enabled And StandardDirTextBox.Text = "Bilder" Then StandardDirTextBox.Text = AutoSaveFolderTextBox.Text
         End If
 
     End Sub
@@ -376,10 +376,10 @@ Partial Public Class OptionsForm
 
     Private Sub OnStandardDirToggled(ByVal sender As Object, ByVal e As EventArgs)
         MarkChanged()
-        PathTextBox.Enabled = AutoStartCheckBox.Checked
+        StandardDirTextBox.Enabled = StandardDirCheckBox.Checked
 
-        With PathTextBox
-            If AutoStartCheckBox.Checked Then
+        With StandardDirTextBox
+            If StandardDirCheckBox.Checked Then
                 .Tag = .Text
                 .Text = "Bilder"
             Else
@@ -391,7 +391,7 @@ Partial Public Class OptionsForm
 
     Private Sub OnStandardDirBrowseClick(ByVal sender As Object, ByVal e As EventArgs)
         If FolderDialog.ShowDialog = DialogResult.OK Then
-            PathTextBox.Text = FolderDialog.SelectedPath + CStr(IIf(FolderDialog.SelectedPath.EndsWith("\"), String.Empty, "\"))
+            StandardDirTextBox.Text = FolderDialog.SelectedPath + CStr(IIf(FolderDialog.SelectedPath.EndsWith("\"), String.Empty, "\"))
         End If
     End Sub
 
@@ -432,9 +432,9 @@ Partial Public Class OptionsForm
     End Sub
 
     Private Sub OnBackgroundColorClick(ByVal sender As Object, ByVal e As EventArgs)
-        ColorPicker.Color = PreviewPanel.BackColor
+        ColorPicker.Color = FreehandBackgroundPanel.BackColor
         If ColorPicker.ShowDialog <> DialogResult.OK Then Exit Sub
-        PreviewPanel.BackColor = ColorPicker.Color
+        FreehandBackgroundPanel.BackColor = ColorPicker.Color
         MarkChanged()
     End Sub
 

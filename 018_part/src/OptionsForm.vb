@@ -8,41 +8,41 @@ Partial Public NotInheritable Class OptionsForm
     Friend WithEvents ThirdOptionRadio As RadioButton
     Friend WithEvents FourthOptionRadio As RadioButton
     Friend WithEvents FifthOptionRadio As RadioButton
-    Friend WithEvents PrimaryComboBox As ComboBox
+    Friend WithEvents DateFormatComboBox As ComboBox
     Friend WithEvents OptionsGroup As GroupBox
     Friend WithEvents PrimaryLabel As Label
-    Friend WithEvents SecondaryComboBox As ComboBox
+    Friend WithEvents ViewModeComboBox As ComboBox
     Friend WithEvents SecondaryLabel As Label
-    Friend WithEvents TitleTextBox As TextBox
+    Friend WithEvents MessageTextBox As TextBox
     Friend WithEvents EnableCheckBox As CheckBox
-    Friend WithEvents VisibleCheckBox As CheckBox
+    Friend WithEvents ZoomSmallCheckBox As CheckBox
     Friend WithEvents TitleLabel As Label
     Friend WithEvents DescriptionLabel As Label
-    Friend WithEvents TertiaryComboBox As ComboBox
-    Friend WithEvents PathTextBox As TextBox
-    Friend WithEvents AutoStartCheckBox As CheckBox
+    Friend WithEvents PreviewModeComboBox As ComboBox
+    Friend WithEvents StandardDirTextBox As TextBox
+    Friend WithEvents StandardDirCheckBox As CheckBox
     Friend WithEvents OkButton As Button
     Friend Shadows WithEvents CancelButton As Button
     Friend WithEvents HelpLinkLabel As LinkLabel
-    Friend WithEvents SupportLinkLabel As LinkLabel
+    Friend WithEvents DateColorLink2 As LinkLabel
     Friend WithEvents ApplyButton As Button
     Friend WithEvents ExportLabel As Label
     Friend WithEvents HintLabel As Label
-    Friend WithEvents LanguageComboBox As ComboBox
-    Friend WithEvents ShowTipsCheckBox As CheckBox
+    Friend WithEvents PrintButtonComboBox As ComboBox
+    Friend WithEvents FreehandBorderCheckBox As CheckBox
     Friend WithEvents ValueLabel As Label
-    Friend WithEvents LimitUpDown As NumericUpDown
+    Friend WithEvents FreehandBorderUpDown As NumericUpDown
     Friend WithEvents AdvancedGroup As GroupBox
     Friend WithEvents NoteLabel As Label
-    Friend WithEvents ReadOnlyCheckBox As CheckBox
+    Friend WithEvents MagnifierCtrlCheckBox As CheckBox
     Friend WithEvents WarningLabel As Label
-    Friend WithEvents ConfirmCheckBox As CheckBox
+    Friend WithEvents MagnifierCheckBox As CheckBox
     Friend WithEvents ThemeComboBox As ComboBox
-    Friend WithEvents PreviewPanel As Panel
+    Friend WithEvents FreehandBackgroundPanel As Panel
     Friend WithEvents FirstCaptionLabel As Label
     Friend WithEvents SecondCaptionLabel As Label
     Friend WithEvents ThirdCaptionLabel As Label
-    Friend WithEvents SizeComboBox As ComboBox
+    Friend WithEvents SprintButtonComboBox As ComboBox
 
     Private Sub OnFormLoad(sender As Object, e As EventArgs) Handles MyBase.Load
         _collapsedWidth = 531
