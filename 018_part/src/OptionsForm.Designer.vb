@@ -293,7 +293,7 @@ Partial Public NotInheritable Class OptionsForm
         '
         AddHandler Me.OkButton.Click, AddressOf OnOkButtonClick
         AddHandler Me.CancelButton.Click, AddressOf OnCancelButtonClick
-        AddHandler Me.ApplyButton.Click, AddressOf OnQuitClick
+        AddHandler Me.ApplyButton.Click, AddressOf OnApplyButtonClick
         AddHandler Me.HelpLinkLabel.LinkClicked, AddressOf OnHelpButtonClick
         AddHandler Me._resetLink.LinkClicked, AddressOf OnResetLinkClicked
         AddHandler Me._aboutLink.LinkClicked, AddressOf OnShowAboutClick
@@ -304,7 +304,7 @@ Partial Public NotInheritable Class OptionsForm
         AddHandler Me.FilePrefixTextBox.Leave, AddressOf OnTextBoxLeave
         AddHandler Me.FileSuffixTextBox.Leave, AddressOf OnTextBoxLeave
         AddHandler Me.AnimationTimer.Tick, AddressOf OnAnimationTick
-        AddHandler Me.ExpandButton.Click, AddressOf OnCollapseButtonEnabled
+        AddHandler Me.ExpandButton.Click, AddressOf OnExpandButtonClick
         AddHandler Me.OnlineFileButton.Click, AddressOf OnOnlineToggleClick
         AddHandler Me.ShowDateCheckBox.CheckedChanged, AddressOf OnShowDateChanged
         AddHandler Me.DateColorLink1.LinkClicked, AddressOf OnDateColorLinkClicked
@@ -320,7 +320,7 @@ Partial Public NotInheritable Class OptionsForm
         AddHandler Me.ViewModeComboBox.SelectedIndexChanged, AddressOf OnViewModeChanged
         AddHandler Me.PrintButtonComboBox.SelectedIndexChanged, AddressOf OnPrintButtonChanged
         AddHandler Me.SprintButtonComboBox.SelectedIndexChanged, AddressOf OnPrintButtonChanged
-        AddHandler Me.SmoothingUpDown.ValueChanged, AddressOf OnDelayChanged
+        AddHandler Me.SmoothingUpDown.ValueChanged, AddressOf OnSmoothingChanged
         AddHandler Me.DateFormatComboBox.SelectedIndexChanged, AddressOf OnDateFormatChanged
         AddHandler Me.DateTransparencyUpDown.ValueChanged, AddressOf OnDateTransparencyChanged
         For Each radio As RadioButton In {Me.FirstOptionRadio, Me.SecondOptionRadio, Me.ThirdOptionRadio, Me.FourthOptionRadio, Me.FifthOptionRadio}
@@ -330,19 +330,19 @@ Partial Public NotInheritable Class OptionsForm
         AddHandler Me.VersionErrorCheckBox.CheckedChanged, AddressOf OnVersionErrorChanged
         AddHandler Me.ZoomSmallCheckBox.CheckedChanged, AddressOf OnZoomChanged
         AddHandler Me.OneScreenCheckBox.CheckedChanged, AddressOf OnScreenChanged
-        AddHandler Me.ShowSizeComboBox.SelectedIndexChanged, AddressOf OnSizeChanged
+        AddHandler Me.ShowSizeComboBox.SelectedIndexChanged, AddressOf OnShowSizeChanged
         AddHandler Me.MagnifierCheckBox.CheckedChanged, AddressOf OnMagnifierChanged
-        AddHandler Me.FreehandBorderCheckBox.CheckedChanged, AddressOf OnRandomChanged
+        AddHandler Me.FreehandBorderCheckBox.CheckedChanged, AddressOf OnFreehandBorderShownChanged
         AddHandler Me.FreehandBackgroundPanel.BackColorChanged, AddressOf OnBackgroundChanged
         AddHandler Me.StandardDirTextBox.TextChanged, AddressOf OnStandardDirChanged
         AddHandler Me.PreviewModeComboBox.SelectedIndexChanged, AddressOf OnPreviewModeChanged
-        AddHandler Me.FreehandSmoothCheckBox.CheckedChanged, AddressOf OnFormatChanged
-        AddHandler Me.FreehandPreviewCheckBox.CheckedChanged, AddressOf OnSaveModeChanged
-        AddHandler Me.FreehandBorderUpDown.ValueChanged, AddressOf OnTimerChanged
-        AddHandler Me.MagnifierCtrlCheckBox.CheckedChanged, AddressOf OnTooltipChanged
-        AddHandler Me.MessageTextBox.TextChanged, AddressOf OnHelpTextChanged
-        AddHandler Me.NoMessageVersionTextBox.TextChanged, AddressOf OnAboutChanged
-        AddHandler Me.AutoSaveFolderTextBox.TextChanged, AddressOf OnStartupChanged
+        AddHandler Me.FreehandSmoothCheckBox.CheckedChanged, AddressOf OnFreehandSmoothChanged
+        AddHandler Me.FreehandPreviewCheckBox.CheckedChanged, AddressOf OnFreehandPreviewChanged
+        AddHandler Me.FreehandBorderUpDown.ValueChanged, AddressOf OnFreehandBorderWidthChanged
+        AddHandler Me.MagnifierCtrlCheckBox.CheckedChanged, AddressOf OnMagnifierCtrlChanged
+        AddHandler Me.MessageTextBox.TextChanged, AddressOf OnMessageChanged
+        AddHandler Me.NoMessageVersionTextBox.TextChanged, AddressOf OnNoMessageVersionChanged
+        AddHandler Me.AutoSaveFolderTextBox.TextChanged, AddressOf OnAutoSaveFolderChanged
         AddHandler Me.FilePrefixTextBox.TextChanged, AddressOf OnPrefixChanged
         AddHandler Me.FileSuffixTextBox.TextChanged, AddressOf OnSuffixChanged
         '

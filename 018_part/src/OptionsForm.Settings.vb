@@ -338,7 +338,7 @@ Partial Public Class OptionsForm
 
     End Sub
 
-    Private Sub OnCollapseButtonEnabled(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnExpandButtonClick(ByVal sender As Object, ByVal e As EventArgs)
         AnimationTimer.Enabled = True
     End Sub
 
@@ -410,7 +410,7 @@ Partial Public Class OptionsForm
         Me.Enabled = False
     End Sub
 
-    Private Sub OnQuitClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnApplyButtonClick(ByVal sender As Object, ByVal e As EventArgs)
         Call SaveSettings()
     End Sub
 
@@ -513,7 +513,7 @@ Partial Public Class OptionsForm
         MarkChanged()
     End Sub
 
-    Private Overloads Sub OnSizeChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnShowSizeChanged(ByVal sender As Object, ByVal e As EventArgs)
         MarkChanged()
     End Sub
 
@@ -521,7 +521,7 @@ Partial Public Class OptionsForm
         MarkChanged()
     End Sub
 
-    Private Sub OnRandomChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnFreehandBorderShownChanged(ByVal sender As Object, ByVal e As EventArgs)
         MarkChanged()
     End Sub
 
@@ -533,7 +533,7 @@ Partial Public Class OptionsForm
         MarkChanged()
     End Sub
 
-    Private Sub OnFormatChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnFreehandSmoothChanged(ByVal sender As Object, ByVal e As EventArgs)
         MarkChanged()
     End Sub
 
@@ -541,23 +541,23 @@ Partial Public Class OptionsForm
         MarkChanged()
     End Sub
 
-    Private Sub OnSaveModeChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnFreehandPreviewChanged(ByVal sender As Object, ByVal e As EventArgs)
         MarkChanged()
     End Sub
 
-    Private Sub OnTooltipChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnMagnifierCtrlChanged(ByVal sender As Object, ByVal e As EventArgs)
         MarkChanged()
     End Sub
 
-    Private Sub OnHelpTextChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnMessageChanged(ByVal sender As Object, ByVal e As EventArgs)
         MarkChanged()
     End Sub
 
-    Private Sub OnAboutChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnNoMessageVersionChanged(ByVal sender As Object, ByVal e As EventArgs)
         MarkChanged()
     End Sub
 
-    Private Sub OnStartupChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnAutoSaveFolderChanged(ByVal sender As Object, ByVal e As EventArgs)
         MarkChanged()
     End Sub
 
@@ -569,11 +569,11 @@ Partial Public Class OptionsForm
         MarkChanged()
     End Sub
 
-    Private Sub OnTimerChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnFreehandBorderWidthChanged(ByVal sender As Object, ByVal e As EventArgs)
         MarkChanged()
     End Sub
 
-    Private Sub OnDelayChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnSmoothingChanged(ByVal sender As Object, ByVal e As EventArgs)
         MarkChanged()
     End Sub
 
