@@ -61,9 +61,9 @@ Partial Public Class OptionsForm
         OneScreenCheckBox.Enabled = Screen.AllScreens.Length > 1
         ZoomSmallCheckBox.Checked = my.zoomsmall
         PreviewModeComboBox.SelectedIndex = my.prevmode
-        Dim str = my.standarddir
-        StandardDirCheckBox.Checked = str <> "%D"
-        StandardDirTextBox.Text = CStr(IIf(str = "%D", "Bilder", str))
+        Dim standardDir = my.standarddir
+        StandardDirCheckBox.Checked = standardDir <> "%D"
+        StandardDirTextBox.Text = CStr(IIf(standardDir = "%D", "Bilder", standardDir))
         MagnifierCheckBox.Checked = my.showmglass
         FreehandBorderCheckBox.Checked = my.fhshowrand
         FreehandBorderUpDown.Value = my.fhrand
@@ -124,9 +124,9 @@ Partial Public Class OptionsForm
             .versionerror = VersionErrorCheckBox.Checked
             .showerror = ShowErrorCheckBox.Checked
 
-            Dim nv = NoMessageVersionTextBox.Text.Replace(","c, "."c)
-            If nv.Length = 7 Then
-                .nomsgver = nv
+            Dim version = NoMessageVersionTextBox.Text.Replace(","c, "."c)
+            If version.Length = 7 Then
+                .nomsgver = version
             End If
 
             .standardrubberq = RubberQualityComboBox.SelectedIndex + 1
@@ -325,13 +325,13 @@ Partial Public Class OptionsForm
             End If
         End If
 
-        Dim u = CInt((Environment.TickCount - _lastTickCount) / 5)
-        If u <= 0 Then u = 1
+        Dim ticks = CInt((Environment.TickCount - _lastTickCount) / 5)
+        If ticks <= 0 Then ticks = 1
 
         If _animationElapsed = -1 Then
             _animationElapsed = 0
         Else
-            _animationElapsed += u
+            _animationElapsed += ticks
         End If
 
         _lastTickCount = Environment.TickCount
@@ -361,16 +361,16 @@ Partial Public Class OptionsForm
 
     Private Sub OnColorLinkClicked(ByVal sender As LinkLabel, ByVal e As LinkLabelLinkClickedEventArgs)
 
-        Dim p = CType(IIf(sender.Name = DateColorLink1.Name, DateColorPanel1, DateColorPanel2), Panel)
+        Dim colorPanel = CType(IIf(sender.Name = DateColorLink1.Name, DateColorPanel1, DateColorPanel2), Panel)
 
-        ColorPicker.Color = p.BackColor
+        ColorPicker.Color = colorPanel.BackColor
         If ColorPicker.ShowDialog <> DialogResult.OK Then Exit Sub
 
-        If ColorPicker.Color = p.BackColor Then Exit Sub
+        If ColorPicker.Color = colorPanel.BackColor Then Exit Sub
 
         Call MarkChanged()
 
-        p.BackColor = ColorPicker.Color
+        colorPanel.BackColor = ColorPicker.Color
 
     End Sub
 
