@@ -5,7 +5,7 @@ Friend Module CurrentView
 
     Public ReadOnly Property UserCtl As Control
         Get
-            Return MyModule.Forms.SettingsForm2.RowsPanel
+            Return My.Forms.SettingsForm2.RowsPanel
         End Get
     End Property
 

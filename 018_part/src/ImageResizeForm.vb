@@ -1,7 +1,7 @@
 Public NotInheritable Class ImageResizeForm
 	Private Sub ImageResizeForm_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
 		'Fetch current image
-		PreviewBox.Image = MyModule.Forms.EditorForm.PropPictureBox1.Image
+		PreviewBox.Image = My.Forms.EditorForm.PropPictureBox1.Image
 		Dim Img As Bitmap = PreviewBox.Image
 		'Set Control and Images Size to image size
 		PreviewBox.Size = Img.Size
@@ -143,7 +143,7 @@ Public NotInheritable Class ImageResizeForm
 
 	'Event Handlers
 	Private Sub Confirm(ByVal sender As Object, ByVal e As EventArgs) Handles OkButton.Click
-		MyModule.Forms.EditorForm.EndImageModChange(PreviewBox.Width, PreviewBox.Height, PreviewBox.Image.HorizontalResolution, PreviewBox.Image.VerticalResolution)
+		My.Forms.EditorForm.EndImageModChange(PreviewBox.Width, PreviewBox.Height, PreviewBox.Image.HorizontalResolution, PreviewBox.Image.VerticalResolution)
 		Me.Close()
 	End Sub
 	Private Sub Cancel(ByVal sender As Object, ByVal e As EventArgs) Handles CancelButton.Click

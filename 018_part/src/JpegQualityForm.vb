@@ -13,8 +13,8 @@ Partial Public NotInheritable Class JpegQualityForm
         SettingsAccessor.Settings.Save()
         ' An open projects window gets the new quality at once; otherwise only the saved setting
         ' carries it.
-        If MyModule.Forms.ThisProjects.Visible Then
-            MyModule.Forms.ThisProjects.SetJpegQuality(Me.QualityTrack.Value)
+        If My.Forms.ThisProjects.Visible Then
+            My.Forms.ThisProjects.SetJpegQuality(Me.QualityTrack.Value)
         End If
         Close()
     End Sub

@@ -20,13 +20,13 @@ Public NotInheritable Class MainWindow
     Public forme_interne As Size = SystemInformation.VirtualScreen.Size
     Public zone_entiere As Point = SystemInformation.VirtualScreen.Location
     ' The rectangle overlay is the capture dialog OptionsDialog opens.
-    Public CaptureDialog As Form = MyModule.Forms.ScreenCaptureOverlay
+    Public CaptureDialog As Form = My.Forms.ScreenCaptureOverlay
 
     Private Sub MainWindow_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ConfigFormLoader.InitializeSchema()
         UpdateManager.EnsureDataFile(False)
         PrintScreenHook.SetEnabled(SettingsAccessor.Settings.printbutton > 0 Or SettingsAccessor.Settings.sprintbutton > 0)
-        MyModule.Forms.CTray.Show()
+        My.Forms.CTray.Show()
     End Sub
 
 End Class

@@ -6,9 +6,9 @@ Public NotInheritable Class OptionsDialog
 
     Private Sub ConfigureButton_Click(sender As Object, e As EventArgs) Handles ConfigureButton.Click
 
-        MyModule.Forms.MainWindow.CaptureMode = 1
-        MyModule.Forms.MainWindow.AnimationMode = 1
-        Dim x = MyModule.Forms.MainWindow.CaptureDialog.ShowDialog()
+        My.Forms.MainWindow.CaptureMode = 1
+        My.Forms.MainWindow.AnimationMode = 1
+        Dim x = My.Forms.MainWindow.CaptureDialog.ShowDialog()
 
         ' A cancelled capture keeps this window open, with both modes left at 1.
         If x <> DialogResult.OK Then Exit Sub
@@ -32,6 +32,6 @@ Public NotInheritable Class OptionsDialog
     ''' True.
     ''' </summary>
     Private Sub EnableCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles EnableCheckBox.CheckedChanged
-        MyModule.Forms.MainWindow.CheckSnippetBeforeProceed = Me.EnableCheckBox.Checked
+        My.Forms.MainWindow.CheckSnippetBeforeProceed = Me.EnableCheckBox.Checked
     End Sub
 End Class

@@ -198,9 +198,9 @@ Partial Public Class OptionsForm
         End If
 
         ' Immer Ausführen, falls Optionen geschlossen werden 
-        If Not e.Cancel And MyModule.Forms.MainWindow.Visible Then
-            MyModule.Forms.MainWindow.Location = _lastLocation
-            MyModule.Forms.MainWindow.Text = "Einstellungen" & IIf(_isOnline, String.Empty, ": Wichtig! Nicht-Online-Datei!!!")
+        If Not e.Cancel And My.Forms.MainWindow.Visible Then
+            My.Forms.MainWindow.Location = _lastLocation
+            My.Forms.MainWindow.Text = "Einstellungen" & IIf(_isOnline, String.Empty, ": Wichtig! Nicht-Online-Datei!!!")
         End If
 
     End Sub
@@ -221,7 +221,7 @@ Partial Public Class OptionsForm
         ' Button 
         FileLinkLabel.Text = "Dateiverknüpfung wird ge&ändert..."
         FileLinkLabel.Refresh()
-        MyModule.Forms.MainWindow.TopMost = False
+        My.Forms.MainWindow.TopMost = False
 
         Dim backupPath = UpdateManager.ActiveFilePath & ".oldsav"
 
@@ -259,7 +259,7 @@ Partial Public Class OptionsForm
         MainHelpProvider.HelpNamespace = UpdateManager.ActiveFilePath
         ' Button 
         FileLinkLabel.Text = "  &ändern..."
-        MyModule.Forms.MainWindow.TopMost = True
+        My.Forms.MainWindow.TopMost = True
     End Sub
 
     Private Sub OnAutosaveChanged(ByVal sender As Object, ByVal e As EventArgs)
@@ -406,7 +406,7 @@ Partial Public Class OptionsForm
                     Exit Sub
             End Select
         End If
-        MyModule.Forms.MainWindow.Show()
+        My.Forms.MainWindow.Show()
         Me.Enabled = False
     End Sub
 
@@ -428,7 +428,7 @@ Partial Public Class OptionsForm
     End Sub
 
     Private Sub OnShowAboutClick(ByVal sender As Object, ByVal e As EventArgs)
-        MyModule.Forms.AboutWindow.Show()
+        My.Forms.AboutWindow.Show()
     End Sub
 
     Private Sub OnBackgroundColorClick(ByVal sender As Object, ByVal e As EventArgs)

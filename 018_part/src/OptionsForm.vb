@@ -53,10 +53,10 @@ Partial Public NotInheritable Class OptionsForm
         Me.Width = _collapsedWidth
         ' The old location is saved only when the main window is visible; otherwise _lastLocation
         ' keeps its default of (0, 0).
-        If MyModule.AppWindows.MainWindow.Visible Then
-            _lastLocation = MyModule.AppWindows.MainWindow.Location
+        If My.Forms.MainWindow.Visible Then
+            _lastLocation = My.Forms.MainWindow.Location
             ' Moves the main capture window to 10 pixels from the top-left screen corner.
-            MyModule.AppWindows.MainWindow.Location = New Point(10, 10)
+            My.Forms.MainWindow.Location = New Point(10, 10)
         End If
         ' Help is pointed at whatever file UpdateManager reports as active when the dialog loads.
         OptionsHelpProvider.HelpNamespace = UpdateManager.ActiveFilePath

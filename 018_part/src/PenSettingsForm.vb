@@ -10,21 +10,21 @@ Public Class PenSettingsForm
         TransparencyInput.Value = SettingsAccessor.Settings.transp
         PenColorDialog.Color = SettingsAccessor.Settings.pencol
         ColorSwatch.BackColor = PenColorDialog.Color
-        SizeInput.Value = MyModule.Forms.EditorForm.arlength * 2
+        SizeInput.Value = My.Forms.EditorForm.arlength * 2
 
         loading = True
 
-        If MyModule.Forms.EditorForm.write Then
+        If My.Forms.EditorForm.write Then
             StyleOneRadio.Checked = True
-        ElseIf MyModule.Forms.EditorForm.arrow Then
+        ElseIf My.Forms.EditorForm.arrow Then
             StyleTwoRadio.Checked = True
-        ElseIf MyModule.Forms.EditorForm.eraser Then
+        ElseIf My.Forms.EditorForm.eraser Then
             StyleThreeRadio.Checked = True
         Else
             DefaultStyleRadio.Checked = True
         End If
 
-        Select Case MyModule.Forms.EditorForm.arpos
+        Select Case My.Forms.EditorForm.arpos
             Case 0
                 CapFlatRadio.Checked = True
             Case 1
@@ -35,7 +35,7 @@ Public Class PenSettingsForm
 
         NoteTextBox.Font = SettingsAccessor.Settings.txtfont
         NoteTextBox.ForeColor = SettingsAccessor.Settings.txtcol
-        NoteTextBox.Text = IIf(MyModule.Forms.EditorForm.txt = String.Empty, "Yazı Metni", MyModule.Forms.EditorForm.txt)
+        NoteTextBox.Text = IIf(My.Forms.EditorForm.txt = String.Empty, "Yazı Metni", My.Forms.EditorForm.txt)
 
         TextFontDialog.Font = NoteTextBox.Font
         TextFontDialog.Color = NoteTextBox.ForeColor
@@ -71,11 +71,11 @@ Public Class PenSettingsForm
 
     Private Sub RadioCheckChanged(sender As Object, e As EventArgs) Handles DefaultStyleRadio.CheckedChanged, StyleOneRadio.CheckedChanged, StyleTwoRadio.CheckedChanged
 
-        MyModule.Forms.EditorForm.write = StyleOneRadio.Checked
+        My.Forms.EditorForm.write = StyleOneRadio.Checked
 
-        MyModule.Forms.EditorForm.arrow = StyleTwoRadio.Checked
-        MyModule.Forms.EditorForm.eraser = StyleThreeRadio.Checked
-        MyModule.Forms.EditorForm.stream = DefaultStyleRadio.Checked
+        My.Forms.EditorForm.arrow = StyleTwoRadio.Checked
+        My.Forms.EditorForm.eraser = StyleThreeRadio.Checked
+        My.Forms.EditorForm.stream = DefaultStyleRadio.Checked
         CapOptionsPanel.Visible = StyleTwoRadio.Checked
 
     End Sub
@@ -89,14 +89,14 @@ Public Class PenSettingsForm
     End Sub
 
     Private Sub RadioArrowCheckChanged(sender As RadioButton, e As EventArgs) Handles CapFlatRadio.CheckedChanged, CapRoundRadio.CheckedChanged, CapNoneRadio.CheckedChanged
-        MyModule.Forms.EditorForm.arpos = CInt(sender.Tag)
+        My.Forms.EditorForm.arpos = CInt(sender.Tag)
         SizePanel.Visible = sender.Tag <> 2
 
     End Sub
 
     Private Sub ArrowLengthNum(sender As Object, e As EventArgs) Handles SizeInput.ValueChanged
         If Not loading Then Exit Sub
-        MyModule.Forms.EditorForm.arlength = SizeInput.Value / 2
+        My.Forms.EditorForm.arlength = SizeInput.Value / 2
     End Sub
 
     Private Sub TextBoxYaz_Click(ByVal sender As TextBox, ByVal e As EventArgs) Handles NoteTextBox.Click
@@ -110,7 +110,7 @@ Public Class PenSettingsForm
 
     Private Sub TextBoxEnter_KeyUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles NoteTextBox.KeyUp
         StyleOneRadio.Checked = True
-        MyModule.Forms.EditorForm.txt = NoteTextBox.Text
+        My.Forms.EditorForm.txt = NoteTextBox.Text
     End Sub
 
     Dim allowDblClk As Boolean = True

@@ -18,7 +18,7 @@ Public NotInheritable Class OverlayWindow
         CapturePictureBox.Image = picture
         ClientSize = picture.Size
         Location = scr.Location
-        MyModule.Forms.EditorForm.PropPictureBox1.Image = picture
+        My.Forms.EditorForm.PropPictureBox1.Image = picture
         Show()
     End Sub
 

@@ -81,16 +81,16 @@ Friend Module PrintScreenHook
                 ' Settings values 1 to 4 choose the action. Any other value does nothing.
                 Select Case If(shiftisdown1, SettingsAccessor.Settings.sprintbutton, SettingsAccessor.Settings.printbutton)
                     Case 1
-                        MyModule.Forms.MainWindow.Show()
+                        My.Forms.MainWindow.Show()
                     Case 2
-                        MyModule.Forms.MainWindow.Hide()
+                        My.Forms.MainWindow.Hide()
                         ' The flag is set before ajs is called so that ajs sees it.
-                        MyModule.Forms.WaitForm.IsHidingWindow = True
-                        MyModule.Forms.WaitForm.CheckForegroundWindow()
+                        My.Forms.WaitForm.IsHidingWindow = True
+                        My.Forms.WaitForm.CheckForegroundWindow()
                     Case 3
-                        MyModule.Forms.ScreenCaptureOverlay.Show()
+                        My.Forms.ScreenCaptureOverlay.Show()
                     Case 4
-                        MyModule.Forms.SnipOverlayForm.Show()
+                        My.Forms.SnipOverlayForm.Show()
                 End Select
             End If
         End If
@@ -106,15 +106,15 @@ Friend Module PrintScreenHook
         ' Names that match no case are ignored.
         Select Case actionname
             Case CallerChecker.tk(444803751)
-                MyModule.Forms.ScreenCaptureOverlay.Show()
+                My.Forms.ScreenCaptureOverlay.Show()
             Case CallerChecker.tk(444803775)
-                MyModule.Forms.SnipOverlayForm.Show()
+                My.Forms.SnipOverlayForm.Show()
             Case CallerChecker.tk(444803767)
-                MyModule.Forms.MainWindow.Show()
+                My.Forms.MainWindow.Show()
             Case CallerChecker.tk(444803663)
                 ' The flag is set before Show so the form sees it when it opens.
-                MyModule.Forms.WaitForm.DisableConfirm = True
-                MyModule.Forms.WaitForm.Show()
+                My.Forms.WaitForm.DisableConfirm = True
+                My.Forms.WaitForm.Show()
         End Select
     End Sub
 

@@ -78,51 +78,51 @@ Partial Public Class ScreenCaptureOverlay
     End Sub
 
     Private Sub ScreenCaptureOverlay_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
-        MyModule.Forms.res_frame.Close()
+        My.Forms.res_frame.Close()
         Me.Location = New Point(20000, 20000)
         Me.SetStyle(ControlStyles.AllPaintingInWmPaint Or _
                     ControlStyles.SupportsTransparentBackColor Or _
                     ControlStyles.OptimizedDoubleBuffer Or _
                     ControlStyles.UserPaint, True)
         ' These main-window flags and timers are restored in OnClosing.
-        MyModule.Forms.MainWindow.affdown = True
+        My.Forms.MainWindow.affdown = True
         SettingsAccessor.Settings.showrect = True
-        MyModule.Forms.MainWindow.mtmr2.Enabled = False
-        MyModule.Forms.MainWindow.mtmr.Enabled = True
+        My.Forms.MainWindow.mtmr2.Enabled = False
+        My.Forms.MainWindow.mtmr.Enabled = True
         ' front is only captured when the magnifier can be shown, either by setting or by holding
         ' Ctrl.
         If con_affiche_mirror Or ctrldown Then
-            front = New Bitmap(MyModule.Forms.MainWindow.forme_interne.Width, MyModule.Forms.MainWindow.forme_interne.Height)
+            front = New Bitmap(My.Forms.MainWindow.forme_interne.Width, My.Forms.MainWindow.forme_interne.Height)
             gr_front = Graphics.FromImage(front)
-            gr_front.CopyFromScreen(MyModule.Forms.MainWindow.zone_entiere.X, MyModule.Forms.MainWindow.zone_entiere.Y, 0, 0, front.Size)
+            gr_front.CopyFromScreen(My.Forms.MainWindow.zone_entiere.X, My.Forms.MainWindow.zone_entiere.Y, 0, 0, front.Size)
             img_loupe = ImageResources.GetBitmapResource28()
         End If
-        Me.Size = MyModule.Forms.MainWindow.forme_interne
+        Me.Size = My.Forms.MainWindow.forme_interne
         Me.Opacity = 0.65!
         SetForegroundWindow(Me.Handle)
-        SetForegroundWindow(MyModule.Forms.MainWindow.Handle)
-        MyModule.Forms.MainWindow.WindowState = FormWindowState.Normal
-        point_debut_souris = MyModule.Forms.MainWindow.Location
+        SetForegroundWindow(My.Forms.MainWindow.Handle)
+        My.Forms.MainWindow.WindowState = FormWindowState.Normal
+        point_debut_souris = My.Forms.MainWindow.Location
         FollowTimer.Start()
     End Sub
 
     Private Sub ScreenCaptureOverlay_MouseDown(ByVal sender As Object, ByVal e As EventArgs) Handles Me.MouseDown
         If _isCapturing = True Then Exit Sub
         _selectionStart = System.Windows.Forms.Control.MousePosition
-        MyModule.Forms.MainWindow.WindowState = FormWindowState.Normal
-        Dim oldpos As Point = MyModule.Forms.MainWindow.Location
-        MyModule.Forms.MainWindow.Location = New Point(20000, 20000)
-        MyModule.Forms.MainWindow.Hide()
+        My.Forms.MainWindow.WindowState = FormWindowState.Normal
+        Dim oldpos As Point = My.Forms.MainWindow.Location
+        My.Forms.MainWindow.Location = New Point(20000, 20000)
+        My.Forms.MainWindow.Hide()
         If con_affiche_mirror Or ctrldown Then
             ' The overlay is moved away while the screen is copied into front, so the magnifier
             ' shows what lies beneath it.
             Me.Location = New Point(20000, 20000)
-            gr_front.CopyFromScreen(MyModule.Forms.MainWindow.zone_entiere.X, MyModule.Forms.MainWindow.zone_entiere.Y, 0, 0, Me.Size)
-            Me.Location = MyModule.Forms.MainWindow.zone_entiere
+            gr_front.CopyFromScreen(My.Forms.MainWindow.zone_entiere.X, My.Forms.MainWindow.zone_entiere.Y, 0, 0, Me.Size)
+            Me.Location = My.Forms.MainWindow.zone_entiere
         Else
             Me.Invalidate()
         End If
-        MyModule.Forms.MainWindow.Location = oldpos
+        My.Forms.MainWindow.Location = oldpos
 
     End Sub
 
@@ -152,7 +152,7 @@ Partial Public Class ScreenCaptureOverlay
             Dim fsize = con_affiche_mirror
             If _invertMode = True Then fsize = Not fsize
             UpdateSelection(fsize, True)
-            MyModule.Forms.MainWindow.Show()
+            My.Forms.MainWindow.Show()
             _selectionEnd = New Point()
         End If
 
@@ -169,9 +169,9 @@ Partial Public Class ScreenCaptureOverlay
         Loop
         tmpgr.CopyFromScreen(px, py, 0, 0, New Size(CInt(pw), CInt(ph)))
         tmpgr.Dispose()
-        MyModule.Forms.OverlayWindow.omous0 = chgsize
-        MyModule.Forms.OverlayWindow.scr = Screen.FromRectangle(New Rectangle(px, py, pw, ph)).Bounds
-        MyModule.Forms.OverlayWindow.NewBildchenPack(tmpbit, True, True)
+        My.Forms.OverlayWindow.omous0 = chgsize
+        My.Forms.OverlayWindow.scr = Screen.FromRectangle(New Rectangle(px, py, pw, ph)).Bounds
+        My.Forms.OverlayWindow.NewBildchenPack(tmpbit, True, True)
         ' The bitmap has been handed to OverlayWindow, and the overlay closes itself.
         Me.Close()
     End Sub
@@ -203,8 +203,8 @@ Partial Public Class ScreenCaptureOverlay
         If drawzoom = True Then
             bpaint = True
             _selectionEnd = System.Windows.Forms.Control.MousePosition
-            actualx = Math.Min(_selectionStart.X, _selectionEnd.X) - MyModule.Forms.MainWindow.zone_entiere.X
-            actualy = Math.Min(_selectionStart.Y, _selectionEnd.Y) - MyModule.Forms.MainWindow.zone_entiere.Y
+            actualx = Math.Min(_selectionStart.X, _selectionEnd.X) - My.Forms.MainWindow.zone_entiere.X
+            actualy = Math.Min(_selectionStart.Y, _selectionEnd.Y) - My.Forms.MainWindow.zone_entiere.Y
             actualw = Math.Abs(_selectionStart.X - _selectionEnd.X)
             actualh = Math.Abs(_selectionStart.Y - _selectionEnd.Y)
             e.Graphics.FillRectangle(Brushes.DarkGray, actualx, actualy, actualw, actualh)
@@ -231,8 +231,8 @@ Partial Public Class ScreenCaptureOverlay
         End If
         If drawloupe = True Then
             Dim positionsouris As Point = System.Windows.Forms.Control.MousePosition
-            positionsouris.X -= MyModule.Forms.MainWindow.zone_entiere.X
-            positionsouris.Y -= MyModule.Forms.MainWindow.zone_entiere.Y
+            positionsouris.X -= My.Forms.MainWindow.zone_entiere.X
+            positionsouris.Y -= My.Forms.MainWindow.zone_entiere.Y
             Dim candsizeloupe As Integer = 106
             Dim loupe As New Bitmap(candsizeloupe, candsizeloupe)
             Dim gr As Graphics = Graphics.FromImage(loupe)
@@ -306,14 +306,14 @@ Partial Public Class ScreenCaptureOverlay
     Protected Overrides Sub OnClosing(ByVal e As System.ComponentModel.CancelEventArgs)
         MyBase.OnClosing(e)
         ' This swaps mtmr and mtmr2 back from the state set in Load.
-        MyModule.Forms.MainWindow.mtmr.Enabled = False
-        MyModule.Forms.MainWindow.mtmr2.Enabled = True
+        My.Forms.MainWindow.mtmr.Enabled = False
+        My.Forms.MainWindow.mtmr2.Enabled = True
     End Sub
 
     Private Sub timercache(ByVal sender As Object, ByVal e As EventArgs) Handles FollowTimer.Tick
         ' FollowTimer runs once, after load, to move the overlay onto zone_entiere.
         FollowTimer.Enabled = False
-        Me.Location = MyModule.Forms.MainWindow.zone_entiere
+        Me.Location = My.Forms.MainWindow.zone_entiere
         Dim ctrlindpe As Boolean = con_affiche_mirror
         If _invertMode = True Then ctrlindpe = Not ctrlindpe
         UpdateSelection(ctrlindpe, False)

@@ -124,8 +124,8 @@ Public Class SettingsForm2
     End Sub
 
     Private Sub SettingsForm2_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
-        MyModule.Forms.EditorForm.Enabled = True
-        MyModule.Forms.EditorForm.CancelSnip()
+        My.Forms.EditorForm.Enabled = True
+        My.Forms.EditorForm.CancelSnip()
     End Sub
 
     Private Sub MainTabs_SelectedIndexChanged(sender As Object, e As EventArgs) Handles MainTabs.SelectedIndexChanged

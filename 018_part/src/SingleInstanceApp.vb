@@ -40,20 +40,20 @@ Friend NotInheritable Class SingleInstanceApp
         Next
 
         ' These forms close on every relaunch, before the tray is shown or hidden.
-        MyModule.Forms.ThisUser.Close()
-        MyModule.Forms.ThisDoc.Close()
-        MyModule.Forms.ThisActivityLog.Close()
-        MyModule.Forms.ThisActivityLogTree.Close()
-        MyModule.Forms.ThisVersionInfo.Close()
-        MyModule.Forms.ThisLoginDialog.Close()
-        MyModule.Forms.ThisProjects.Close()
-        MyModule.Forms.ThisWebView.Close()
-        MyModule.Forms.ThisNotes.Close()
+        My.Forms.ThisUser.Close()
+        My.Forms.ThisDoc.Close()
+        My.Forms.ThisActivityLog.Close()
+        My.Forms.ThisActivityLogTree.Close()
+        My.Forms.ThisVersionInfo.Close()
+        My.Forms.ThisLoginDialog.Close()
+        My.Forms.ThisProjects.Close()
+        My.Forms.ThisWebView.Close()
+        My.Forms.ThisNotes.Close()
 
         If bExit Then
-            MyModule.Forms.CTray.Hide()
+            My.Forms.CTray.Hide()
         Else
-            MyModule.Forms.CTray.Show()
+            My.Forms.CTray.Show()
             e.BringToForeground = True
         End If
         ' With no command letter a relaunch only closes forms and toggles the tray.
@@ -97,7 +97,7 @@ Friend NotInheritable Class SingleInstanceApp
 
     <System.Diagnostics.DebuggerStepThrough()>
     Protected Overrides Sub OnCreateMainForm()
-        Me.MainForm = MyModule.Forms.MainWindow
+        Me.MainForm = My.Forms.MainWindow
     End Sub
 
 End Class

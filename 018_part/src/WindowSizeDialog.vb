@@ -7,15 +7,15 @@ Public NotInheritable Class WindowSizeDialog
         PreviewPanel.Height = CInt(HeightUpDown.Value)
 
         If m_Initialized Then
-            MyModule.Forms.MainWindow.SideSize = CInt(HeightUpDown.Value)
-            MyModule.Forms.MainWindow.TopBottomSize = CInt(WidthUpDown.Value)
+            My.Forms.MainWindow.SideSize = CInt(HeightUpDown.Value)
+            My.Forms.MainWindow.TopBottomSize = CInt(WidthUpDown.Value)
         End If
         Height = CInt(116 + HeightUpDown.Value)
     End Sub
 
     Private Sub CornerOptionsDialog_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
-        WidthUpDown.Value = MyModule.Forms.MainWindow.TopBottomSize
-        HeightUpDown.Value = MyModule.Forms.MainWindow.SideSize
+        WidthUpDown.Value = My.Forms.MainWindow.TopBottomSize
+        HeightUpDown.Value = My.Forms.MainWindow.SideSize
 
         m_Initialized = True
     End Sub

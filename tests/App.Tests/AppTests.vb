@@ -12,43 +12,43 @@ Public Class AppTests
     <Fact>
     Public Sub StartShowsTrayAndRelaunchTogglesItAndClosesForms()
         UiThread.Run(Sub()
-                         MyModule.Forms.MainWindow.Show()
-                         Assert.True(MyModule.Forms.CTray.TrayIcon.Visible)
-                         Dim user = MyModule.Forms.ThisUser
+                         Global.My.Forms.MainWindow.Show()
+                         Assert.True(Global.My.Forms.CTray.TrayIcon.Visible)
+                         Dim user = Global.My.Forms.ThisUser
                          user.Show()
                          Relaunch("/q")
-                         Assert.False(MyModule.Forms.CTray.TrayIcon.Visible)
+                         Assert.False(Global.My.Forms.CTray.TrayIcon.Visible)
                          Assert.True(user.IsDisposed)
                          Relaunch("-f")
-                         Assert.True(MyModule.Forms.CTray.TrayIcon.Visible)
+                         Assert.True(Global.My.Forms.CTray.TrayIcon.Visible)
                          Relaunch("t")
-                         Assert.False(MyModule.Forms.CTray.TrayIcon.Visible)
+                         Assert.False(Global.My.Forms.CTray.TrayIcon.Visible)
                          Relaunch("")
-                         Assert.True(MyModule.Forms.CTray.TrayIcon.Visible)
+                         Assert.True(Global.My.Forms.CTray.TrayIcon.Visible)
                          ' The first of f, A, I or t ends the scan; a q before it is overruled.
                          Relaunch("/q", "/A", "/q")
-                         Assert.True(MyModule.Forms.CTray.TrayIcon.Visible)
+                         Assert.True(Global.My.Forms.CTray.TrayIcon.Visible)
                      End Sub)
     End Sub
 
     <Fact>
     Public Sub JpegQualitySavesAndReachesOpenProjects()
         UiThread.Run(Sub()
-                         MyModule.Forms.ThisProjects.JpegQuality = 0
-                         Dim dialog = MyModule.Forms.JpegQualityForm
+                         Global.My.Forms.ThisProjects.JpegQuality = 0
+                         Dim dialog = Global.My.Forms.JpegQualityForm
                          dialog.Show()
                          dialog.QualityTrack.Value = 17
                          dialog.OkButton.PerformClick()
                          Assert.Equal(17, SettingsAccessor.Settings.JPEGquality)
-                         Assert.Equal(0, MyModule.Forms.ThisProjects.JpegQuality)
-                         MyModule.Forms.ThisProjects.Show()
-                         dialog = MyModule.Forms.JpegQualityForm
+                         Assert.Equal(0, Global.My.Forms.ThisProjects.JpegQuality)
+                         Global.My.Forms.ThisProjects.Show()
+                         dialog = Global.My.Forms.JpegQualityForm
                          dialog.Show()
                          Assert.Equal(17, dialog.QualityTrack.Value)
                          dialog.QualityTrack.Value = 42
                          dialog.OkButton.PerformClick()
                          Assert.Equal(42, SettingsAccessor.Settings.JPEGquality)
-                         Assert.Equal(42, MyModule.Forms.ThisProjects.JpegQuality)
+                         Assert.Equal(42, Global.My.Forms.ThisProjects.JpegQuality)
                          Assert.True(dialog.IsDisposed)
                      End Sub)
     End Sub
@@ -56,14 +56,14 @@ Public Class AppTests
     <Fact>
     Public Sub WindowSizeDialogWritesHotCornerSize()
         UiThread.Run(Sub()
-                         MyModule.Forms.MainWindow.TopBottomSize = 20
-                         Dim dialog = MyModule.Forms.WindowSizeDialog
+                         Global.My.Forms.MainWindow.TopBottomSize = 20
+                         Dim dialog = Global.My.Forms.WindowSizeDialog
                          dialog.Show()
                          Assert.Equal(20D, dialog.WidthUpDown.Value)
                          dialog.WidthUpDown.Value = 30
                          dialog.HeightUpDown.Value = 40
-                         Assert.Equal(30, MyModule.Forms.MainWindow.TopBottomSize)
-                         Assert.Equal(40, MyModule.Forms.MainWindow.SideSize)
+                         Assert.Equal(30, Global.My.Forms.MainWindow.TopBottomSize)
+                         Assert.Equal(40, Global.My.Forms.MainWindow.SideSize)
                          dialog.Close()
                      End Sub)
     End Sub
@@ -77,19 +77,19 @@ Public Class AppTests
     <Fact>
     Public Sub CaptureOptionsSetModesAndCloseWhenCaptureDialogSaysOk()
         UiThread.Run(Sub()
-                         MyModule.Forms.MainWindow.CaptureDialog = Answering(DialogResult.Cancel)
-                         Dim dialog = MyModule.Forms.OptionsDialog
+                         Global.My.Forms.MainWindow.CaptureDialog = Answering(DialogResult.Cancel)
+                         Dim dialog = Global.My.Forms.OptionsDialog
                          dialog.Show()
                          dialog.ConfigureButton.PerformClick()
                          Assert.False(dialog.IsDisposed)
-                         MyModule.Forms.MainWindow.CaptureDialog = Answering(DialogResult.OK)
+                         Global.My.Forms.MainWindow.CaptureDialog = Answering(DialogResult.OK)
                          dialog.EnableCheckBox.Checked = False
-                         Assert.False(MyModule.Forms.MainWindow.CheckSnippetBeforeProceed)
+                         Assert.False(Global.My.Forms.MainWindow.CheckSnippetBeforeProceed)
                          dialog.EnableCheckBox.Checked = True
-                         Assert.True(MyModule.Forms.MainWindow.CheckSnippetBeforeProceed)
+                         Assert.True(Global.My.Forms.MainWindow.CheckSnippetBeforeProceed)
                          dialog.ConfigureButton.PerformClick()
-                         Assert.Equal(1, MyModule.Forms.MainWindow.CaptureMode)
-                         Assert.Equal(1, MyModule.Forms.MainWindow.AnimationMode)
+                         Assert.Equal(1, Global.My.Forms.MainWindow.CaptureMode)
+                         Assert.Equal(1, Global.My.Forms.MainWindow.AnimationMode)
                          Assert.Equal(DialogResult.OK, dialog.DialogResult)
                          Assert.True(dialog.IsDisposed)
                      End Sub)
@@ -100,7 +100,7 @@ Public Class AppTests
         UiThread.Run(Sub()
                          SettingsAccessor.Settings.pencol = Color.Blue
                          SettingsAccessor.Settings.txtfont = New Font(FontFamily.GenericSansSerif, 14)
-                         Dim pen = MyModule.Forms.PenSettingsForm
+                         Dim pen = Global.My.Forms.PenSettingsForm
                          pen.Show()
                          Assert.Equal(Color.Blue.ToArgb(), pen.ColorSwatch.BackColor.ToArgb())
                          Assert.Equal(14.0F, pen.NoteTextBox.Font.Size)
@@ -111,7 +111,7 @@ Public Class AppTests
                          pen.SizeInput.Value = 8
                          Assert.Equal(9, SettingsAccessor.Settings.penthi)
                          Assert.Equal(30, SettingsAccessor.Settings.transp)
-                         Dim editor = MyModule.Forms.EditorForm
+                         Dim editor = Global.My.Forms.EditorForm
                          Assert.True(editor.arrow)
                          Assert.False(editor.write)
                          Assert.Equal(1, editor.arpos)

@@ -32,10 +32,10 @@ Public Class JobTests
                          SettingsAccessor.Settings.waittime = 0
                          Dim overlay As New ScreenCaptureOverlay
                          overlay.CaptureRegion(5, 6, 40, 30, False)
-                         Dim shown = MyModule.Forms.OverlayWindow
+                         Dim shown = Global.My.Forms.OverlayWindow
                          Assert.True(shown.Visible)
                          Assert.Equal(New Size(40, 30), shown.CapturePictureBox.Image.Size)
-                         Assert.Same(shown.CapturePictureBox.Image, MyModule.Forms.EditorForm.PropPictureBox1.Image)
+                         Assert.Same(shown.CapturePictureBox.Image, Global.My.Forms.EditorForm.PropPictureBox1.Image)
                          Assert.Equal(Screen.PrimaryScreen.Bounds, shown.scr)
                          Assert.True(overlay.IsDisposed)
                      End Sub)
@@ -49,10 +49,10 @@ Public Class JobTests
                          Dim overlay As New SnipOverlayForm
                          overlay._mousePoints.AddRange({New Point(50, 10), New Point(90, 50), New Point(50, 90), New Point(10, 50), New Point(50, 10)})
                          overlay.CaptureRegion(10, 10, 81, 81)
-                         Dim picture = CType(MyModule.Forms.OverlayWindow.CapturePictureBox.Image, Bitmap)
+                         Dim picture = CType(Global.My.Forms.OverlayWindow.CapturePictureBox.Image, Bitmap)
                          Assert.Equal(New Size(81, 81), picture.Size)
                          Assert.Equal(Color.Lime.ToArgb(), picture.GetPixel(1, 1).ToArgb())
-                         Assert.True(MyModule.Forms.OverlayWindow.Visible)
+                         Assert.True(Global.My.Forms.OverlayWindow.Visible)
                      End Sub)
     End Sub
 
@@ -75,8 +75,8 @@ Public Class JobTests
         UiThread.Run(Sub()
                          Dim picture As New Bitmap(200, 100)
                          picture.SetResolution(96, 96)
-                         MyModule.Forms.EditorForm.PropPictureBox1.Image = picture
-                         Dim dialog = MyModule.Forms.ImageResizeForm
+                         Global.My.Forms.EditorForm.PropPictureBox1.Image = picture
+                         Dim dialog = Global.My.Forms.ImageResizeForm
                          dialog.Show()
                          dialog.PixelRadio.Checked = True
                          dialog.PixelWidthBox.Value = 1
@@ -87,7 +87,7 @@ Public Class JobTests
                          dialog.DpiXBox.Value = 300
                          Assert.Equal(300D, dialog.DpiYBox.Value)
                          dialog.OkButton.PerformClick()
-                         Dim image = MyModule.Forms.EditorForm.PropPictureBox1.Image
+                         Dim image = Global.My.Forms.EditorForm.PropPictureBox1.Image
                          Assert.Equal(New Size(100, 50), image.Size)
                          Assert.Equal(300.0F, image.HorizontalResolution)
                          Assert.True(dialog.IsDisposed)
@@ -97,9 +97,9 @@ Public Class JobTests
     <Fact>
     Public Sub ClipImageChooserSetsBuiltInImageAndLocksAspect()
         UiThread.Run(Sub()
-                         Dim editor = MyModule.Forms.EditorForm
+                         Dim editor = Global.My.Forms.EditorForm
                          editor.ClipSourceIndex = 1
-                         Dim dialog = MyModule.Forms.ImageResizeForm2
+                         Dim dialog = Global.My.Forms.ImageResizeForm2
                          dialog.Show()
                          Assert.Equal("Reset", dialog.ResetButton.Text)
                          Dim original = editor.OriginalClipImage.Size
@@ -129,7 +129,7 @@ Public Class JobTests
                          ConfigFormLoader.LabelPairs.Add("showrect", {"Rectangle", "Show the rectangle"})
                          ConfigFormLoader.RangeRules("waittime") = New Object() {0, 1000}
                          SettingsAccessor.Settings.waittime = 300
-                         Dim window = MyModule.Forms.SettingsForm2
+                         Dim window = Global.My.Forms.SettingsForm2
                          window.Show()
                          window.MainTabs.SelectedTab = window.DisplayPage
                          Dim wait = CType(window.DisplayPage.Controls("Control_waittime"), NumericUpDown)
@@ -155,9 +155,9 @@ Public Class JobTests
         UiThread.Run(Sub()
                          SettingsAccessor.Settings.waittime = 150
                          SettingsAccessor.Settings.fileformat = 2
-                         MyModule.Forms.MainWindow.Show()
-                         MyModule.Forms.MainWindow.Location = New Point(100, 120)
-                         Dim dialog = MyModule.Forms.OptionsForm
+                         Global.My.Forms.MainWindow.Show()
+                         Global.My.Forms.MainWindow.Location = New Point(100, 120)
+                         Dim dialog = Global.My.Forms.OptionsForm
                          dialog.Show()
                          Assert.Equal(531, dialog.Width)
                          Assert.Equal(150D, dialog.WaitTimeUpDown.Value)
@@ -177,14 +177,14 @@ Public Class JobTests
                          Assert.Equal(4, SettingsAccessor.Settings.fileformat)
                          Assert.True(dialog.IsDisposed)
                          ' The main window moved aside while the dialog was open and is back where it was.
-                         Assert.Equal(New Point(100, 120), MyModule.Forms.MainWindow.Location)
+                         Assert.Equal(New Point(100, 120), Global.My.Forms.MainWindow.Location)
                      End Sub)
     End Sub
 
     <Fact>
     Public Sub OptionsResetLinkAsksAndRestoresDefaultsAndAboutLinkShowsAbout()
         UiThread.Run(Sub()
-                         Dim dialog = MyModule.Forms.OptionsForm
+                         Dim dialog = Global.My.Forms.OptionsForm
                          dialog.Show()
                          Dim click = Sub(caption As String)
                                          Dim link = dialog.Controls.OfType(Of LinkLabel)().Single(Function(l) l.Text = caption)
@@ -201,10 +201,10 @@ Public Class JobTests
                              Assert.Equal(200D, dialog.WaitTimeUpDown.Value)
                              Assert.False(SettingsAccessor.Settings.firststart)
                              click("Über")
-                             Assert.True(MyModule.Forms.AboutWindow.Visible)
+                             Assert.True(Global.My.Forms.AboutWindow.Visible)
                          Finally
                              SettingsAccessor.Settings.updateserver = UiThread.NoUpdateServer
-                             MyModule.Forms.AboutWindow.Close()
+                             Global.My.Forms.AboutWindow.Close()
                              dialog.Close()
                          End Try
                      End Sub)
@@ -254,8 +254,8 @@ Public Class JobTests
                              Dim data = UpdateManager.UserDataFolder & "\updates\update.agl"
                              File.Delete(data)
                              SettingsAccessor.Settings.firststart = True
-                             MyModule.Forms.MainWindow.Dispose()
-                             MyModule.Forms.MainWindow.Show()
+                             Global.My.Forms.MainWindow.Dispose()
+                             Global.My.Forms.MainWindow.Show()
                              Assert.Equal(data, UpdateManager.ActiveFilePath)
                              Assert.Equal("data file", File.ReadAllText(data))
                          End Sub)
@@ -267,7 +267,7 @@ Public Class JobTests
     <Fact>
     Public Sub TrayUpdatesItemReportsNewerVersionAndNothingForSame()
         UiThread.Run(Sub()
-                         Dim item = MyModule.Forms.CTray.TrayMenu.Items.Cast(Of ToolStripItem).First(Function(i) i.Text = "Updates")
+                         Dim item = Global.My.Forms.CTray.TrayMenu.Items.Cast(Of ToolStripItem).First(Function(i) i.Text = "Updates")
                          Dim listener = UpdateServer("99.1.0.0#new~")
                          Answering(Sub() item.PerformClick(), DialogResult.OK)
                          listener.Stop()
