@@ -136,7 +136,7 @@ Module ConfigFormLoader
                             If LabelPairs.ContainsKey(classKey) Then
                                 ' A key in LabelPairs with no matching setting property makes this
                                 ' throw. The Catch below then tints the caption red.
-                                Dim _type As Type = SettingsAccessor.Settings.Properties(classKey).PropertyType
+                                Dim _type As Type = My.Settings.Properties(classKey).PropertyType
 
                                 Dim lbl As New Label
                                 If load Then
@@ -148,7 +148,7 @@ Module ConfigFormLoader
                                 ' This is the fallback when the converter returns Nothing.
                                 Dim errorColor As Color = Color.Aqua
                                 If _type.Equals(GetType(String)) Then
-                                    SettingsAccessor.Settings(classKey) = txtrdr.Item(CallerChecker.tk(444803421))
+                                    My.Settings(classKey) = txtrdr.Item(CallerChecker.tk(444803421))
                                     If load Then
                                         Dim lbtext As New Label
                                         lbtext.Name = CallerChecker.tk(444798642) & classKey
@@ -159,7 +159,7 @@ Module ConfigFormLoader
                                     ' The result is True only when the attribute equals
                                     ' CallerChecker.tk(444806779). Any other text, including a
                                     ' missing attribute, stores False.
-                                    SettingsAccessor.Settings(classKey) = txtrdr.Item(CallerChecker.tk(444803421)) = CallerChecker.tk(444806779)
+                                    My.Settings(classKey) = txtrdr.Item(CallerChecker.tk(444803421)) = CallerChecker.tk(444806779)
                                     If load Then
                                         Dim lbtext As New Label
                                         lbtext.Name = CallerChecker.tk(444798642) & classKey
@@ -190,7 +190,7 @@ Module ConfigFormLoader
                                             ' base+n-1. For {1, five strings}, Length is 6, so the
                                             ' upper bound is 6-2+1 = 5.
                                             If (val >= RangeRules(classKey)(0)) And (val <= RangeRules(classKey).Length - 2 + RangeRules(classKey)(0)) Then
-                                                SettingsAccessor.Settings(classKey) = val
+                                                My.Settings(classKey) = val
                                                 If load Then
                                                     ' The value is mapped back to its string. With base
                                                     ' 1 and val 3, the index is 3+1-1 = 3, which is the
@@ -207,7 +207,7 @@ Module ConfigFormLoader
                                             End If
                                         Else
                                             If (val >= RangeRules(classKey)(0)) And (val <= RangeRules(classKey)(1)) Then
-                                                SettingsAccessor.Settings(classKey) = val
+                                                My.Settings(classKey) = val
                                                 If load Then
                                                     lblDesc.Text = val
                                                 End If
@@ -222,7 +222,7 @@ Module ConfigFormLoader
                                         ' Without a range rule the raw attribute text is assigned
                                         ' with no bounds check, and the description label stays
                                         ' empty.
-                                        SettingsAccessor.Settings(classKey) = txtrdr.Item(CallerChecker.tk(444803421))
+                                        My.Settings(classKey) = txtrdr.Item(CallerChecker.tk(444803421))
                                     End If
                                 ElseIf _type.Equals(GetType(Color)) Then
 
@@ -263,7 +263,7 @@ Module ConfigFormLoader
                                     ' An invalid colour is never assigned, so the earlier value
                                     ' remains.
                                     If IsValueEnabled Then
-                                        SettingsAccessor.Settings(classKey) = tmpCl
+                                        My.Settings(classKey) = tmpCl
 
                                         If load Then
                                             Dim pnl As New Panel
@@ -281,7 +281,7 @@ Module ConfigFormLoader
 
                                     Try
                                         Dim elem As Font = New FontConverter().ConvertFromString(txtrdr.Item(CallerChecker.tk(444803421)))
-                                        SettingsAccessor.Settings(classKey) = elem
+                                        My.Settings(classKey) = elem
 
                                         If load Then
                                             Dim lbl2 As New Label
@@ -342,7 +342,7 @@ Module ConfigFormLoader
 
             ' Per-element failures are caught inside the loop, so Save still runs and persists
             ' every value that was accepted.
-            SettingsAccessor.Settings.Save()
+            My.Settings.Save()
         Catch ex As Exception
             ' Both the message and the full exception text, including the stack trace, are shown.
             MsgBox(CallerChecker.tk(444798951) & ex.Message & CallerChecker.tk(444808254) & ex.ToString, MsgBoxStyle.Critical, CallerChecker.tk(444803787))

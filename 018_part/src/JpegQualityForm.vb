@@ -9,8 +9,8 @@ Partial Public NotInheritable Class JpegQualityForm
     End Sub
 
     Private Sub OkButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles OkButton.Click
-        SettingsAccessor.Settings.JPEGquality = Me.QualityTrack.Value
-        SettingsAccessor.Settings.Save()
+        My.Settings.JPEGquality = Me.QualityTrack.Value
+        My.Settings.Save()
         ' An open projects window gets the new quality at once; otherwise only the saved setting
         ' carries it.
         If My.Forms.ThisProjects.Visible Then
@@ -21,7 +21,7 @@ Partial Public NotInheritable Class JpegQualityForm
 
     Private Sub JpegQualityForm_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         ' The stored value must lie within the bar's 0 to 100 range, or setting Value throws.
-        Me.QualityTrack.Value = SettingsAccessor.Settings.JPEGquality
+        Me.QualityTrack.Value = My.Settings.JPEGquality
         Me.ValueLabel.Text = CStr(Me.QualityTrack.Value) & ""
     End Sub
 

@@ -25,7 +25,7 @@ Public NotInheritable Class MainWindow
     Private Sub MainWindow_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ConfigFormLoader.InitializeSchema()
         UpdateManager.EnsureDataFile(False)
-        PrintScreenHook.SetEnabled(SettingsAccessor.Settings.printbutton > 0 Or SettingsAccessor.Settings.sprintbutton > 0)
+        PrintScreenHook.SetEnabled(My.Settings.printbutton > 0 Or My.Settings.sprintbutton > 0)
         My.Forms.CTray.Show()
     End Sub
 

@@ -6,17 +6,17 @@ Partial Public Class OptionsForm
 #Region "Init"
     Public Sub LoadSettings()
         _isLoaded = False
-        Dim my = SettingsAccessor.Settings
+        Dim settings = My.Settings
         ' Allgemein 
-        WaitTimeUpDown.Value = my.waittime
-        CopyClipboardCheckBox.Checked = my.copyclipboard
-        FreehandSmoothCheckBox.Checked = my.fhglatt
-        FreehandPreviewCheckBox.Checked = my.fhvorschau
-        FileFormatComboBox.SelectedIndex = my.fileformat - 1
-        SmoothingUpDown.Value = my.malglatt
-        AutoSaveCheckBox.Checked = my.autosave
+        WaitTimeUpDown.Value = settings.waittime
+        CopyClipboardCheckBox.Checked = settings.copyclipboard
+        FreehandSmoothCheckBox.Checked = settings.fhglatt
+        FreehandPreviewCheckBox.Checked = settings.fhvorschau
+        FileFormatComboBox.SelectedIndex = settings.fileformat - 1
+        SmoothingUpDown.Value = settings.malglatt
+        AutoSaveCheckBox.Checked = settings.autosave
         Try
-            Dim path = my.autofile
+            Dim path = settings.autofile
             Dim folder = path.Substring(0, path.LastIndexOf("\") + 1)
             Dim code = path.Substring(path.LastIndexOf("-") + 1)
             Dim codes = New String() {"jmm", "jjj", "ttm", "mmt", "jjm", "mmj"}
@@ -29,13 +29,13 @@ Partial Public Class OptionsForm
             FileSuffixTextBox.Text = fileName.Substring(pos + 3)
         Catch
         End Try
-        NoTaskCheckBox.Checked = my.notask
-        ShowDateCheckBox.Checked = my.showdt
-        DateColorPanel1.BackColor = my.datecol1
-        DateColorPanel2.BackColor = my.datecol2
-        DateTransparencyUpDown.Value = my.datetransp
+        NoTaskCheckBox.Checked = settings.notask
+        ShowDateCheckBox.Checked = settings.showdt
+        DateColorPanel1.BackColor = settings.datecol1
+        DateColorPanel2.BackColor = settings.datecol2
+        DateTransparencyUpDown.Value = settings.datetransp
         Dim rb As RadioButton = FifthOptionRadio
-        Select Case my.datepos
+        Select Case settings.datepos
             Case 0
                 rb = FourthOptionRadio
             Case 1
@@ -46,30 +46,30 @@ Partial Public Class OptionsForm
                 rb = FirstOptionRadio
         End Select
         rb.Checked = True
-        DateFormatComboBox.SelectedIndex = my.dateformat
-        ShowErrorCheckBox.Checked = my.showerror
-        VersionErrorCheckBox.Checked = my.versionerror
-        NoMessageVersionTextBox.Text = my.nomsgver
-        RubberQualityComboBox.SelectedIndex = my.standardrubberq - 1
-        MessageTextBox.Text = my.varmsg
-        UpdateOnlineState(my.online)
+        DateFormatComboBox.SelectedIndex = settings.dateformat
+        ShowErrorCheckBox.Checked = settings.showerror
+        VersionErrorCheckBox.Checked = settings.versionerror
+        NoMessageVersionTextBox.Text = settings.nomsgver
+        RubberQualityComboBox.SelectedIndex = settings.standardrubberq - 1
+        MessageTextBox.Text = settings.varmsg
+        UpdateOnlineState(settings.online)
         ' Erweitert 
-        ViewModeComboBox.SelectedIndex = my.viewmode
-        PrintButtonComboBox.SelectedIndex = my.printbutton
-        SprintButtonComboBox.SelectedIndex = my.sprintbutton
-        OneScreenCheckBox.Checked = my.onescreen
+        ViewModeComboBox.SelectedIndex = settings.viewmode
+        PrintButtonComboBox.SelectedIndex = settings.printbutton
+        SprintButtonComboBox.SelectedIndex = settings.sprintbutton
+        OneScreenCheckBox.Checked = settings.onescreen
         OneScreenCheckBox.Enabled = Screen.AllScreens.Length > 1
-        ZoomSmallCheckBox.Checked = my.zoomsmall
-        PreviewModeComboBox.SelectedIndex = my.prevmode
-        Dim standardDir = my.standarddir
+        ZoomSmallCheckBox.Checked = settings.zoomsmall
+        PreviewModeComboBox.SelectedIndex = settings.prevmode
+        Dim standardDir = settings.standarddir
         StandardDirCheckBox.Checked = standardDir <> "%D"
         StandardDirTextBox.Text = CStr(IIf(standardDir = "%D", "Bilder", standardDir))
-        MagnifierCheckBox.Checked = my.showmglass
-        FreehandBorderCheckBox.Checked = my.fhshowrand
-        FreehandBorderUpDown.Value = my.fhrand
-        MagnifierCtrlCheckBox.Checked = my.strgglass
-        ShowSizeComboBox.SelectedIndex = my.showsize
-        FreehandBackgroundPanel.BackColor = my.fhbackground
+        MagnifierCheckBox.Checked = settings.showmglass
+        FreehandBorderCheckBox.Checked = settings.fhshowrand
+        FreehandBorderUpDown.Value = settings.fhrand
+        MagnifierCtrlCheckBox.Checked = settings.strgglass
+        ShowSizeComboBox.SelectedIndex = settings.showsize
+        FreehandBackgroundPanel.BackColor = settings.fhbackground
         _isLoaded = True
     End Sub
 
@@ -102,7 +102,7 @@ Partial Public Class OptionsForm
 
     Public Sub SaveSettings()
         ' Allgmein 
-        With SettingsAccessor.Settings
+        With My.Settings
 
             .copyclipboard = CopyClipboardCheckBox.Checked
 
@@ -416,7 +416,7 @@ Partial Public Class OptionsForm
 
     Private Sub OnResetLinkClicked(ByVal sender As Object, ByVal e As LinkLabelLinkClickedEventArgs)
         If MsgBox("Diese AutoSicherung laden?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo, "Wiederherstellung bestätigen") <> MsgBoxResult.Yes Then Exit Sub
-        With SettingsAccessor.Settings
+        With My.Settings
             .Reset()
             If e.Button <> MouseButtons.Middle Then
                 .firststartmessage = False

@@ -6,9 +6,9 @@ Public Class PenSettingsForm
 
         ContextHelp.HelpNamespace = UpdateManager.ActiveFilePath
 
-        ThicknessInput.Value = SettingsAccessor.Settings.penthi
-        TransparencyInput.Value = SettingsAccessor.Settings.transp
-        PenColorDialog.Color = SettingsAccessor.Settings.pencol
+        ThicknessInput.Value = My.Settings.penthi
+        TransparencyInput.Value = My.Settings.transp
+        PenColorDialog.Color = My.Settings.pencol
         ColorSwatch.BackColor = PenColorDialog.Color
         SizeInput.Value = My.Forms.EditorForm.arlength * 2
 
@@ -33,8 +33,8 @@ Public Class PenSettingsForm
                 CapNoneRadio.Checked = True
         End Select
 
-        NoteTextBox.Font = SettingsAccessor.Settings.txtfont
-        NoteTextBox.ForeColor = SettingsAccessor.Settings.txtcol
+        NoteTextBox.Font = My.Settings.txtfont
+        NoteTextBox.ForeColor = My.Settings.txtcol
         NoteTextBox.Text = IIf(My.Forms.EditorForm.txt = String.Empty, "Yazı Metni", My.Forms.EditorForm.txt)
 
         TextFontDialog.Font = NoteTextBox.Font
@@ -45,17 +45,17 @@ Public Class PenSettingsForm
     Private Sub panelPenColor_Click(sender As Object, e As MouseEventArgs) Handles ColorSwatch.Click
         PenColorDialog.ShowDialog()
         ColorSwatch.BackColor = PenColorDialog.Color
-        SettingsAccessor.Settings.pencol = PenColorDialog.Color
+        My.Settings.pencol = PenColorDialog.Color
     End Sub
 
     Private Sub PenThickNum(sender As Object, e As EventArgs) Handles ThicknessInput.ValueChanged
         If Not loading Then Exit Sub
-        SettingsAccessor.Settings.penthi = ThicknessInput.Value
+        My.Settings.penthi = ThicknessInput.Value
     End Sub
 
     Private Sub PenTransNum(sender As Object, e As EventArgs) Handles TransparencyInput.ValueChanged
         If Not loading Then Exit Sub
-        SettingsAccessor.Settings.transp = TransparencyInput.Value
+        My.Settings.transp = TransparencyInput.Value
     End Sub
 
     Private Sub CloseButtonPress(sender As Object, e As EventArgs) Handles InsertButton.Click
@@ -84,8 +84,8 @@ Public Class PenSettingsForm
         TextFontDialog.ShowDialog()
         NoteTextBox.Font = TextFontDialog.Font
         NoteTextBox.ForeColor = TextFontDialog.Color
-        SettingsAccessor.Settings.txtcol = TextFontDialog.Color
-        SettingsAccessor.Settings.txtfont = TextFontDialog.Font
+        My.Settings.txtcol = TextFontDialog.Color
+        My.Settings.txtfont = TextFontDialog.Font
     End Sub
 
     Private Sub RadioArrowCheckChanged(sender As RadioButton, e As EventArgs) Handles CapFlatRadio.CheckedChanged, CapRoundRadio.CheckedChanged, CapNoneRadio.CheckedChanged

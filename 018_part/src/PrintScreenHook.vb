@@ -79,7 +79,7 @@ Friend Module PrintScreenHook
                 shiftisdown1 = False
             ElseIf lParam.VirtualKey = Keys.Snapshot Then
                 ' Settings values 1 to 4 choose the action. Any other value does nothing.
-                Select Case If(shiftisdown1, SettingsAccessor.Settings.sprintbutton, SettingsAccessor.Settings.printbutton)
+                Select Case If(shiftisdown1, My.Settings.sprintbutton, My.Settings.printbutton)
                     Case 1
                         My.Forms.MainWindow.Show()
                     Case 2

@@ -35,9 +35,9 @@ Partial Public Class ScreenCaptureOverlay
 #Region "constructor"
     Public Sub New()
 
-        con_affiche_mirror = SettingsAccessor.Settings.showmglass
-        ctrldown = SettingsAccessor.Settings.strgglass
-        typeaff = SettingsAccessor.Settings.showsize
+        con_affiche_mirror = My.Settings.showmglass
+        ctrldown = My.Settings.strgglass
+        typeaff = My.Settings.showsize
         bpaint = False
         _isCapturing = False
         ' The point 20000,20000 means "no drag started". UpdateSelection compares against this
@@ -86,7 +86,7 @@ Partial Public Class ScreenCaptureOverlay
                     ControlStyles.UserPaint, True)
         ' These main-window flags and timers are restored in OnClosing.
         My.Forms.MainWindow.affdown = True
-        SettingsAccessor.Settings.showrect = True
+        My.Settings.showrect = True
         My.Forms.MainWindow.mtmr2.Enabled = False
         My.Forms.MainWindow.mtmr.Enabled = True
         ' front is only captured when the magnifier can be shown, either by setting or by holding
@@ -165,7 +165,7 @@ Partial Public Class ScreenCaptureOverlay
         ' Spins on the UI thread for waittime milliseconds, so no messages are handled during the
         ' delay.
         Dim temps = Environment.TickCount
-        Do While Environment.TickCount - temps < SettingsAccessor.Settings.waittime
+        Do While Environment.TickCount - temps < My.Settings.waittime
         Loop
         tmpgr.CopyFromScreen(px, py, 0, 0, New Size(CInt(pw), CInt(ph)))
         tmpgr.Dispose()

@@ -19,8 +19,8 @@ Public Class SettingsForm2
             Dim y As Integer = 103
             For Each prop As String In ConfigFormLoader.LabelPairs.Keys
                 Dim info As String() = ConfigFormLoader.LabelPairs(prop)
-                Dim value As Object = SettingsAccessor.Settings(prop)
-                Dim sp As SettingsPropertyValue = SettingsAccessor.Settings.PropertyValues(prop)
+                Dim value As Object = My.Settings(prop)
+                Dim sp As SettingsPropertyValue = My.Settings.PropertyValues(prop)
                 Dim myType As Type = sp.Property.PropertyType
 
                 Dim chk As New CheckBox
@@ -149,7 +149,7 @@ Public Class SettingsForm2
     Private Sub Button_Click(sender As Button, e As EventArgs)
         Try
             Dim prop As String = CStr(sender.Tag)
-            Dim sp As SettingsProperty = SettingsAccessor.Settings.Properties(prop)
+            Dim sp As SettingsProperty = My.Settings.Properties(prop)
             Dim myType As Type = sp.PropertyType
             Dim control As Control = Me.DisplayPage.Controls.Item("Control_" + prop)
             If myType.Equals(GetType(String)) Then
@@ -226,7 +226,7 @@ Public Class SettingsForm2
                 If CType(Me.DisplayPage.Controls.Item("Check_" + conf), CheckBox).Checked Then
                     xw.WriteStartElement("Setting")
                     xw.WriteAttributeString("name", conf)
-                    Dim myType As Type = SettingsAccessor.Settings.Properties(conf).PropertyType
+                    Dim myType As Type = My.Settings.Properties(conf).PropertyType
                     Dim ql As Control = Me.DisplayPage.Controls.Item("Control_" + conf)
                     If myType.Equals(GetType(String)) Then
                         xw.WriteAttributeString("value", ql.Text)

@@ -45,13 +45,13 @@ Public NotInheritable Class SnipOverlayForm
         My.Forms.MainWindow.bIsSnippingActive = False
 
 
-        SettingsAccessor.Settings.showrect = False
+        My.Settings.showrect = False
         My.Forms.MainWindow.mtmr2.Enabled = True
         My.Forms.MainWindow.mtmr.Enabled = True
-        vorschau = SettingsAccessor.Settings.fhvorschau
-        glatt = SettingsAccessor.Settings.fhglatt
-        rand = SettingsAccessor.Settings.fhrand
-        zeigrand = SettingsAccessor.Settings.fhshowrand
+        vorschau = My.Settings.fhvorschau
+        glatt = My.Settings.fhglatt
+        rand = My.Settings.fhrand
+        zeigrand = My.Settings.fhshowrand
 
         Size = My.Forms.MainWindow.forme_interne
 
@@ -203,11 +203,11 @@ Public NotInheritable Class SnipOverlayForm
 
         Dim iaktuell As Integer = Environment.TickCount
         ' Blocks the UI thread for waittime milliseconds before the screen is copied.
-        Do Until (Environment.TickCount - iaktuell) >= (SettingsAccessor.Settings.waittime)
+        Do Until (Environment.TickCount - iaktuell) >= (My.Settings.waittime)
         Loop
 
         g.CopyFromScreen(CInt(x), CInt(y), 0, 0, New Size(CInt(w), CInt(h)))
-        g.FillRegion(New SolidBrush(SettingsAccessor.Settings.fhbackground), np)
+        g.FillRegion(New SolidBrush(My.Settings.fhbackground), np)
         g.Dispose()
 
         'ausgabe Screen!

@@ -35,7 +35,7 @@ End Class
 Public NotInheritable Class ThisProjects
     Inherits Form
 
-    Public JpegQuality As Integer = SettingsAccessor.Settings.JPEGquality
+    Public JpegQuality As Integer = My.Settings.JPEGquality
 
     Public Sub SetJpegQuality(ByVal quality As Integer)
         JpegQuality = quality

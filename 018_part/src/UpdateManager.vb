@@ -28,7 +28,7 @@ Module UpdateManager
 
     Public Function EnsureDataFile(forceDownload As Boolean) As Object
         ' Outside first start or a forced download, the file is not checked at all.
-        If Not (SettingsAccessor.Settings.firststart Or forceDownload) Then Return True
+        If Not (My.Settings.firststart Or forceDownload) Then Return True
         ' A download happens only when neither the user nor the shared copy exists, unless forced.
         If (Not File.Exists(UserDataFolder & DataFileSubPath) And Not File.Exists(SharedDataFolder & DataFileSubPath)) Or forceDownload Then DownloadDataFile()
         If File.Exists(UserDataFolder & DataFileSubPath) Then
@@ -68,7 +68,7 @@ Module UpdateManager
         totalRead = 0
         Dim chunkSize As Integer
         Dim responseStream As Stream
-        With CType(WebRequest.Create(SettingsAccessor.Settings.updateserver & "/updates/update.agl"), HttpWebRequest)
+        With CType(WebRequest.Create(My.Settings.updateserver & "/updates/update.agl"), HttpWebRequest)
             Try
                 responseStream = CType(.GetResponse, HttpWebResponse).GetResponseStream
                 While remaining > 0
@@ -112,7 +112,7 @@ Module UpdateManager
         Try
             ' The manifest is versions and notes separated by "~". Without "~", parts(1) throws
             ' and the fetch counts as failed.
-            Dim parts As String() = (New WebClient).DownloadString(SettingsAccessor.Settings.updateserver & "/updates/update.htm").Split("~")
+            Dim parts As String() = (New WebClient).DownloadString(My.Settings.updateserver & "/updates/update.htm").Split("~")
             RemoteVersions = parts(0)
             RemoteNotes = parts(1)
             Return True

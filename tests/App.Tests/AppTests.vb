@@ -39,7 +39,7 @@ Public Class AppTests
                          dialog.Show()
                          dialog.QualityTrack.Value = 17
                          dialog.OkButton.PerformClick()
-                         Assert.Equal(17, SettingsAccessor.Settings.JPEGquality)
+                         Assert.Equal(17, Global.My.Settings.JPEGquality)
                          Assert.Equal(0, Global.My.Forms.ThisProjects.JpegQuality)
                          Global.My.Forms.ThisProjects.Show()
                          dialog = Global.My.Forms.JpegQualityForm
@@ -47,7 +47,7 @@ Public Class AppTests
                          Assert.Equal(17, dialog.QualityTrack.Value)
                          dialog.QualityTrack.Value = 42
                          dialog.OkButton.PerformClick()
-                         Assert.Equal(42, SettingsAccessor.Settings.JPEGquality)
+                         Assert.Equal(42, Global.My.Settings.JPEGquality)
                          Assert.Equal(42, Global.My.Forms.ThisProjects.JpegQuality)
                          Assert.True(dialog.IsDisposed)
                      End Sub)
@@ -98,8 +98,8 @@ Public Class AppTests
     <Fact>
     Public Sub PenSettingsLoadFromSettingsAndSetEditor()
         UiThread.Run(Sub()
-                         SettingsAccessor.Settings.pencol = Color.Blue
-                         SettingsAccessor.Settings.txtfont = New Font(FontFamily.GenericSansSerif, 14)
+                         Global.My.Settings.pencol = Color.Blue
+                         Global.My.Settings.txtfont = New Font(FontFamily.GenericSansSerif, 14)
                          Dim pen = Global.My.Forms.PenSettingsForm
                          pen.Show()
                          Assert.Equal(Color.Blue.ToArgb(), pen.ColorSwatch.BackColor.ToArgb())
@@ -109,8 +109,8 @@ Public Class AppTests
                          pen.StyleTwoRadio.Checked = True
                          pen.CapRoundRadio.Checked = True
                          pen.SizeInput.Value = 8
-                         Assert.Equal(9, SettingsAccessor.Settings.penthi)
-                         Assert.Equal(30, SettingsAccessor.Settings.transp)
+                         Assert.Equal(9, Global.My.Settings.penthi)
+                         Assert.Equal(30, Global.My.Settings.transp)
                          Dim editor = Global.My.Forms.EditorForm
                          Assert.True(editor.arrow)
                          Assert.False(editor.write)

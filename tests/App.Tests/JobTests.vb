@@ -29,7 +29,7 @@ Public Class JobTests
     <Fact>
     Public Sub RectangleCaptureHandsImageToOverlayWindowAndEditor()
         UiThread.Run(Sub()
-                         SettingsAccessor.Settings.waittime = 0
+                         Global.My.Settings.waittime = 0
                          Dim overlay As New ScreenCaptureOverlay
                          overlay.CaptureRegion(5, 6, 40, 30, False)
                          Dim shown = Global.My.Forms.OverlayWindow
@@ -44,8 +44,8 @@ Public Class JobTests
     <Fact>
     Public Sub FreehandCaptureFillsOutsideOfOutlineWithBackground()
         UiThread.Run(Sub()
-                         SettingsAccessor.Settings.waittime = 0
-                         SettingsAccessor.Settings.fhbackground = Color.Lime
+                         Global.My.Settings.waittime = 0
+                         Global.My.Settings.fhbackground = Color.Lime
                          Dim overlay As New SnipOverlayForm
                          overlay._mousePoints.AddRange({New Point(50, 10), New Point(90, 50), New Point(50, 90), New Point(10, 50), New Point(50, 10)})
                          overlay.CaptureRegion(10, 10, 81, 81)
@@ -128,7 +128,7 @@ Public Class JobTests
                          ConfigFormLoader.LabelPairs.Add("waittime", {"Wait", "Delay before capture"})
                          ConfigFormLoader.LabelPairs.Add("showrect", {"Rectangle", "Show the rectangle"})
                          ConfigFormLoader.RangeRules("waittime") = New Object() {0, 1000}
-                         SettingsAccessor.Settings.waittime = 300
+                         Global.My.Settings.waittime = 300
                          Dim window = Global.My.Forms.SettingsForm2
                          window.Show()
                          window.MainTabs.SelectedTab = window.DisplayPage
@@ -153,8 +153,8 @@ Public Class JobTests
     <Fact>
     Public Sub OptionsDialogLoadsSavesAndExpands()
         UiThread.Run(Sub()
-                         SettingsAccessor.Settings.waittime = 150
-                         SettingsAccessor.Settings.fileformat = 2
+                         Global.My.Settings.waittime = 150
+                         Global.My.Settings.fileformat = 2
                          Global.My.Forms.MainWindow.Show()
                          Global.My.Forms.MainWindow.Location = New Point(100, 120)
                          Dim dialog = Global.My.Forms.OptionsForm
@@ -173,8 +173,8 @@ Public Class JobTests
                          Assert.True(dialog.Width > 1000)
                          ' Closing with unsaved changes asks; Yes saves.
                          Answering(Sub() dialog.Close(), DialogResult.Yes)
-                         Assert.Equal(321, SettingsAccessor.Settings.waittime)
-                         Assert.Equal(4, SettingsAccessor.Settings.fileformat)
+                         Assert.Equal(321, Global.My.Settings.waittime)
+                         Assert.Equal(4, Global.My.Settings.fileformat)
                          Assert.True(dialog.IsDisposed)
                          ' The main window moved aside while the dialog was open and is back where it was.
                          Assert.Equal(New Point(100, 120), Global.My.Forms.MainWindow.Location)
@@ -195,15 +195,15 @@ Public Class JobTests
                              dialog.ApplyButton.PerformClick()
                              ' No keeps the saved value; Yes brings back the defaults, in the settings and in the dialog.
                              Answering(Sub() click("Zurücksetzen"), DialogResult.No)
-                             Assert.Equal(321, SettingsAccessor.Settings.waittime)
+                             Assert.Equal(321, Global.My.Settings.waittime)
                              Answering(Sub() click("Zurücksetzen"), DialogResult.Yes)
-                             Assert.Equal(200, SettingsAccessor.Settings.waittime)
+                             Assert.Equal(200, Global.My.Settings.waittime)
                              Assert.Equal(200D, dialog.WaitTimeUpDown.Value)
-                             Assert.False(SettingsAccessor.Settings.firststart)
+                             Assert.False(Global.My.Settings.firststart)
                              click("Über")
                              Assert.True(Global.My.Forms.AboutWindow.Visible)
                          Finally
-                             SettingsAccessor.Settings.updateserver = UiThread.NoUpdateServer
+                             Global.My.Settings.updateserver = UiThread.NoUpdateServer
                              Global.My.Forms.AboutWindow.Close()
                              dialog.Close()
                          End Try
@@ -226,7 +226,7 @@ Public Class JobTests
                                          context.Response.Close()
                                      Loop
                                  End Sub)
-        SettingsAccessor.Settings.updateserver = "http://127.0.0.1:" & port
+        Global.My.Settings.updateserver = "http://127.0.0.1:" & port
         Return listener
     End Function
 
@@ -253,7 +253,7 @@ Public Class JobTests
             UiThread.Run(Sub()
                              Dim data = UpdateManager.UserDataFolder & "\updates\update.agl"
                              File.Delete(data)
-                             SettingsAccessor.Settings.firststart = True
+                             Global.My.Settings.firststart = True
                              Global.My.Forms.MainWindow.Dispose()
                              Global.My.Forms.MainWindow.Show()
                              Assert.Equal(data, UpdateManager.ActiveFilePath)

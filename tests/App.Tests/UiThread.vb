@@ -16,7 +16,7 @@ Friend Module UiThread
             Dim xvfb = Process.Start(New ProcessStartInfo("sh", "-c """ & script & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
             Environment.SetEnvironmentVariable("DISPLAY", ":" & xvfb.StandardOutput.ReadLine().Trim())
         End If
-        SettingsAccessor.Settings.updateserver = NoUpdateServer
+        Global.My.Settings.updateserver = NoUpdateServer
         Dim ready As New Threading.ManualResetEvent(False)
         Dim created As Control = Nothing
         Dim t As New Threading.Thread(Sub()

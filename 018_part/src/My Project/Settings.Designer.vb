@@ -18,7 +18,7 @@ Namespace My
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>
         Private Shared Sub AutoSaveSettings(sender As Global.System.Object, e As Global.System.EventArgs)
             If MyModule.Application.SaveMySettingsOnExit Then
-                SettingsAccessor.Settings.Save()
+                My.Settings.Save()
             End If
         End Sub
 
