@@ -33,12 +33,12 @@ Partial Class PenSettingsForm
         Me.PenColorDialog = New System.Windows.Forms.ColorDialog()
         Me.InsertButton = New System.Windows.Forms.Button()
         Me.HintLabel = New System.Windows.Forms.Label()
-        Me.DefaultStyleRadio = New System.Windows.Forms.RadioButton()
-        Me.StyleOneRadio = New System.Windows.Forms.RadioButton()
+        Me.FreePenRadio = New System.Windows.Forms.RadioButton()
+        Me.TextRadio = New System.Windows.Forms.RadioButton()
         Me.TextFontDialog = New System.Windows.Forms.FontDialog()
         Me.FontButton = New System.Windows.Forms.Button()
         Me.ContextHelp = New System.Windows.Forms.HelpProvider()
-        Me.StyleTwoRadio = New System.Windows.Forms.RadioButton()
+        Me.ArrowRadio = New System.Windows.Forms.RadioButton()
         Me.LogoPicture = New System.Windows.Forms.PictureBox()
         Me.CapFlatRadio = New System.Windows.Forms.RadioButton()
         Me.CapRoundRadio = New System.Windows.Forms.RadioButton()
@@ -48,7 +48,7 @@ Partial Class PenSettingsForm
         Me.SizeInput = New System.Windows.Forms.NumericUpDown()
         Me.SizeLabel = New System.Windows.Forms.Label()
         Me.NoteTextBox = New System.Windows.Forms.TextBox()
-        Me.StyleThreeRadio = New System.Windows.Forms.RadioButton()
+        Me.EraserRadio = New System.Windows.Forms.RadioButton()
         CType(Me.ThicknessInput, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.TransparencyInput, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.LogoPicture, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -149,26 +149,26 @@ Partial Class PenSettingsForm
         '
         'radio1
         '
-        Me.DefaultStyleRadio.AutoSize = True
-        Me.DefaultStyleRadio.Location = New System.Drawing.Point(15, 115)
-        Me.DefaultStyleRadio.Name = "radio1"
-        Me.DefaultStyleRadio.Size = New System.Drawing.Size(93, 17)
-        Me.DefaultStyleRadio.TabIndex = 7
-        Me.DefaultStyleRadio.TabStop = True
-        Me.DefaultStyleRadio.Text = "Serbest Kalem"
-        Me.DefaultStyleRadio.UseVisualStyleBackColor = True
+        Me.FreePenRadio.AutoSize = True
+        Me.FreePenRadio.Location = New System.Drawing.Point(15, 115)
+        Me.FreePenRadio.Name = "radio1"
+        Me.FreePenRadio.Size = New System.Drawing.Size(93, 17)
+        Me.FreePenRadio.TabIndex = 7
+        Me.FreePenRadio.TabStop = True
+        Me.FreePenRadio.Text = "Serbest Kalem"
+        Me.FreePenRadio.UseVisualStyleBackColor = True
         '
         'radio2
         '
-        Me.StyleOneRadio.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.StyleOneRadio.AutoSize = True
-        Me.StyleOneRadio.Location = New System.Drawing.Point(219, 138)
-        Me.StyleOneRadio.Name = "radio2"
-        Me.StyleOneRadio.Size = New System.Drawing.Size(46, 17)
-        Me.StyleOneRadio.TabIndex = 10
-        Me.StyleOneRadio.TabStop = True
-        Me.StyleOneRadio.Text = "Metin"
-        Me.StyleOneRadio.UseVisualStyleBackColor = True
+        Me.TextRadio.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.TextRadio.AutoSize = True
+        Me.TextRadio.Location = New System.Drawing.Point(219, 138)
+        Me.TextRadio.Name = "radio2"
+        Me.TextRadio.Size = New System.Drawing.Size(46, 17)
+        Me.TextRadio.TabIndex = 10
+        Me.TextRadio.TabStop = True
+        Me.TextRadio.Text = "Metin"
+        Me.TextRadio.UseVisualStyleBackColor = True
         '
         'FontDialog1
         '
@@ -190,15 +190,15 @@ Partial Class PenSettingsForm
         '
         'radio14
         '
-        Me.StyleTwoRadio.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.StyleTwoRadio.AutoSize = True
-        Me.StyleTwoRadio.Location = New System.Drawing.Point(193, 115)
-        Me.StyleTwoRadio.Name = "radio14"
-        Me.StyleTwoRadio.Size = New System.Drawing.Size(72, 17)
-        Me.StyleTwoRadio.TabIndex = 8
-        Me.StyleTwoRadio.TabStop = True
-        Me.StyleTwoRadio.Text = "Ok Yaması"
-        Me.StyleTwoRadio.UseVisualStyleBackColor = True
+        Me.ArrowRadio.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.ArrowRadio.AutoSize = True
+        Me.ArrowRadio.Location = New System.Drawing.Point(193, 115)
+        Me.ArrowRadio.Name = "radio14"
+        Me.ArrowRadio.Size = New System.Drawing.Size(72, 17)
+        Me.ArrowRadio.TabIndex = 8
+        Me.ArrowRadio.TabStop = True
+        Me.ArrowRadio.Text = "Ok Yaması"
+        Me.ArrowRadio.UseVisualStyleBackColor = True
         '
         'PictureBox1
         '
@@ -303,15 +303,15 @@ Partial Class PenSettingsForm
         '
         'radio9
         '
-        Me.StyleThreeRadio.Anchor = System.Windows.Forms.AnchorStyles.Top
-        Me.StyleThreeRadio.AutoSize = True
-        Me.StyleThreeRadio.Location = New System.Drawing.Point(118, 115)
-        Me.StyleThreeRadio.Name = "radio9"
-        Me.StyleThreeRadio.Size = New System.Drawing.Size(65, 17)
-        Me.StyleThreeRadio.TabIndex = 22
-        Me.StyleThreeRadio.TabStop = True
-        Me.StyleThreeRadio.Text = "Silgi Modu"
-        Me.StyleThreeRadio.UseVisualStyleBackColor = True
+        Me.EraserRadio.Anchor = System.Windows.Forms.AnchorStyles.Top
+        Me.EraserRadio.AutoSize = True
+        Me.EraserRadio.Location = New System.Drawing.Point(118, 115)
+        Me.EraserRadio.Name = "radio9"
+        Me.EraserRadio.Size = New System.Drawing.Size(65, 17)
+        Me.EraserRadio.TabIndex = 22
+        Me.EraserRadio.TabStop = True
+        Me.EraserRadio.Text = "Silgi Modu"
+        Me.EraserRadio.UseVisualStyleBackColor = True
         '
         'AyarPenekil
         '
@@ -319,13 +319,13 @@ Partial Class PenSettingsForm
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(277, 222)
-        Me.Controls.Add(Me.StyleThreeRadio)
+        Me.Controls.Add(Me.EraserRadio)
         Me.Controls.Add(Me.NoteTextBox)
         Me.Controls.Add(Me.CapOptionsPanel)
-        Me.Controls.Add(Me.StyleTwoRadio)
+        Me.Controls.Add(Me.ArrowRadio)
         Me.Controls.Add(Me.FontButton)
-        Me.Controls.Add(Me.StyleOneRadio)
-        Me.Controls.Add(Me.DefaultStyleRadio)
+        Me.Controls.Add(Me.TextRadio)
+        Me.Controls.Add(Me.FreePenRadio)
         Me.Controls.Add(Me.HintLabel)
         Me.Controls.Add(Me.InsertButton)
         Me.Controls.Add(Me.ColorSwatch)
@@ -365,12 +365,12 @@ Partial Class PenSettingsForm
     Friend WithEvents PenColorDialog As System.Windows.Forms.ColorDialog
     Friend WithEvents InsertButton As System.Windows.Forms.Button
     Friend WithEvents HintLabel As System.Windows.Forms.Label
-    Friend WithEvents DefaultStyleRadio As System.Windows.Forms.RadioButton
-    Friend WithEvents StyleOneRadio As System.Windows.Forms.RadioButton
+    Friend WithEvents FreePenRadio As System.Windows.Forms.RadioButton
+    Friend WithEvents TextRadio As System.Windows.Forms.RadioButton
     Friend WithEvents TextFontDialog As System.Windows.Forms.FontDialog
     Friend WithEvents FontButton As System.Windows.Forms.Button
     Friend WithEvents ContextHelp As System.Windows.Forms.HelpProvider
-    Friend WithEvents StyleTwoRadio As System.Windows.Forms.RadioButton
+    Friend WithEvents ArrowRadio As System.Windows.Forms.RadioButton
     Friend WithEvents LogoPicture As System.Windows.Forms.PictureBox
     Friend WithEvents CapFlatRadio As System.Windows.Forms.RadioButton
     Friend WithEvents CapRoundRadio As System.Windows.Forms.RadioButton
@@ -380,5 +380,5 @@ Partial Class PenSettingsForm
     Friend WithEvents SizeLabel As System.Windows.Forms.Label
     Friend WithEvents SizePanel As System.Windows.Forms.Panel
     Friend WithEvents NoteTextBox As System.Windows.Forms.TextBox
-    Friend WithEvents StyleThreeRadio As System.Windows.Forms.RadioButton
+    Friend WithEvents EraserRadio As System.Windows.Forms.RadioButton
 End Class

@@ -1,6 +1,6 @@
 Public Class PenSettingsForm
 
-    Dim loading As Boolean = False
+    Dim loaded As Boolean = False
 
     Private Sub PenSettingsForm_Load(sender As Object, e As EventArgs) Handles Me.Load
 
@@ -12,16 +12,16 @@ Public Class PenSettingsForm
         ColorSwatch.BackColor = PenColorDialog.Color
         SizeInput.Value = My.Forms.EditorForm.arlength * 2
 
-        loading = True
+        loaded = True
 
         If My.Forms.EditorForm.write Then
-            StyleOneRadio.Checked = True
+            TextRadio.Checked = True
         ElseIf My.Forms.EditorForm.arrow Then
-            StyleTwoRadio.Checked = True
+            ArrowRadio.Checked = True
         ElseIf My.Forms.EditorForm.eraser Then
-            StyleThreeRadio.Checked = True
+            EraserRadio.Checked = True
         Else
-            DefaultStyleRadio.Checked = True
+            FreePenRadio.Checked = True
         End If
 
         Select Case My.Forms.EditorForm.arpos
@@ -49,12 +49,12 @@ Public Class PenSettingsForm
     End Sub
 
     Private Sub PenThickNum(sender As Object, e As EventArgs) Handles ThicknessInput.ValueChanged
-        If Not loading Then Exit Sub
+        If Not loaded Then Exit Sub
         My.Settings.penthi = ThicknessInput.Value
     End Sub
 
     Private Sub PenTransNum(sender As Object, e As EventArgs) Handles TransparencyInput.ValueChanged
-        If Not loading Then Exit Sub
+        If Not loaded Then Exit Sub
         My.Settings.transp = TransparencyInput.Value
     End Sub
 
@@ -69,14 +69,14 @@ Public Class PenSettingsForm
         End If
     End Sub
 
-    Private Sub RadioCheckChanged(sender As Object, e As EventArgs) Handles DefaultStyleRadio.CheckedChanged, StyleOneRadio.CheckedChanged, StyleTwoRadio.CheckedChanged
+    Private Sub RadioCheckChanged(sender As Object, e As EventArgs) Handles FreePenRadio.CheckedChanged, TextRadio.CheckedChanged, ArrowRadio.CheckedChanged
 
-        My.Forms.EditorForm.write = StyleOneRadio.Checked
+        My.Forms.EditorForm.write = TextRadio.Checked
 
-        My.Forms.EditorForm.arrow = StyleTwoRadio.Checked
-        My.Forms.EditorForm.eraser = StyleThreeRadio.Checked
-        My.Forms.EditorForm.stream = DefaultStyleRadio.Checked
-        CapOptionsPanel.Visible = StyleTwoRadio.Checked
+        My.Forms.EditorForm.arrow = ArrowRadio.Checked
+        My.Forms.EditorForm.eraser = EraserRadio.Checked
+        My.Forms.EditorForm.stream = FreePenRadio.Checked
+        CapOptionsPanel.Visible = ArrowRadio.Checked
 
     End Sub
 
@@ -95,7 +95,7 @@ Public Class PenSettingsForm
     End Sub
 
     Private Sub ArrowLengthNum(sender As Object, e As EventArgs) Handles SizeInput.ValueChanged
-        If Not loading Then Exit Sub
+        If Not loaded Then Exit Sub
         My.Forms.EditorForm.arlength = SizeInput.Value / 2
     End Sub
 
@@ -109,7 +109,7 @@ Public Class PenSettingsForm
     End Sub
 
     Private Sub TextBoxEnter_KeyUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles NoteTextBox.KeyUp
-        StyleOneRadio.Checked = True
+        TextRadio.Checked = True
         My.Forms.EditorForm.txt = NoteTextBox.Text
     End Sub
 

@@ -106,7 +106,7 @@ Public Class AppTests
                          Assert.Equal(14.0F, pen.NoteTextBox.Font.Size)
                          pen.ThicknessInput.Value = 9
                          pen.TransparencyInput.Value = 30
-                         pen.StyleTwoRadio.Checked = True
+                         pen.ArrowRadio.Checked = True
                          pen.CapRoundRadio.Checked = True
                          pen.SizeInput.Value = 8
                          Assert.Equal(9, Global.My.Settings.penthi)
