@@ -88,7 +88,7 @@ Public NotInheritable Class ImageResizeForm
 		End If
 		ApplyImageSize()
 	End Sub
-	Private Sub DPIChangeUpdate(ByVal sender As Object, ByVal e As EventArgs) Handles InchHeightBox.KeyUp, InchHeightBox.ValueChanged, InchWidthBox.KeyUp, InchWidthBox.ValueChanged
+	Private Sub InchChangeUpdate(ByVal sender As Object, ByVal e As EventArgs) Handles InchHeightBox.KeyUp, InchHeightBox.ValueChanged, InchWidthBox.KeyUp, InchWidthBox.ValueChanged
 		If InchRadio.Checked And AllowUpdate Then
 			ApplyImageSize()
 			If MaintainAspectRatio Then

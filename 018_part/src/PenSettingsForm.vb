@@ -42,7 +42,7 @@ Public Class PenSettingsForm
 
     End Sub
 
-    Private Sub panelPenColor_Click(sender As Object, e As MouseEventArgs) Handles ColorSwatch.Click
+    Private Sub ColorSwatch_Click(sender As Object, e As MouseEventArgs) Handles ColorSwatch.Click
         PenColorDialog.ShowDialog()
         ColorSwatch.BackColor = PenColorDialog.Color
         My.Settings.pencol = PenColorDialog.Color
@@ -99,7 +99,7 @@ Public Class PenSettingsForm
         My.Forms.EditorForm.arlength = SizeInput.Value / 2
     End Sub
 
-    Private Sub TextBoxYaz_Click(ByVal sender As TextBox, ByVal e As EventArgs) Handles NoteTextBox.Click
+    Private Sub NoteTextBox_Click(ByVal sender As TextBox, ByVal e As EventArgs) Handles NoteTextBox.Click
         InsertButton.Focus()
         sender.Focus()
 

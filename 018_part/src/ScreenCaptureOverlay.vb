@@ -298,7 +298,7 @@ Partial Public Class ScreenCaptureOverlay
         End If
     End Sub
 
-    Private Sub timerpaint(ByVal sender As Object, ByVal e As EventArgs) Handles PaintTimer.Tick
+    Private Sub PaintTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles PaintTimer.Tick
         PaintTimer.Stop()
         zonedef = False
     End Sub
@@ -310,7 +310,7 @@ Partial Public Class ScreenCaptureOverlay
         My.Forms.MainWindow.mtmr2.Enabled = True
     End Sub
 
-    Private Sub timercache(ByVal sender As Object, ByVal e As EventArgs) Handles FollowTimer.Tick
+    Private Sub FollowTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles FollowTimer.Tick
         ' FollowTimer runs once, after load, to move the overlay onto zone_entiere.
         FollowTimer.Enabled = False
         Me.Location = My.Forms.MainWindow.zone_entiere

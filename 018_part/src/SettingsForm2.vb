@@ -112,7 +112,7 @@ Public Class SettingsForm2
                 btn.Tag = prop
                 btn.Anchor = AnchorStyles.Top Or AnchorStyles.Right 'to keep in view
                 Me.DisplayPage.Controls.Add(btn)
-                AddHandler btn.Click, AddressOf Button_Click
+                AddHandler btn.Click, AddressOf DefaultButton_Click
                 HelpToolTip.SetToolTip(btn, "Set the default value for this property.")
                 y += 23
             Next
@@ -146,7 +146,7 @@ Public Class SettingsForm2
         End If
     End Sub
 
-    Private Sub Button_Click(sender As Button, e As EventArgs)
+    Private Sub DefaultButton_Click(sender As Button, e As EventArgs)
         Try
             Dim prop As String = CStr(sender.Tag)
             Dim sp As SettingsProperty = My.Settings.Properties(prop)
@@ -179,7 +179,7 @@ Public Class SettingsForm2
         End Try
     End Sub
 
-    Private Sub bDefaultAll_Click(sender As Button, e As EventArgs) Handles SelectAllButton.Click, CheckAllButton.Click
+    Private Sub CheckAllButtons_Click(sender As Button, e As EventArgs) Handles SelectAllButton.Click, CheckAllButton.Click
         SetAllChecked(sender.Tag = "1")
     End Sub
 

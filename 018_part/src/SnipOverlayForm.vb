@@ -27,7 +27,7 @@ Public NotInheritable Class SnipOverlayForm
         InitializeComponent()
     End Sub
 
-    Private Sub NoBorder_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub SnipOverlayForm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         My.Forms.res_frame.Close()
 
@@ -70,7 +70,7 @@ Public NotInheritable Class SnipOverlayForm
 
     Public Declare Function SetForegroundWindow Lib "user32" (ByVal hWnd As IntPtr) As Integer
     'click screen to start selection
-    Private Sub NoBorder_MouseDown(sender As Object, e As EventArgs) Handles MyBase.MouseDown
+    Private Sub SnipOverlayForm_MouseDown(sender As Object, e As EventArgs) Handles MyBase.MouseDown
 
         If _isCapturing = True Then
             Exit Sub
@@ -95,7 +95,7 @@ Public NotInheritable Class SnipOverlayForm
     End Sub
 
     'mouse up
-    Private Sub NoBorder_MouseUp(sender As Object, e As EventArgs) Handles MyBase.MouseUp
+    Private Sub SnipOverlayForm_MouseUp(sender As Object, e As EventArgs) Handles MyBase.MouseUp
 
         ' Fewer than five points counts as a click, not an outline; the list is reset and
         ' MainWindow is shown again.
@@ -221,7 +221,7 @@ Public NotInheritable Class SnipOverlayForm
     End Sub
 
     'mouse move while recording
-    Private Sub NoBorder_MouseMove(sender As Object, e As EventArgs) Handles MyBase.MouseMove, MyBase.MouseLeave
+    Private Sub SnipOverlayForm_MouseMove(sender As Object, e As EventArgs) Handles MyBase.MouseMove, MyBase.MouseLeave
 
         ' MouseLeave also lands here and appends the current position.
         If _isCapturing = True Then
@@ -369,13 +369,13 @@ Public NotInheritable Class SnipOverlayForm
     End Sub
 
     'Timer 1 für zeichnung
-    Private Sub Positionierung(ByVal sender As Object, ByVal e As EventArgs) Handles RedrawTimer.Tick
+    Private Sub RedrawTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles RedrawTimer.Tick
         RedrawTimer.Enabled = False
         isPainting = False
     End Sub
 
     'Timer2 für Positionierung
-    Private Sub Timer2_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles FollowTimer.Tick
+    Private Sub FollowTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles FollowTimer.Tick
 
         ' Runs once, aligning the overlay with the selection frame after load.
         FollowTimer.Enabled = False

@@ -41,7 +41,7 @@ Partial Public NotInheritable Class WaitForm
 
     End Sub
 
-    Private Sub ExitForm(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
+    Private Sub WaitForm_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
 
         ' ShowMainForm clears IsHidingWindow before Close, so its own close is not cancelled here.
         If Not IsHidingWindow Then
@@ -60,7 +60,7 @@ Partial Public NotInheritable Class WaitForm
 
     End Sub
 
-    Private Sub QuickLookForm(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub WaitForm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         ScreenCaptureOverlay.Close()
         SnipOverlayForm.Close()

@@ -13,14 +13,14 @@ Public NotInheritable Class WindowSizeDialog
         Height = CInt(116 + HeightUpDown.Value)
     End Sub
 
-    Private Sub CornerOptionsDialog_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+    Private Sub WindowSizeDialog_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         WidthUpDown.Value = My.Forms.MainWindow.TopBottomSize
         HeightUpDown.Value = My.Forms.MainWindow.SideSize
 
         m_Initialized = True
     End Sub
 
-    Private Sub HandleOk(ByVal sender As Object, ByVal e As EventArgs) Handles CloseButton.Click
+    Private Sub CloseButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles CloseButton.Click
         Close()
     End Sub
 End Class
