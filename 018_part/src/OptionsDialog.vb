@@ -8,10 +8,10 @@ Public NotInheritable Class OptionsDialog
 
         My.Forms.MainWindow.CaptureMode = 1
         My.Forms.MainWindow.AnimationMode = 1
-        Dim x = My.Forms.MainWindow.CaptureDialog.ShowDialog()
+        Dim result = My.Forms.MainWindow.CaptureDialog.ShowDialog()
 
         ' A cancelled capture keeps this window open, with both modes left at 1.
-        If x <> DialogResult.OK Then Exit Sub
+        If result <> DialogResult.OK Then Exit Sub
 
         Me.DialogResult = DialogResult.OK
         Me.Close()

@@ -46,7 +46,7 @@ Friend Module PrintScreenHook
     ''' <summary>
     ''' handle the shift key down
     ''' </summary>
-    Private shiftisdown1 As Boolean = False
+    Private shiftIsDown As Boolean = False
 
     Public Function IsEnabled() As Boolean
         Return hookHandle <> IntPtr.Zero
@@ -73,13 +73,13 @@ Friend Module PrintScreenHook
         ' 256 is WM_KEYDOWN and 257 is WM_KEYUP. Every Shift variant sets the same flag, and Print
         ' Screen acts on release.
         If wParam = CType(256, IntPtr) And (lParam.VirtualKey = Keys.ShiftKey Or lParam.VirtualKey = Keys.Shift Or lParam.VirtualKey = Keys.LShiftKey Or lParam.VirtualKey = Keys.RShiftKey) Then
-            shiftisdown1 = True
+            shiftIsDown = True
         ElseIf wParam = CType(257, IntPtr) Then
             If lParam.VirtualKey = Keys.ShiftKey Or lParam.VirtualKey = Keys.Shift Or lParam.VirtualKey = Keys.LShiftKey Or lParam.VirtualKey = Keys.RShiftKey Then
-                shiftisdown1 = False
+                shiftIsDown = False
             ElseIf lParam.VirtualKey = Keys.Snapshot Then
                 ' Settings values 1 to 4 choose the action. Any other value does nothing.
-                Select Case If(shiftisdown1, My.Settings.sprintbutton, My.Settings.printbutton)
+                Select Case If(shiftIsDown, My.Settings.sprintbutton, My.Settings.printbutton)
                     Case 1
                         My.Forms.MainWindow.Show()
                     Case 2

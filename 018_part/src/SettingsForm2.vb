@@ -6,7 +6,7 @@ Imports System.Xml
 Public Class SettingsForm2
 
     Private doDefaults As Boolean = False
-    Private jsonString As String = String.Empty
+    Private configXml As String = String.Empty
 
     Public Sub New()
         InitializeComponent()
@@ -227,22 +227,22 @@ Public Class SettingsForm2
                     xw.WriteStartElement("Setting")
                     xw.WriteAttributeString("name", conf)
                     Dim myType As Type = My.Settings.Properties(conf).PropertyType
-                    Dim ql As Control = Me.DisplayPage.Controls.Item("Control_" + conf)
+                    Dim valueControl As Control = Me.DisplayPage.Controls.Item("Control_" + conf)
                     If myType.Equals(GetType(String)) Then
-                        xw.WriteAttributeString("value", ql.Text)
+                        xw.WriteAttributeString("value", valueControl.Text)
                     ElseIf myType.Equals(GetType(Boolean)) Then
-                        xw.WriteAttributeString("value", CType(CType(ql, ComboBox).SelectedIndex = 0, String))
+                        xw.WriteAttributeString("value", CType(CType(valueControl, ComboBox).SelectedIndex = 0, String))
                     ElseIf myType.Equals(GetType(Integer)) Then
-                        If ql.GetType().Equals(GetType(NumericUpDown)) Then
-                            xw.WriteAttributeString("value", CType(CType(ql, NumericUpDown).Value, String))
+                        If valueControl.GetType().Equals(GetType(NumericUpDown)) Then
+                            xw.WriteAttributeString("value", CType(CType(valueControl, NumericUpDown).Value, String))
                         Else
-                            xw.WriteAttributeString("value", CType(CType(ql, ComboBox).SelectedIndex + ConfigFormLoader.RangeRules(conf)(0), String))
+                            xw.WriteAttributeString("value", CType(CType(valueControl, ComboBox).SelectedIndex + ConfigFormLoader.RangeRules(conf)(0), String))
                         End If
                     ElseIf myType.Equals(GetType(Color)) Then
-                        xw.WriteAttributeString("value", CType(ql.BackColor.ToArgb(), String)) 'to store transparency information
+                        xw.WriteAttributeString("value", CType(valueControl.BackColor.ToArgb(), String)) 'to store transparency information
                     ElseIf myType.Equals(GetType(Font)) Then
                         Dim fc As New System.Drawing.FontConverter
-                        xw.WriteAttributeString("value", fc.ConvertToString(ql.Font))
+                        xw.WriteAttributeString("value", fc.ConvertToString(valueControl.Font))
                     End If
                     xw.WriteEndElement()
                 End If
@@ -281,7 +281,7 @@ Public Class SettingsForm2
             LoadingLabel.Visible = True
             LoadingLabel.Refresh()
             PathTextBox.BackColor = System.Drawing.Color.LightGray
-            jsonString = File.ReadAllText(filename)
+            configXml = File.ReadAllText(filename)
             PathTextBox.Text = filename
 
             RowsPanel.Controls.Clear()
@@ -289,7 +289,7 @@ Public Class SettingsForm2
 
             Dim y As Integer = 2
 
-            Dim reader As XmlTextReader = New XmlTextReader(New StringReader(jsonString))
+            Dim reader As XmlTextReader = New XmlTextReader(New StringReader(configXml))
             reader.XmlResolver = Nothing
             While (reader.Read())
                 If (reader.NodeType = XmlNodeType.Element AndAlso reader.Name = "Setting" AndAlso ConfigFormLoader.LabelPairs.ContainsKey(reader.GetAttribute("name"))) Then
@@ -322,7 +322,7 @@ Public Class SettingsForm2
         LoadingLabel.Refresh()
         PathTextBox.BackColor = System.Drawing.Color.LightGray
 
-        ConfigFormLoader.LoadSettingsXml(jsonString, True)
+        ConfigFormLoader.LoadSettingsXml(configXml, True)
 
         PathTextBox.BackColor = System.Drawing.Color.White
         LoadingLabel.Visible = False

@@ -28,7 +28,7 @@ Partial Public NotInheritable Class WaitForm
 
     End Sub
 
-    Private LastLeft As Point = New Point(10, 10)
+    Private LastLocation As Point = New Point(10, 10)
     Private TickCountStart As Integer
 
     Public Sub ShowMainForm()
@@ -126,14 +126,14 @@ Partial Public NotInheritable Class WaitForm
 
         IsHidingWindow = False
 
-        LastLeft = Me.Location
+        LastLocation = Me.Location
 
         ' Off screen before measuring; the loop below spins 50 ms on the UI thread.
         Me.Location = New Point(0, 10000)
 
-        Dim TickLastLeft As Integer = Environment.TickCount
+        Dim TickMovedAway As Integer = Environment.TickCount
         Do
-        Loop While Environment.TickCount - TickLastLeft < 50
+        Loop While Environment.TickCount - TickMovedAway < 50
 
         Dim NewRect As WindowRect
         NewRect = New WindowRect
@@ -146,7 +146,7 @@ Partial Public NotInheritable Class WaitForm
         ' skips the 500 ms wait next time.
         If W <= 0 Or H <= 0 Then
 
-            Me.Location = LastLeft
+            Me.Location = LastLocation
 
             SetForegroundWindow(Me.Handle)
             IsHidingWindow = True
@@ -164,7 +164,7 @@ Partial Public NotInheritable Class WaitForm
         End If
 
         Do
-        Loop While Environment.TickCount - TickLastLeft < 10
+        Loop While Environment.TickCount - TickMovedAway < 10
 
         SetForegroundWindow(OverlayWindow.Handle)
 
