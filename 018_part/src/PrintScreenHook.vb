@@ -84,7 +84,7 @@ Friend Module PrintScreenHook
                         My.Forms.MainWindow.Show()
                     Case 2
                         My.Forms.MainWindow.Hide()
-                        ' The flag is set before ajs is called so that ajs sees it.
+                        ' The flag is set before CheckForegroundWindow is called so that it sees it.
                         My.Forms.WaitForm.IsHidingWindow = True
                         My.Forms.WaitForm.CheckForegroundWindow()
                     Case 3

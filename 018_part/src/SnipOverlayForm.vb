@@ -216,7 +216,7 @@ Public NotInheritable Class SnipOverlayForm
         My.Forms.OverlayWindow.scr = Screen.FromRectangle(New Rectangle(CInt(x), CInt(y), CInt(w), CInt(h))).Bounds
         My.Forms.OverlayWindow.NewBildchenPack(LivePic, False, True)
 
-        ' Closing runs OnClosing, which switches the SelectionForm timers.
+        ' Closing runs OnClosing, which switches the MainWindow timers.
         Me.Close()
     End Sub
 
@@ -275,7 +275,7 @@ Public NotInheritable Class SnipOverlayForm
                 Dim templist As New List(Of Point)
                 Dim lastTemp As Point = _mousePoints(0)
                 Dim iCount As Integer = 0
-                ' Subtracting FrameLocation gives client coordinates, since FollowTimer places the
+                ' Subtracting zone_entiere gives client coordinates, since FollowTimer places the
                 ' form there.
                 templist.Add(New Point(_mousePoints(0).X - My.Forms.MainWindow.zone_entiere.X, _mousePoints(0).Y - My.Forms.MainWindow.zone_entiere.Y))
 
