@@ -5,7 +5,7 @@ Partial Public NotInheritable Class JpegQualityForm
     End Sub
 
     Private Sub QualityTrack_Scroll(ByVal sender As Object, ByVal e As EventArgs) Handles QualityTrack.Scroll
-        Me.ValueLabel.Text = CStr(Me.QualityTrack.Value) & ""
+        Me.ValueLabel.Text = CStr(Me.QualityTrack.Value)
     End Sub
 
     Private Sub OkButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles OkButton.Click
@@ -22,7 +22,7 @@ Partial Public NotInheritable Class JpegQualityForm
     Private Sub JpegQualityForm_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         ' The stored value must lie within the bar's 0 to 100 range, or setting Value throws.
         Me.QualityTrack.Value = My.Settings.JPEGquality
-        Me.ValueLabel.Text = CStr(Me.QualityTrack.Value) & ""
+        Me.ValueLabel.Text = CStr(Me.QualityTrack.Value)
     End Sub
 
     Private Sub CancelButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles CancelButton.Click

@@ -18,7 +18,7 @@ Module UpdateManager
 
     Public Function GetDataFolder(forAllUsers As Boolean) As String
         ' Creation failures are ignored and the path is returned anyway.
-        Dim folder As String = If(forAllUsers = True, My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData, My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData)
+        Dim folder As String = If(forAllUsers, My.Computer.FileSystem.SpecialDirectories.AllUsersApplicationData, My.Computer.FileSystem.SpecialDirectories.CurrentUserApplicationData)
         Try
             If Not Directory.Exists(folder & "\updates") Then Directory.CreateDirectory(folder & "\updates")
         Catch
@@ -143,7 +143,7 @@ Module UpdateManager
     Public Function GetUpdateNotes() As String
         ' GetUpdateSummary refills NotesHtml as a side effect, so it only runs when NotesHtml is
         ' empty.
-        If NotesHtml = String.Empty = True AndAlso GetUpdateSummary() = String.Empty = True Then Return String.Empty
+        If NotesHtml = String.Empty AndAlso GetUpdateSummary() = String.Empty Then Return String.Empty
 
         Return NotesHtml.Replace("</br>", String.Empty)
     End Function
