@@ -25,11 +25,11 @@ Public NotInheritable Class MapiMailSender
         ".gif",
         ".htm"}
 
-    <DllImport("MAPI32.DLL")> Private Shared Function MAPISendMail(ByVal sess As IntPtr, ByVal hwnd As IntPtr, ByVal message As NativeRecord2,
+    <DllImport("MAPI32.DLL")> Private Shared Function MAPISendMail(ByVal sess As IntPtr, ByVal hwnd As IntPtr, ByVal message As MapiMessage,
     ByVal flg As Integer, ByVal rsv As Integer) As Integer
     End Function
 
-    Dim Recents As New List(Of NativeRecord)
+    Dim Recipients As New List(Of MapiRecipDesc)
     Dim Checkeds As New List(Of String)
     Dim CheckedsCount As Integer
 

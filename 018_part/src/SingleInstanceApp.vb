@@ -103,11 +103,11 @@ Friend NotInheritable Class SingleInstanceApp
 End Class
 
 <System.Runtime.InteropServices.StructLayout(System.Runtime.InteropServices.LayoutKind.Sequential)>
-Friend NotInheritable Class NativeRecord
-    Public Id As Integer
-    Public Kind As Integer
-    Public Title As String
-    Public Path As String
-    Public Size As Integer
-    Public Handle As IntPtr
+Friend NotInheritable Class MapiRecipDesc
+    Public Reserved As Integer
+    Public RecipClass As Integer
+    Public Name As String
+    Public Address As String
+    Public EIDSize As Integer
+    Public EntryID As IntPtr
 End Class
