@@ -19,7 +19,7 @@ Friend NotInheritable Class SingleInstanceApp
     Private Sub SingleInstanceApp_StartupNextInstance(ByVal sender As Object, ByVal e As Microsoft.VisualBasic.ApplicationServices.StartupNextInstanceEventArgs) Handles Me.StartupNextInstance
 
         Dim bExit As Boolean = False
-        Dim sInputFilename As String = String.Empty
+        Dim sCommand As String = String.Empty
         For Each cmd As String In e.CommandLine
             ' The switch is the last character of each argument, so any prefix such as "/" or "-"
             ' is ignored.
@@ -29,11 +29,11 @@ Friend NotInheritable Class SingleInstanceApp
                     bExit = True
                 Case "f", "A"
                     ' The letter itself, not a file name, is what ExecuteCommand receives.
-                    sInputFilename = switch
+                    sCommand = switch
                     bExit = False
                     Exit For
                 Case "I", "t"
-                    sInputFilename = switch
+                    sCommand = switch
                     bExit = True
                     Exit For
             End Select
@@ -57,10 +57,10 @@ Friend NotInheritable Class SingleInstanceApp
             e.BringToForeground = True
         End If
         ' With no command letter a relaunch only closes forms and toggles the tray.
-        If sInputFilename.Length <= 0 Then
+        If sCommand.Length <= 0 Then
             Return
         End If
-        PrintScreenHook.ExecuteCommand(sInputFilename)
+        PrintScreenHook.ExecuteCommand(sCommand)
 
     End Sub
 
