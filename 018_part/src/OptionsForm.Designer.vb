@@ -129,11 +129,11 @@ Partial Public NotInheritable Class OptionsForm
         Me._components = New System.ComponentModel.Container()
         Me.HeaderLabel = New Label()
         Me.ContentPanel = New Panel()
-        Me.FirstOptionRadio = New RadioButton()
-        Me.SecondOptionRadio = New RadioButton()
-        Me.ThirdOptionRadio = New RadioButton()
-        Me.FourthOptionRadio = New RadioButton()
-        Me.FifthOptionRadio = New RadioButton()
+        Me.DatePosition3Radio = New RadioButton()
+        Me.DatePosition2Radio = New RadioButton()
+        Me.DatePosition1Radio = New RadioButton()
+        Me.DatePosition0Radio = New RadioButton()
+        Me.DatePosition4Radio = New RadioButton()
         Me.DateFormatComboBox = New ComboBox()
         Me.OptionsGroup = New GroupBox()
         Me.PrimaryLabel = New Label()
@@ -252,8 +252,8 @@ Partial Public NotInheritable Class OptionsForm
             {Me.StandardDirCheckBox, "Eigener Standardordner"}, {Me.StandardDirTextBox, "Standardordner"},
             {Me.MagnifierCheckBox, "Lupe anzeigen"}, {Me.MagnifierCtrlCheckBox, "Lupe mit Strg"}, {Me.ShowSizeComboBox, "Größe anzeigen"},
             {Me.FreehandBorderCheckBox, "Freihand-Rand anzeigen"}, {Me.FreehandBorderUpDown, "Freihand-Rand"}, {Me.FreehandBackgroundPanel, "Freihand-Hintergrund"},
-            {Me.FourthOptionRadio, "Datum oben links"}, {Me.ThirdOptionRadio, "Datum oben rechts"}, {Me.SecondOptionRadio, "Datum unten links"},
-            {Me.FirstOptionRadio, "Datum unten rechts"}, {Me.FifthOptionRadio, "Datum Mitte"}}
+            {Me.DatePosition0Radio, "Datum oben links"}, {Me.DatePosition1Radio, "Datum oben rechts"}, {Me.DatePosition2Radio, "Datum unten links"},
+            {Me.DatePosition3Radio, "Datum unten rechts"}, {Me.DatePosition4Radio, "Datum Mitte"}}
         For row As Integer = 0 To rows.GetUpperBound(0)
             Dim x As Integer = If(row < 23, 10, 540)
             Dim y As Integer = 10 + (row Mod 23) * 26
@@ -323,7 +323,7 @@ Partial Public NotInheritable Class OptionsForm
         AddHandler Me.SmoothingUpDown.ValueChanged, AddressOf OnSmoothingChanged
         AddHandler Me.DateFormatComboBox.SelectedIndexChanged, AddressOf OnDateFormatChanged
         AddHandler Me.DateTransparencyUpDown.ValueChanged, AddressOf OnDateTransparencyChanged
-        For Each radio As RadioButton In {Me.FirstOptionRadio, Me.SecondOptionRadio, Me.ThirdOptionRadio, Me.FourthOptionRadio, Me.FifthOptionRadio}
+        For Each radio As RadioButton In {Me.DatePosition3Radio, Me.DatePosition2Radio, Me.DatePosition1Radio, Me.DatePosition0Radio, Me.DatePosition4Radio}
             AddHandler radio.CheckedChanged, AddressOf OnDatePositionChanged
         Next
         AddHandler Me.ShowErrorCheckBox.CheckedChanged, AddressOf OnShowErrorChanged

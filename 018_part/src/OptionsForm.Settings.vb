@@ -34,16 +34,16 @@ Partial Public Class OptionsForm
         DateColorPanel1.BackColor = settings.datecol1
         DateColorPanel2.BackColor = settings.datecol2
         DateTransparencyUpDown.Value = settings.datetransp
-        Dim rb As RadioButton = FifthOptionRadio
+        Dim rb As RadioButton = DatePosition4Radio
         Select Case settings.datepos
             Case 0
-                rb = FourthOptionRadio
+                rb = DatePosition0Radio
             Case 1
-                rb = ThirdOptionRadio
+                rb = DatePosition1Radio
             Case 2
-                rb = SecondOptionRadio
+                rb = DatePosition2Radio
             Case 3
-                rb = FirstOptionRadio
+                rb = DatePosition3Radio
         End Select
         rb.Checked = True
         DateFormatComboBox.SelectedIndex = settings.dateformat
@@ -138,7 +138,7 @@ Partial Public Class OptionsForm
             .datecol2 = DateColorPanel2.BackColor
             .datetransp = CInt(DateTransparencyUpDown.Value)
 
-            .datepos = If(FourthOptionRadio.Checked, 0, If(ThirdOptionRadio.Checked, 1, If(SecondOptionRadio.Checked, 2, If(FirstOptionRadio.Checked, 3, 4))))
+            .datepos = If(DatePosition0Radio.Checked, 0, If(DatePosition1Radio.Checked, 1, If(DatePosition2Radio.Checked, 2, If(DatePosition3Radio.Checked, 3, 4))))
             .dateformat = DateFormatComboBox.SelectedIndex
 
             ' Erweiterte Einstellungen 

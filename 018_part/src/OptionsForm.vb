@@ -3,11 +3,11 @@ Partial Public NotInheritable Class OptionsForm
 
     Friend WithEvents HeaderLabel As Label
     Friend WithEvents ContentPanel As Panel
-    Friend WithEvents FirstOptionRadio As RadioButton
-    Friend WithEvents SecondOptionRadio As RadioButton
-    Friend WithEvents ThirdOptionRadio As RadioButton
-    Friend WithEvents FourthOptionRadio As RadioButton
-    Friend WithEvents FifthOptionRadio As RadioButton
+    Friend WithEvents DatePosition3Radio As RadioButton
+    Friend WithEvents DatePosition2Radio As RadioButton
+    Friend WithEvents DatePosition1Radio As RadioButton
+    Friend WithEvents DatePosition0Radio As RadioButton
+    Friend WithEvents DatePosition4Radio As RadioButton
     Friend WithEvents DateFormatComboBox As ComboBox
     Friend WithEvents OptionsGroup As GroupBox
     Friend WithEvents PrimaryLabel As Label
