@@ -149,9 +149,9 @@ Partial Public Class ScreenCaptureOverlay
         Else
             bpaint = False
             _selectionStart = New Point(20000, 20000)
-            Dim fsize = con_affiche_mirror
-            If _invertMode = True Then fsize = Not fsize
-            UpdateSelection(fsize, True)
+            Dim showLoupe = con_affiche_mirror
+            If _invertMode = True Then showLoupe = Not showLoupe
+            UpdateSelection(showLoupe, True)
             My.Forms.MainWindow.Show()
             _selectionEnd = New Point()
         End If
@@ -180,9 +180,9 @@ Partial Public Class ScreenCaptureOverlay
         ' Pumps pending messages so queued paints run before the next invalidate.
         Application.DoEvents()
         ' The magnifier shows when the setting is on XOR Ctrl is held.
-        Dim tmpshft As Boolean = con_affiche_mirror
-        If _invertMode = True Then tmpshft = Not tmpshft
-        UpdateSelection(tmpshft, supdecoude)
+        Dim showLoupe As Boolean = con_affiche_mirror
+        If _invertMode = True Then showLoupe = Not showLoupe
+        UpdateSelection(showLoupe, supdecoude)
         supdecoude = False
     End Sub
 
@@ -259,15 +259,15 @@ Partial Public Class ScreenCaptureOverlay
 
     End Sub
 
-    Public Sub UpdateSelection(ByVal addzt As Boolean, ByVal force As Boolean)
+    Public Sub UpdateSelection(ByVal showLoupe As Boolean, ByVal force As Boolean)
         ' At most one invalidate runs per paint cycle, unless force is set.
         If zonedef = True And force = False Then Return
         zonedef = True
         ' A selection rectangle is drawn only while a drag is in progress and no capture has
         ' begun.
         drawzoom = _selectionStart <> New Point(20000, 20000) And Not _isCapturing
-        If drawzoom Or addzt Or force Then
-            drawloupe = addzt
+        If drawzoom Or showLoupe Or force Then
+            drawloupe = showLoupe
             forcepaint = force
             If force = True Then
                 Me.Invalidate()
@@ -277,7 +277,7 @@ Partial Public Class ScreenCaptureOverlay
                 ' gdis, gdif and gdisinfobox hold the areas drawn by the last paint, and only
                 ' those are invalidated.
                 Dim tmprg As New Region(gdis)
-                If addzt = True Then
+                If showLoupe = True Then
                     tmprg.Union(gdif)
                 Else
                     gdif = New Rectangle()
@@ -314,9 +314,9 @@ Partial Public Class ScreenCaptureOverlay
         ' FollowTimer runs once, after load, to move the overlay onto zone_entiere.
         FollowTimer.Enabled = False
         Me.Location = My.Forms.MainWindow.zone_entiere
-        Dim ctrlindpe As Boolean = con_affiche_mirror
-        If _invertMode = True Then ctrlindpe = Not ctrlindpe
-        UpdateSelection(ctrlindpe, False)
+        Dim showLoupe As Boolean = con_affiche_mirror
+        If _invertMode = True Then showLoupe = Not showLoupe
+        UpdateSelection(showLoupe, False)
     End Sub
 
 #End Region
