@@ -22,46 +22,46 @@ Partial Class OptionsDialog
     '不要使用代码编辑器修改它。
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.FirstButton = New System.Windows.Forms.Button()
-        Me.SecondButton = New System.Windows.Forms.Button()
-        Me.ConfigureButton = New System.Windows.Forms.Button()
+        Me.PasteUiaButton = New System.Windows.Forms.Button()
+        Me.AjsToUiaButton = New System.Windows.Forms.Button()
+        Me.CaptureButton = New System.Windows.Forms.Button()
         Me.OkButton = New System.Windows.Forms.Button()
-        Me.EnableCheckBox = New System.Windows.Forms.CheckBox()
+        Me.CheckSnippetCheckBox = New System.Windows.Forms.CheckBox()
         Me.SuspendLayout()
         '
-        'FirstButton
+        'PasteUiaButton
         '
-        Me.FirstButton.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+        Me.PasteUiaButton.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.FirstButton.Location = New System.Drawing.Point(12, 47)
-        Me.FirstButton.Name = "PasteUiaButton"
-        Me.FirstButton.Size = New System.Drawing.Size(217, 29)
-        Me.FirstButton.TabIndex = 0
-        Me.FirstButton.Text = "New Paste To UI"
-        Me.FirstButton.UseVisualStyleBackColor = True
+        Me.PasteUiaButton.Location = New System.Drawing.Point(12, 47)
+        Me.PasteUiaButton.Name = "PasteUiaButton"
+        Me.PasteUiaButton.Size = New System.Drawing.Size(217, 29)
+        Me.PasteUiaButton.TabIndex = 0
+        Me.PasteUiaButton.Text = "New Paste To UI"
+        Me.PasteUiaButton.UseVisualStyleBackColor = True
         '
-        'SecondButton
+        'AjsToUiaButton
         '
-        Me.SecondButton.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+        Me.AjsToUiaButton.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.SecondButton.Location = New System.Drawing.Point(12, 12)
-        Me.SecondButton.Name = "AjsToUiaButton"
-        Me.SecondButton.Size = New System.Drawing.Size(217, 29)
-        Me.SecondButton.TabIndex = 1
-        Me.SecondButton.Text = "Cross Platform To UI"
-        Me.SecondButton.UseVisualStyleBackColor = True
+        Me.AjsToUiaButton.Location = New System.Drawing.Point(12, 12)
+        Me.AjsToUiaButton.Name = "AjsToUiaButton"
+        Me.AjsToUiaButton.Size = New System.Drawing.Size(217, 29)
+        Me.AjsToUiaButton.TabIndex = 1
+        Me.AjsToUiaButton.Text = "Cross Platform To UI"
+        Me.AjsToUiaButton.UseVisualStyleBackColor = True
         '
-        'ConfigureButton
+        'CaptureButton
         '
-        Me.ConfigureButton.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
+        Me.CaptureButton.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.ConfigureButton.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Italic, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.ConfigureButton.Location = New System.Drawing.Point(12, 105)
-        Me.ConfigureButton.Name = "CaptureButton"
-        Me.ConfigureButton.Size = New System.Drawing.Size(217, 29)
-        Me.ConfigureButton.TabIndex = 2
-        Me.ConfigureButton.Text = "Capture / Animation Mode"
-        Me.ConfigureButton.UseVisualStyleBackColor = True
+        Me.CaptureButton.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Italic, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.CaptureButton.Location = New System.Drawing.Point(12, 105)
+        Me.CaptureButton.Name = "CaptureButton"
+        Me.CaptureButton.Size = New System.Drawing.Size(217, 29)
+        Me.CaptureButton.TabIndex = 2
+        Me.CaptureButton.Text = "Capture / Animation Mode"
+        Me.CaptureButton.UseVisualStyleBackColor = True
         '
         'OkButton
         '
@@ -75,28 +75,28 @@ Partial Class OptionsDialog
         Me.OkButton.Text = "Start Prolicu UI Editor"
         Me.OkButton.UseVisualStyleBackColor = True
         '
-        'EnableCheckBox
+        'CheckSnippetCheckBox
         '
-        Me.EnableCheckBox.AutoSize = True
-        Me.EnableCheckBox.Checked = True
-        Me.EnableCheckBox.CheckState = System.Windows.Forms.CheckState.Checked
-        Me.EnableCheckBox.Location = New System.Drawing.Point(12, 82)
-        Me.EnableCheckBox.Name = "CheckBox1"
-        Me.EnableCheckBox.Size = New System.Drawing.Size(221, 17)
-        Me.EnableCheckBox.TabIndex = 4
-        Me.EnableCheckBox.Text = "ASYNC Load, Check snippet before proceed"
-        Me.EnableCheckBox.UseVisualStyleBackColor = True
+        Me.CheckSnippetCheckBox.AutoSize = True
+        Me.CheckSnippetCheckBox.Checked = True
+        Me.CheckSnippetCheckBox.CheckState = System.Windows.Forms.CheckState.Checked
+        Me.CheckSnippetCheckBox.Location = New System.Drawing.Point(12, 82)
+        Me.CheckSnippetCheckBox.Name = "CheckBox1"
+        Me.CheckSnippetCheckBox.Size = New System.Drawing.Size(221, 17)
+        Me.CheckSnippetCheckBox.TabIndex = 4
+        Me.CheckSnippetCheckBox.Text = "ASYNC Load, Check snippet before proceed"
+        Me.CheckSnippetCheckBox.UseVisualStyleBackColor = True
         '
         'OptionsDialog
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(241, 181)
-        Me.Controls.Add(Me.EnableCheckBox)
+        Me.Controls.Add(Me.CheckSnippetCheckBox)
         Me.Controls.Add(Me.OkButton)
-        Me.Controls.Add(Me.ConfigureButton)
-        Me.Controls.Add(Me.SecondButton)
-        Me.Controls.Add(Me.FirstButton)
+        Me.Controls.Add(Me.CaptureButton)
+        Me.Controls.Add(Me.AjsToUiaButton)
+        Me.Controls.Add(Me.PasteUiaButton)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedToolWindow
         Me.Name = "w"
         Me.Text = "Settings"
@@ -105,9 +105,9 @@ Partial Class OptionsDialog
 
     End Sub
 
-    Friend WithEvents FirstButton As Button
-    Friend WithEvents SecondButton As Button
-    Friend WithEvents ConfigureButton As Button
+    Friend WithEvents PasteUiaButton As Button
+    Friend WithEvents AjsToUiaButton As Button
+    Friend WithEvents CaptureButton As Button
     Friend WithEvents OkButton As Button
-    Friend WithEvents EnableCheckBox As CheckBox
+    Friend WithEvents CheckSnippetCheckBox As CheckBox
 End Class

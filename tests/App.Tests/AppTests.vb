@@ -80,14 +80,14 @@ Public Class AppTests
                          Global.My.Forms.MainWindow.CaptureDialog = Answering(DialogResult.Cancel)
                          Dim dialog = Global.My.Forms.OptionsDialog
                          dialog.Show()
-                         dialog.ConfigureButton.PerformClick()
+                         dialog.CaptureButton.PerformClick()
                          Assert.False(dialog.IsDisposed)
                          Global.My.Forms.MainWindow.CaptureDialog = Answering(DialogResult.OK)
-                         dialog.EnableCheckBox.Checked = False
+                         dialog.CheckSnippetCheckBox.Checked = False
                          Assert.False(Global.My.Forms.MainWindow.CheckSnippetBeforeProceed)
-                         dialog.EnableCheckBox.Checked = True
+                         dialog.CheckSnippetCheckBox.Checked = True
                          Assert.True(Global.My.Forms.MainWindow.CheckSnippetBeforeProceed)
-                         dialog.ConfigureButton.PerformClick()
+                         dialog.CaptureButton.PerformClick()
                          Assert.Equal(1, Global.My.Forms.MainWindow.CaptureMode)
                          Assert.Equal(1, Global.My.Forms.MainWindow.AnimationMode)
                          Assert.Equal(DialogResult.OK, dialog.DialogResult)
