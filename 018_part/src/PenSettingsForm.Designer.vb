@@ -25,7 +25,7 @@ Partial Class PenSettingsForm
     Private Sub InitializeComponent()
         Me.ThicknessLabel = New System.Windows.Forms.Label()
         Me.ThicknessInput = New System.Windows.Forms.NumericUpDown()
-        Me.UnitLabel = New System.Windows.Forms.Label()
+        Me.TransparencyLabel = New System.Windows.Forms.Label()
         Me.TransparencyInput = New System.Windows.Forms.NumericUpDown()
         Me.PercentLabel = New System.Windows.Forms.Label()
         Me.ColorLabel = New System.Windows.Forms.Label()
@@ -44,17 +44,17 @@ Partial Class PenSettingsForm
         Me.CapRoundRadio = New System.Windows.Forms.RadioButton()
         Me.CapNoneRadio = New System.Windows.Forms.RadioButton()
         Me.CapOptionsPanel = New System.Windows.Forms.Panel()
-        Me.SizePanel = New System.Windows.Forms.Panel()
-        Me.SizeInput = New System.Windows.Forms.NumericUpDown()
-        Me.SizeLabel = New System.Windows.Forms.Label()
+        Me.ArrowLengthPanel = New System.Windows.Forms.Panel()
+        Me.ArrowLengthInput = New System.Windows.Forms.NumericUpDown()
+        Me.ArrowLengthLabel = New System.Windows.Forms.Label()
         Me.NoteTextBox = New System.Windows.Forms.TextBox()
         Me.EraserRadio = New System.Windows.Forms.RadioButton()
         CType(Me.ThicknessInput, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.TransparencyInput, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.LogoPicture, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.CapOptionsPanel.SuspendLayout()
-        Me.SizePanel.SuspendLayout()
-        CType(Me.SizeInput, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.ArrowLengthPanel.SuspendLayout()
+        CType(Me.ArrowLengthInput, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
         'Label1
@@ -79,13 +79,13 @@ Partial Class PenSettingsForm
         '
         'Label2
         '
-        Me.UnitLabel.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.UnitLabel.AutoSize = True
-        Me.UnitLabel.Location = New System.Drawing.Point(133, 14)
-        Me.UnitLabel.Name = "Label2"
-        Me.UnitLabel.Size = New System.Drawing.Size(69, 13)
-        Me.UnitLabel.TabIndex = 0
-        Me.UnitLabel.Text = "Şeffaflık (%)"
+        Me.TransparencyLabel.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.TransparencyLabel.AutoSize = True
+        Me.TransparencyLabel.Location = New System.Drawing.Point(133, 14)
+        Me.TransparencyLabel.Name = "Label2"
+        Me.TransparencyLabel.Size = New System.Drawing.Size(69, 13)
+        Me.TransparencyLabel.TabIndex = 0
+        Me.TransparencyLabel.Text = "Şeffaflık (%)"
         '
         'numericTransparence
         '
@@ -246,7 +246,7 @@ Partial Class PenSettingsForm
         'Panel4
         '
         Me.CapOptionsPanel.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.CapOptionsPanel.Controls.Add(Me.SizePanel)
+        Me.CapOptionsPanel.Controls.Add(Me.ArrowLengthPanel)
         Me.CapOptionsPanel.Controls.Add(Me.CapNoneRadio)
         Me.CapOptionsPanel.Controls.Add(Me.CapRoundRadio)
         Me.CapOptionsPanel.Controls.Add(Me.CapFlatRadio)
@@ -258,32 +258,32 @@ Partial Class PenSettingsForm
         '
         'Panel1
         '
-        Me.SizePanel.Controls.Add(Me.SizeInput)
-        Me.SizePanel.Controls.Add(Me.SizeLabel)
-        Me.SizePanel.Location = New System.Drawing.Point(0, 51)
-        Me.SizePanel.Name = "Panel1"
-        Me.SizePanel.Size = New System.Drawing.Size(137, 27)
-        Me.SizePanel.TabIndex = 22
+        Me.ArrowLengthPanel.Controls.Add(Me.ArrowLengthInput)
+        Me.ArrowLengthPanel.Controls.Add(Me.ArrowLengthLabel)
+        Me.ArrowLengthPanel.Location = New System.Drawing.Point(0, 51)
+        Me.ArrowLengthPanel.Name = "Panel1"
+        Me.ArrowLengthPanel.Size = New System.Drawing.Size(137, 27)
+        Me.ArrowLengthPanel.TabIndex = 22
         '
         'numericArrowLength
         '
-        Me.SizeInput.Location = New System.Drawing.Point(99, 3)
-        Me.SizeInput.Maximum = New Decimal(New Integer() {10, 0, 0, 0})
-        Me.SizeInput.Minimum = New Decimal(New Integer() {3, 0, 0, 0})
-        Me.SizeInput.Name = "numericArrowLength"
-        Me.SizeInput.Size = New System.Drawing.Size(35, 20)
-        Me.SizeInput.TabIndex = 6
-        Me.SizeInput.TextAlign = System.Windows.Forms.HorizontalAlignment.Center
-        Me.SizeInput.Value = New Decimal(New Integer() {4, 0, 0, 0})
+        Me.ArrowLengthInput.Location = New System.Drawing.Point(99, 3)
+        Me.ArrowLengthInput.Maximum = New Decimal(New Integer() {10, 0, 0, 0})
+        Me.ArrowLengthInput.Minimum = New Decimal(New Integer() {3, 0, 0, 0})
+        Me.ArrowLengthInput.Name = "numericArrowLength"
+        Me.ArrowLengthInput.Size = New System.Drawing.Size(35, 20)
+        Me.ArrowLengthInput.TabIndex = 6
+        Me.ArrowLengthInput.TextAlign = System.Windows.Forms.HorizontalAlignment.Center
+        Me.ArrowLengthInput.Value = New Decimal(New Integer() {4, 0, 0, 0})
         '
         'Label3
         '
-        Me.SizeLabel.AutoSize = True
-        Me.SizeLabel.Location = New System.Drawing.Point(6, 5)
-        Me.SizeLabel.Name = "Label3"
-        Me.SizeLabel.Size = New System.Drawing.Size(87, 13)
-        Me.SizeLabel.TabIndex = 0
-        Me.SizeLabel.Text = "Ok Yaması (Px)"
+        Me.ArrowLengthLabel.AutoSize = True
+        Me.ArrowLengthLabel.Location = New System.Drawing.Point(6, 5)
+        Me.ArrowLengthLabel.Name = "Label3"
+        Me.ArrowLengthLabel.Size = New System.Drawing.Size(87, 13)
+        Me.ArrowLengthLabel.TabIndex = 0
+        Me.ArrowLengthLabel.Text = "Ok Yaması (Px)"
         '
         'txtBox_TextToWrite
         '
@@ -332,7 +332,7 @@ Partial Class PenSettingsForm
         Me.Controls.Add(Me.ColorLabel)
         Me.Controls.Add(Me.PercentLabel)
         Me.Controls.Add(Me.TransparencyInput)
-        Me.Controls.Add(Me.UnitLabel)
+        Me.Controls.Add(Me.TransparencyLabel)
         Me.Controls.Add(Me.ThicknessInput)
         Me.Controls.Add(Me.ThicknessLabel)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.SizableToolWindow
@@ -347,9 +347,9 @@ Partial Class PenSettingsForm
         CType(Me.LogoPicture, System.ComponentModel.ISupportInitialize).EndInit()
         Me.CapOptionsPanel.ResumeLayout(False)
         Me.CapOptionsPanel.PerformLayout()
-        Me.SizePanel.ResumeLayout(False)
-        Me.SizePanel.PerformLayout()
-        CType(Me.SizeInput, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ArrowLengthPanel.ResumeLayout(False)
+        Me.ArrowLengthPanel.PerformLayout()
+        CType(Me.ArrowLengthInput, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
@@ -357,7 +357,7 @@ Partial Class PenSettingsForm
 
     Friend WithEvents ThicknessLabel As System.Windows.Forms.Label
     Friend WithEvents ThicknessInput As System.Windows.Forms.NumericUpDown
-    Friend WithEvents UnitLabel As System.Windows.Forms.Label
+    Friend WithEvents TransparencyLabel As System.Windows.Forms.Label
     Friend WithEvents TransparencyInput As System.Windows.Forms.NumericUpDown
     Friend WithEvents PercentLabel As System.Windows.Forms.Label
     Friend WithEvents ColorLabel As System.Windows.Forms.Label
@@ -376,9 +376,9 @@ Partial Class PenSettingsForm
     Friend WithEvents CapRoundRadio As System.Windows.Forms.RadioButton
     Friend WithEvents CapNoneRadio As System.Windows.Forms.RadioButton
     Friend WithEvents CapOptionsPanel As System.Windows.Forms.Panel
-    Friend WithEvents SizeInput As System.Windows.Forms.NumericUpDown
-    Friend WithEvents SizeLabel As System.Windows.Forms.Label
-    Friend WithEvents SizePanel As System.Windows.Forms.Panel
+    Friend WithEvents ArrowLengthInput As System.Windows.Forms.NumericUpDown
+    Friend WithEvents ArrowLengthLabel As System.Windows.Forms.Label
+    Friend WithEvents ArrowLengthPanel As System.Windows.Forms.Panel
     Friend WithEvents NoteTextBox As System.Windows.Forms.TextBox
     Friend WithEvents EraserRadio As System.Windows.Forms.RadioButton
 End Class

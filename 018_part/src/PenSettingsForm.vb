@@ -10,7 +10,7 @@ Public Class PenSettingsForm
         TransparencyInput.Value = My.Settings.transp
         PenColorDialog.Color = My.Settings.pencol
         ColorSwatch.BackColor = PenColorDialog.Color
-        SizeInput.Value = My.Forms.EditorForm.arlength * 2
+        ArrowLengthInput.Value = My.Forms.EditorForm.arlength * 2
 
         loaded = True
 
@@ -90,13 +90,13 @@ Public Class PenSettingsForm
 
     Private Sub RadioArrowCheckChanged(sender As RadioButton, e As EventArgs) Handles CapFlatRadio.CheckedChanged, CapRoundRadio.CheckedChanged, CapNoneRadio.CheckedChanged
         My.Forms.EditorForm.arpos = CInt(sender.Tag)
-        SizePanel.Visible = sender.Tag <> 2
+        ArrowLengthPanel.Visible = sender.Tag <> 2
 
     End Sub
 
-    Private Sub ArrowLengthNum(sender As Object, e As EventArgs) Handles SizeInput.ValueChanged
+    Private Sub ArrowLengthNum(sender As Object, e As EventArgs) Handles ArrowLengthInput.ValueChanged
         If Not loaded Then Exit Sub
-        My.Forms.EditorForm.arlength = SizeInput.Value / 2
+        My.Forms.EditorForm.arlength = ArrowLengthInput.Value / 2
     End Sub
 
     Private Sub NoteTextBox_Click(ByVal sender As TextBox, ByVal e As EventArgs) Handles NoteTextBox.Click

@@ -25,7 +25,7 @@ Partial Class WindowSizeDialog
         Me.CloseButton = New System.Windows.Forms.Button()
         Me.WidthUpDown = New System.Windows.Forms.NumericUpDown()
         Me.HeightUpDown = New System.Windows.Forms.NumericUpDown()
-        Me.SeparatorLabel = New System.Windows.Forms.Label()
+        Me.HeightLabel = New System.Windows.Forms.Label()
         Me.WidthLabel = New System.Windows.Forms.Label()
         Me.CaptionLabel = New System.Windows.Forms.Label()
         Me.PreviewPanel = New System.Windows.Forms.Panel()
@@ -64,15 +64,15 @@ Partial Class WindowSizeDialog
         Me.HeightUpDown.TextAlign = System.Windows.Forms.HorizontalAlignment.Center
         Me.HeightUpDown.Value = New Decimal(New Integer() {15, 0, 0, 0})
         '
-        'SeparatorLabel
+        'HeightLabel
         '
-        Me.SeparatorLabel.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.SeparatorLabel.AutoSize = True
-        Me.SeparatorLabel.Location = New System.Drawing.Point(106, 27)
-        Me.SeparatorLabel.Name = "Label1"
-        Me.SeparatorLabel.Size = New System.Drawing.Size(36, 13)
-        Me.SeparatorLabel.TabIndex = 0
-        Me.SeparatorLabel.Text = "Height"
+        Me.HeightLabel.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.HeightLabel.AutoSize = True
+        Me.HeightLabel.Location = New System.Drawing.Point(106, 27)
+        Me.HeightLabel.Name = "Label1"
+        Me.HeightLabel.Size = New System.Drawing.Size(36, 13)
+        Me.HeightLabel.TabIndex = 0
+        Me.HeightLabel.Text = "Height"
         '
         'WidthLabel
         '
@@ -110,7 +110,7 @@ Partial Class WindowSizeDialog
         Me.Controls.Add(Me.PreviewPanel)
         Me.Controls.Add(Me.CaptionLabel)
         Me.Controls.Add(Me.WidthLabel)
-        Me.Controls.Add(Me.SeparatorLabel)
+        Me.Controls.Add(Me.HeightLabel)
         Me.Controls.Add(Me.HeightUpDown)
         Me.Controls.Add(Me.WidthUpDown)
         Me.Controls.Add(Me.CloseButton)
@@ -129,7 +129,7 @@ Partial Class WindowSizeDialog
     Friend WithEvents CloseButton As Button
     Friend WithEvents WidthUpDown As NumericUpDown
     Friend WithEvents HeightUpDown As NumericUpDown
-    Friend WithEvents SeparatorLabel As Label
+    Friend WithEvents HeightLabel As Label
     Friend WithEvents WidthLabel As Label
     Friend WithEvents CaptionLabel As Label
     Friend WithEvents PreviewPanel As Panel

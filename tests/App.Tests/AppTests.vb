@@ -108,7 +108,7 @@ Public Class AppTests
                          pen.TransparencyInput.Value = 30
                          pen.ArrowRadio.Checked = True
                          pen.CapRoundRadio.Checked = True
-                         pen.SizeInput.Value = 8
+                         pen.ArrowLengthInput.Value = 8
                          Assert.Equal(9, Global.My.Settings.penthi)
                          Assert.Equal(30, Global.My.Settings.transp)
                          Dim editor = Global.My.Forms.EditorForm
