@@ -1,8 +1,7 @@
 namespace As400TerminalIntegration
 {
     /// <summary>
-    /// Texts of the terminal integration. The resource file behind them did not come with this
-    /// part, so they are kept here in their plainest form.
+    /// Texts of the terminal integration.
     /// </summary>
     internal static class Strings
     {
