@@ -9,27 +9,27 @@ namespace AgilityDataManagement.Serializers
     {
         public override void WriteJson(JsonWriter writer, object value, JsonSerializer serializer)
         {
-            var caseSwitch = (AutomationType)Enum.Parse(typeof(AutomationType), value.ToString());
-            string bool_value;
-            switch (caseSwitch)
+            var automationType = (AutomationType)Enum.Parse(typeof(AutomationType), value.ToString());
+            string typeText;
+            switch (automationType)
             {
                 case AutomationType.Automatic:
-                    bool_value = "SERVICE";
+                    typeText = "SERVICE";
                     break;
 
                 case AutomationType.Url:
-                    bool_value = "WEB URL";
+                    typeText = "WEB URL";
                     break;
 
                 case AutomationType.Hidden:
-                    bool_value = "HIDDEN";
+                    typeText = "HIDDEN";
                     break;
                 default:
-                    bool_value = "Manual";
+                    typeText = "Manual";
                     break;
             }
 
-            ((JValue)JToken.FromObject(bool_value)).WriteTo(writer);
+            ((JValue)JToken.FromObject(typeText)).WriteTo(writer);
         }
 
         public override object ReadJson(JsonReader reader, Type objectType, object existingValue, JsonSerializer serializer)
