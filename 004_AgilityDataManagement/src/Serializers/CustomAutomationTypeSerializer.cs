@@ -29,7 +29,7 @@ namespace AgilityDataManagement.Serializers
                     break;
             }
 
-            ((JValue)JToken.FromObject(typeText)).WriteTo(writer);
+            JToken.FromObject(typeText).WriteTo(writer);
         }
 
         public override object ReadJson(JsonReader reader, Type objectType, object existingValue, JsonSerializer serializer)

@@ -8,8 +8,7 @@ namespace AgilityDataManagement.Serializers
     {
         public override void WriteJson(JsonWriter writer, object value, JsonSerializer serializer)
         {
-            string bool_value = (bool)value ? "true" : "false";
-            ((JValue)JToken.FromObject(bool_value)).WriteTo(writer);
+            JToken.FromObject((bool)value ? "true" : "false").WriteTo(writer);
         }
 
         public override object ReadJson(JsonReader reader, Type objectType, object existingValue, JsonSerializer serializer)
