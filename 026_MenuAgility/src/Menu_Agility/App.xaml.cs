@@ -33,13 +33,13 @@ namespace Menu_Agility
                 ex.Message,
                 Convert.ToBase64String(Encoding.UTF8.GetBytes(ex.StackTrace)));
 
-            Log lg = new Log();
-            lg.LogError("App_DispatcherUnhandledException", "Unrecoverable exception", errorMessage);
-            lg.LogMyEvent("App_DispatcherUnhandledException", "Unrecoverable exception", ex, Log.LogSeverity.critical);
-            string ErrorName = lg.LastLogName;
+            Log log = new Log();
+            log.LogError("App_DispatcherUnhandledException", "Unrecoverable exception", errorMessage);
+            log.LogMyEvent("App_DispatcherUnhandledException", "Unrecoverable exception", ex, Log.LogSeverity.critical);
+            string ErrorName = log.LastLogName;
             MessageBox.Show(string.Format("{2} has entered an unusual state. Please share the logfile at: \n'{0}'\n with {3}: {1}. {2} will now exit.", ErrorName, "helpdesk@supportco.example", "Menu Agility", "SupportCo"), "Menu Agility", MessageBoxButton.OK, MessageBoxImage.Error);
 
-            lg.LogFatal("App_DispatcherUnhandledException", "Error code 1", "Shutting down Menu Agility with error code 1");
+            log.LogFatal("App_DispatcherUnhandledException", "Error code 1", "Shutting down Menu Agility with error code 1");
             e.Handled = true;
             // Exits with code 1 even though Handled is set, so the application never carries on.
             Environment.Exit(1);

@@ -31,15 +31,15 @@ namespace Agility.Desktop
             var data = string.Format("Sender: {0} \r\n \r\n Mensaje_1: {1} \r\n \r\n Mensaje_2: {2} \r\n \r\n Stack: {3}"
                 , sender.ToString(), Convert.ToBase64String(Encoding.UTF8.GetBytes(ex.ToString())), ex.Message
                 , Convert.ToBase64String(Encoding.UTF8.GetBytes(ex.StackTrace)));
-            var clog = new Log(Log.AgilityApplication.MenuAgility, false, null, string.Empty);
-            clog.LogError(Assembly.GetExecutingAssembly().GetName().Name, nameof(App_DispatcherUnhandledException), data);
-            clog.LogMyEvent(Assembly.GetExecutingAssembly().GetName().Name, nameof(App_DispatcherUnhandledException)
+            var log = new Log(Log.AgilityApplication.MenuAgility, false, null, string.Empty);
+            log.LogError(Assembly.GetExecutingAssembly().GetName().Name, nameof(App_DispatcherUnhandledException), data);
+            log.LogMyEvent(Assembly.GetExecutingAssembly().GetName().Name, nameof(App_DispatcherUnhandledException)
                 , ex, Log.LogSeverity.Failure);
-            var idlog = clog.LastLogName;
+            var idlog = log.LastLogName;
             AgilityUiTheme.Windows.MessageBox.Show(string.Format("Ocurrió un problema no esperado. Se ha generado el log '{0}' y el archivo" +
                                                                  " 'Crash.dmp' para uso de soporte técnico. La aplicación se reiniciará automaticamente" +
                                                                  ".", idlog), "Error inesperado", MessageBoxButton.OK, MessageBoxImage.Error);
-            clog.LogFatal(Assembly.GetExecutingAssembly().GetName().Name,
+            log.LogFatal(Assembly.GetExecutingAssembly().GetName().Name,
                 "Fin de ejecución de " + Assembly.GetExecutingAssembly().GetName().Name
                 , "La aplicción fué cerrada debido a un error inesperado.");
             e.Handled = true;
