@@ -36,8 +36,7 @@ namespace Menu_Agility
             Log log = new Log();
             log.LogError("App_DispatcherUnhandledException", "Unrecoverable exception", errorMessage);
             log.LogMyEvent("App_DispatcherUnhandledException", "Unrecoverable exception", ex, Log.LogSeverity.critical);
-            string ErrorName = log.LastLogName;
-            MessageBox.Show(string.Format("{2} has entered an unusual state. Please share the logfile at: \n'{0}'\n with {3}: {1}. {2} will now exit.", ErrorName, "helpdesk@supportco.example", "Menu Agility", "SupportCo"), "Menu Agility", MessageBoxButton.OK, MessageBoxImage.Error);
+            MessageBox.Show(string.Format("{2} has entered an unusual state. Please share the logfile at: \n'{0}'\n with {3}: {1}. {2} will now exit.", log.LastLogName, "helpdesk@supportco.example", "Menu Agility", "SupportCo"), "Menu Agility", MessageBoxButton.OK, MessageBoxImage.Error);
 
             log.LogFatal("App_DispatcherUnhandledException", "Error code 1", "Shutting down Menu Agility with error code 1");
             e.Handled = true;

@@ -35,10 +35,9 @@ namespace Agility.Desktop
             log.LogError(Assembly.GetExecutingAssembly().GetName().Name, nameof(App_DispatcherUnhandledException), data);
             log.LogMyEvent(Assembly.GetExecutingAssembly().GetName().Name, nameof(App_DispatcherUnhandledException)
                 , ex, Log.LogSeverity.Failure);
-            var idlog = log.LastLogName;
             AgilityUiTheme.Windows.MessageBox.Show(string.Format("Ocurrió un problema no esperado. Se ha generado el log '{0}' y el archivo" +
                                                                  " 'Crash.dmp' para uso de soporte técnico. La aplicación se reiniciará automaticamente" +
-                                                                 ".", idlog), "Error inesperado", MessageBoxButton.OK, MessageBoxImage.Error);
+                                                                 ".", log.LastLogName), "Error inesperado", MessageBoxButton.OK, MessageBoxImage.Error);
             log.LogFatal(Assembly.GetExecutingAssembly().GetName().Name,
                 "Fin de ejecución de " + Assembly.GetExecutingAssembly().GetName().Name
                 , "La aplicción fué cerrada debido a un error inesperado.");
