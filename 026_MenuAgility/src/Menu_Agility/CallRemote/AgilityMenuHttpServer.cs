@@ -36,15 +36,15 @@ namespace Menu_Agility.CallRemote
                 //Form.First().Name : obtiene el json en forma de plano
                 var json = inputData.Form.First().Name;
                 //Formateamos el json para obtner el formato de la clase [JsonRequest]
-                var r = JsonConvert.DeserializeObject<JsonRequest>(json);
-                var agrs = "";
+                var request = JsonConvert.DeserializeObject<JsonRequest>(json);
+                var args = "";
                 //Obtenemos los argumentos que el usaurio envia por el json segun la altomatizacion.
-                r.args.ToList().ForEach(x =>
+                request.args.ToList().ForEach(x =>
                 {
                     //Generamos un string con los argumentos que espera el método para ejectuar la automatizacion
-                    agrs += $" \"{x.Value?.Replace("\"", "\\\"")}\"";
+                    args += $" \"{x.Value?.Replace("\"", "\\\"")}\"";
                 });
-                var result = OnRun(r.auto, agrs);
+                var result = OnRun(request.auto, args);
 
                 if (!result) SendFailure(httpProcessor);
                 else SendOkay(httpProcessor);

@@ -14,9 +14,9 @@ namespace Menu_Agility.CallRemote
         private readonly HttpRequest _request;
         private readonly string _contentType = "application/json";
 
-        internal HttpProcessor(ITcpChannel s, HttpServer server, HttpRequest request)
+        internal HttpProcessor(ITcpChannel socket, HttpServer server, HttpRequest request)
         {
-            _socket = s;
+            _socket = socket;
             _httpServer = server;
             _request = request;
             HttpUrl = request.Uri.ToString();
