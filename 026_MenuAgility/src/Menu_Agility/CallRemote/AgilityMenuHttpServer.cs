@@ -112,14 +112,12 @@ namespace Menu_Agility.CallRemote
 
         public void StartASync()
         {
-            ThreadStart task = this.Listen;
-            new Thread(task).Start();
+            new Thread(Listen).Start();
         }
 
         public void StopASync()
         {
-            ThreadStart task = this.Stop;
-            new Thread(task).Start();
+            new Thread(Stop).Start();
         }
     }
 }

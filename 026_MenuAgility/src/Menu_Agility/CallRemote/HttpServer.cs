@@ -69,8 +69,7 @@ namespace Menu_Agility.CallRemote
 
             // Each request gets its own thread so a slow handler does not hold up the listener
             // callback for other requests.
-            var th = new Thread(httpProcessor.Process);
-            th.Start();
+            new Thread(httpProcessor.Process).Start();
             Thread.Sleep(1);
         }
 
