@@ -211,11 +211,11 @@ namespace Menu_Agility.Forms
                         {
                             if (string.IsNullOrWhiteSpace(line)) continue;
                             //Desciframos el texto y lo separamos por ';'
-                            var poll = LoginEncryption.Decrypt(line).Split(';');
+                            var fields = LoginEncryption.Decrypt(line).Split(';');
                             //El nombre de la automatizacion esta en la ultima posición
-                            var automatizacion = poll.Last();
+                            var automatizacion = fields.Last();
                             //El usuario está en el primer indice
-                            var user = poll.First();
+                            var user = fields.First();
                             //creamos un nuevo registro que despliega la información de la automatizacion y su usuario
                             myEnabledLogin.Add(new EnabledLogin() { Name = automatizacion,  Username = user });
                         }
@@ -243,9 +243,9 @@ namespace Menu_Agility.Forms
                 {
                     if (string.IsNullOrWhiteSpace(line)) continue;
                     //Desciframos el texto y lo separamos por ';'
-                    var poll = LoginEncryption.Decrypt(line).Split(';');
+                    var fields = LoginEncryption.Decrypt(line).Split(';');
                     //El nombre de la automatizacion esta en la ultima posición
-                    var automatizacion = poll.Last();
+                    var automatizacion = fields.Last();
                     if (automatizacion != selectedEnabledLogin.Name)
                         newConfiFile.Add(line);
                 }
@@ -269,9 +269,9 @@ namespace Menu_Agility.Forms
             {
                 if (string.IsNullOrWhiteSpace(line)) continue;
                 //Desciframos el texto y lo separamos por ';'
-                var poll = LoginEncryption.Decrypt(line).Split(';');
+                var fields = LoginEncryption.Decrypt(line).Split(';');
                 //El nombre de la automatizacion esta en la ultima posición
-                var automatizacion = poll.Last();
+                var automatizacion = fields.Last();
                 if (automationName == automatizacion) return true;
             }
 
