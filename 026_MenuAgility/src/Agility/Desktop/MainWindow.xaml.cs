@@ -23,7 +23,7 @@ namespace Agility.Desktop
     /// </summary>
     public sealed partial class SettingsWindow : Window
     {
-        private readonly string _link = AppDomain.CurrentDomain.BaseDirectory;
+        private readonly string _baseDirectory = AppDomain.CurrentDomain.BaseDirectory;
         private MenuSettings _settings = MenuConstants.DataManagement.AgilityConfiguration.MenuSettings;
 
         public SettingsWindow(AgilityConnection agilityApi, List<string> instances = null)
@@ -103,7 +103,7 @@ namespace Agility.Desktop
         {
             if (!Login())
                 return;
-            if (List_User(UserComboBox.Text))
+            if (UserExists(UserComboBox.Text))
             {
                 ModalMessageBox.Show("El Usuario ya se encuentra registrado ...", "Agility Menu", MessageBoxButton.OK,
                     MessageBoxImage.Error);
@@ -112,7 +112,7 @@ namespace Agility.Desktop
 
             var encode = LoginEncryption.Encrypt(UsernameBox.Text + ";" + DomainBox.Text + ";" + PasswordInput.Password + ";" +
                                                  UserComboBox.Text);
-            File.AppendAllText(_link + @"\User.dll", encode + Environment.NewLine);
+            File.AppendAllText(_baseDirectory + @"\User.dll", encode + Environment.NewLine);
             LoadTheData();
             UsernameBox.Clear();
             PasswordInput.Clear();
@@ -131,16 +131,16 @@ namespace Agility.Desktop
 
         private void PathRecord_Click(object sender, RoutedEventArgs e)
         {
-            var folderPath = new FolderBrowserDialog
+            var folderDialog = new FolderBrowserDialog
             {
                 ShowNewFolderButton = true,
 
             };
 
-            var result = folderPath.ShowDialog();
+            var result = folderDialog.ShowDialog();
             if (result == System.Windows.Forms.DialogResult.OK)
             {
-                RecorderPathBox.Text = folderPath.SelectedPath;
+                RecorderPathBox.Text = folderDialog.SelectedPath;
             }
 
         }
@@ -182,8 +182,8 @@ namespace Agility.Desktop
             {
                 UsersGrid.ItemsSource = null;
                 var list = new List<StoredLogin>();
-                if (File.Exists(_link + @"\User.dll"))
-                    foreach (var item in File.ReadAllLines(_link + @"\User.dll"))
+                if (File.Exists(_baseDirectory + @"\User.dll"))
+                    foreach (var item in File.ReadAllLines(_baseDirectory + @"\User.dll"))
                     {
                         if (string.IsNullOrWhiteSpace(item))
                             continue;
@@ -210,16 +210,16 @@ namespace Agility.Desktop
                 if (ModalMessageBox.Show("Esta Seguro de que desea eliminar el Usuario " + item.Name + " ?", "Agility Menu", MessageBoxButton.YesNoCancel, MessageBoxImage.Information) != MessageBoxResult.Yes)
                     return;
                 var listAux = new List<string>();
-                foreach (var i in File.ReadAllLines(_link + @"\User.dll"))
+                foreach (var line in File.ReadAllLines(_baseDirectory + @"\User.dll"))
                 {
-                    if (string.IsNullOrWhiteSpace(i))
+                    if (string.IsNullOrWhiteSpace(line))
                         continue;
-                    var arr = LoginEncryption.Decrypt(i).Split(';');
-                    if (arr.Last() != item.Name)
-                        listAux.Add(i);
+                    var fields = LoginEncryption.Decrypt(line).Split(';');
+                    if (fields.Last() != item.Name)
+                        listAux.Add(line);
                 }
 
-                File.WriteAllLines(_link + @"\User.dll", listAux);
+                File.WriteAllLines(_baseDirectory + @"\User.dll", listAux);
                 ModalMessageBox.Show("El Usuario fue Eliminado ..", "Agility Menu", MessageBoxButton.OK, MessageBoxImage.Information);
                 LoadTheData();
             }
@@ -230,15 +230,15 @@ namespace Agility.Desktop
 
         }
 
-        private bool List_User(string userName)
+        private bool UserExists(string userName)
         {
-            if (!File.Exists(_link + @"\User.dll")) return false;
-            foreach (var i in File.ReadAllLines(_link + @"\User.dll"))
+            if (!File.Exists(_baseDirectory + @"\User.dll")) return false;
+            foreach (var line in File.ReadAllLines(_baseDirectory + @"\User.dll"))
             {
-                if (string.IsNullOrWhiteSpace(i))
+                if (string.IsNullOrWhiteSpace(line))
                     continue;
-                var arr = LoginEncryption.Decrypt(i).Split(';');
-                if (userName == arr.Last())
+                var fields = LoginEncryption.Decrypt(line).Split(';');
+                if (userName == fields.Last())
                     return true;
             }
 
