@@ -24,11 +24,11 @@ namespace Agility.Desktop
         public void ResizeToText()
         {
 
-            var count = MessageLabel.Content.ToString().Length;
-            var result = count * 7;
+            var textLength = MessageLabel.Content.ToString().Length;
+            var labelWidth = textLength * 7;
 
-            Width = result + 15;
-            MessageLabel.Width = result;
+            Width = labelWidth + 15;
+            MessageLabel.Width = labelWidth;
             var newXpos = Width / 2 - 47;
             OkButton.Margin = new Thickness(newXpos, OkButton.Margin.Top, OkButton.Margin.Right, OkButton.Margin.Bottom);
         }

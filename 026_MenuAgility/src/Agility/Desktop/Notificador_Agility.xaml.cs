@@ -11,14 +11,14 @@ namespace Agility.Desktop
     /// </summary>
     public sealed partial class DownloadProgressWindow : UserControl
     {
-        public DownloadProgressWindow(string ul, string path)
+        public DownloadProgressWindow(string url, string path)
         {
             InitializeComponent();
 
             var client = new WebClient();
             client.DownloadProgressChanged += Client_DownloadProgressChanged;
             client.DownloadFileCompleted += Client_DownloadFileCompleted;
-            client.DownloadFileAsync(new Uri(ul), path);
+            client.DownloadFileAsync(new Uri(url), path);
         }
 
         private void Client_DownloadProgressChanged(object sender, DownloadProgressChangedEventArgs e)

@@ -20,10 +20,10 @@ namespace Menu_Agility.Forms
 
         public void FixWindowWidth()
         {
-            var numText = lblName.Content.ToString().Length;
-            var widthConv = numText * 7;
-            Width = widthConv + 15;
-            lblName.Width = widthConv;
+            var textLength = lblName.Content.ToString().Length;
+            var labelWidth = textLength * 7;
+            Width = labelWidth + 15;
+            lblName.Width = labelWidth;
             var newButtonMargin = (Width / 2) - 47;
             btnAceptar.Margin = new Thickness(newButtonMargin, btnAceptar.Margin.Top, btnAceptar.Margin.Right, btnAceptar.Margin.Bottom);
         }
