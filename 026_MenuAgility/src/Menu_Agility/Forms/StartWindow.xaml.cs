@@ -18,11 +18,11 @@ namespace Menu_Agility.Forms {
             // When access is true, Invoke queues the update at Background priority and waits until
             // the UI thread applies it.
             if (access)
-                ProgressBar.Dispatcher.Invoke((Action)(() =>
+                ProgressBar.Dispatcher.Invoke(() =>
                         {
                             ProgressBar.Value = progressPercentage;
                             ProcessLabel.Content = labelContent;
-                        }),
+                        },
                     DispatcherPriority.Background
                 );
             else
