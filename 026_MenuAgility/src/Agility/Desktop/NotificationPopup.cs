@@ -5,7 +5,7 @@ using System.Windows.Input;
 namespace Agility.Desktop
 {
     /// <summary>
-    ///     Lógica de interacción para Notificador_Agility.xaml
+    ///     Lógica de interacción para NotificationPopup.xaml
     /// </summary>
     public sealed partial class NotificationPopup : Window
     {
