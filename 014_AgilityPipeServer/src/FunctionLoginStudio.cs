@@ -10,10 +10,10 @@ namespace AgilityPipeServer
     {
         private readonly AgilityLog.Log _log;
         PipeServerInit _pipeServer;
-        public FunctionLoginStudio(AgilityLog.Log Paramlog, PipeServerInit _pipeServer)
+        public FunctionLoginStudio(AgilityLog.Log log, PipeServerInit pipeServer)
         {
-            _log = Paramlog;
-            this._pipeServer = _pipeServer;
+            _log = log;
+            this._pipeServer = pipeServer;
         }
 
         public  bool GetStatusLogin()

@@ -11,9 +11,9 @@ namespace AgilityPipeServer
 
         public ServerPipe2<IFunctionLoginStudio> ServerPipe2;
 
-        public PipeServerInit(AgilityLog.Log paramLog)
+        public PipeServerInit(AgilityLog.Log log)
         {
-            _log = paramLog;
+            _log = log;
         }
 
         /// <summary>
