@@ -29,9 +29,9 @@ namespace Menu_Agility.Utility
 
             foreach (var property in properties)
             {
-                var fkey = property.Item1;
+                var propertyKey = property.Item1;
                 var value = property.Item2;
-                switch (fkey)
+                switch (propertyKey)
                 {
                     case "Type":
                         // A value that fails to parse sets Type to 0 instead of throwing. Id below
