@@ -25,17 +25,17 @@ public sealed class StepRegistration
         // among all registered names.
         Registry.Add(new StepRegistration("R", new FindReplaceStep()));
         Registry.Add(new StepRegistration("O", new OpenDocumentStep()));
-        Registry.Add(new StepRegistration(StringTable.Get(1622785517), new OpenDocumentStep2()));
+        Registry.Add(new StepRegistration(StringTable.Get(1622785517), new SaveDocumentAsStep()));
         Registry.Add(new StepRegistration(StringTable.Get(1622785309), new CloseSessionStep()));
         Registry.Add(new StepRegistration(StringTable.Get(1622785282), new PasteClipboardStep()));
         Registry.Add(new StepRegistration(StringTable.Get(1622785331), new RangeValueWriteStep()));
         Registry.Add(new StepRegistration(StringTable.Get(1622785313), new SetNumberFormatStep()));
-        Registry.Add(new StepRegistration(StringTable.Get(1622785354), new ReadCellTextStep()));
+        Registry.Add(new StepRegistration(StringTable.Get(1622785354), new ReadSheetSizeStep()));
         Registry.Add(new StepRegistration(StringTable.Get(1622785404), new SheetProtectionStep()));
         Registry.Add(new StepRegistration("D", new DeleteRangeStep()));
         Registry.Add(new StepRegistration(StringTable.Get(1622782601), new FilterRangeStep()));
         Registry.Add(new StepRegistration("IF", new ApplyFilterStep()));
-        Registry.Add(new StepRegistration(StringTable.Get(1622782681), new CheckCellValueStep()));
+        Registry.Add(new StepRegistration(StringTable.Get(1622782681), new CheckSheetVisibilityStep()));
         Registry.Add(new StepRegistration(StringTable.Get(1622782663), new RenameSheetStep()));
     }
 

@@ -8,7 +8,7 @@ using System.Linq;
 /// <summary>
 /// Proporciona mecanismos para guardar el documento LibreOffice Calc en la ruta indicada.
 /// </summary>
-sealed class OpenDocumentStep2 : PipeManager.PipeProcessStep
+sealed class SaveDocumentAsStep : PipeManager.PipeProcessStep
 {
     string _filePath;
     string _sheetName;
@@ -16,7 +16,7 @@ sealed class OpenDocumentStep2 : PipeManager.PipeProcessStep
 
     OfficeSession _calc;
 
-    public OpenDocumentStep2()
+    public SaveDocumentAsStep()
     {
         _calc = null;
     }

@@ -11,13 +11,13 @@ using AgilityFramework.PipeManager;
 /// Pipeline step that compares a sheet's IsVisible state with an expected value and reports the
 /// result in DataResponse.
 /// </summary>
-internal sealed class CheckCellValueStep : PipeProcessStep
+internal sealed class CheckSheetVisibilityStep : PipeProcessStep
 {
     private string sheetName;
     private string expectedValue;
     private OfficeSession lib;
 
-    public CheckCellValueStep()
+    public CheckSheetVisibilityStep()
     {
         lib = null;
     }

@@ -13,7 +13,7 @@ using unoidl.com.sun.star.table;
 /// <summary>
 /// Proporciona mecanismos para obtener el tamaño de un documento LibreOffice Calc.
 /// </summary>
-sealed class ReadCellTextStep : PipeManager.PipeProcessStep
+sealed class ReadSheetSizeStep : PipeManager.PipeProcessStep
 {
     string _filePath;
     string _sheetName;
@@ -22,7 +22,7 @@ sealed class ReadCellTextStep : PipeManager.PipeProcessStep
     string _cell;
     OfficeSession _calc;
 
-    public ReadCellTextStep()
+    public ReadSheetSizeStep()
     {
         _calc = null;
     }
