@@ -267,8 +267,8 @@ internal sealed class OfficeSession
         CellRangeAddress pRangeAddr;
         string cellValue = string.Empty;
 
-        pRangeAddr = ((XCellRangeAddressable)((XCellRange)oSheet).getCellRangeByName(range)).getRangeAddress();
-        XCellRangeData oCellRangeData = (XCellRangeData)((XCellRange)oSheet).getCellRangeByPosition(pRangeAddr.StartColumn, pRangeAddr.StartRow, pRangeAddr.EndColumn, pRangeAddr.EndRow);
+        pRangeAddr = ((XCellRangeAddressable)oSheet.getCellRangeByName(range)).getRangeAddress();
+        XCellRangeData oCellRangeData = (XCellRangeData)oSheet.getCellRangeByPosition(pRangeAddr.StartColumn, pRangeAddr.StartRow, pRangeAddr.EndColumn, pRangeAddr.EndRow);
 
         // The data array is relative to the range, so row and column counters start at the range's
         // absolute start to produce sheet references.
@@ -299,7 +299,7 @@ internal sealed class OfficeSession
     }
     public void SetCellFormula(XSpreadsheet oSheet, string range, string context)
     {
-        ((XCellRange)oSheet).getCellRangeByName(range).getCellByPosition(0, 0).setFormula(context);
+        oSheet.getCellRangeByName(range).getCellByPosition(0, 0).setFormula(context);
     }
     /// <summary>
     /// Returns null when the sheet is not found. "Sheet1" is assumed to be index 0 even if no sheet
