@@ -73,18 +73,18 @@ using System.Linq;
                 // misspelt operation silently filters for blank cells.
                 switch (this.filterOperation)
                 {
-                    case var @case when @case == StringTable.GetString(1622784107): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.BOTTOM_PERCENT; break;
-                    case var case1 when case1 == StringTable.GetString(1622784412): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.BOTTOM_VALUES; break;
-                    case var case2 when case2 == StringTable.GetString(1622784384): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.EMPTY; break;
-                    case var case3 when case3 == StringTable.GetString(1622784444): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.EQUAL; break;
-                    case var case4 when case4 == StringTable.GetString(1622784424): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.GREATER; break;
-                    case var case5 when case5 == StringTable.GetString(1622784474): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.GREATER_EQUAL; break;
-                    case var case6 when case6 == StringTable.GetString(1622784462): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.LESS; break;
-                    case var case7 when case7 == StringTable.GetString(1622784453): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.LESS_EQUAL; break;
-                    case var case8 when case8 == StringTable.GetString(1622784490): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.NOT_EMPTY; break;
-                    case var case9 when case9 == StringTable.GetString(1622784282): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.NOT_EQUAL; break;
-                    case var case10 when case10 == StringTable.GetString(1622784266): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.TOP_PERCENT; break;
-                    case var case11 when case11 == StringTable.GetString(1622784312): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.TOP_VALUES; break;
+                    case var operation when operation == StringTable.GetString(1622784107): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.BOTTOM_PERCENT; break;
+                    case var operation when operation == StringTable.GetString(1622784412): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.BOTTOM_VALUES; break;
+                    case var operation when operation == StringTable.GetString(1622784384): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.EMPTY; break;
+                    case var operation when operation == StringTable.GetString(1622784444): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.EQUAL; break;
+                    case var operation when operation == StringTable.GetString(1622784424): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.GREATER; break;
+                    case var operation when operation == StringTable.GetString(1622784474): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.GREATER_EQUAL; break;
+                    case var operation when operation == StringTable.GetString(1622784462): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.LESS; break;
+                    case var operation when operation == StringTable.GetString(1622784453): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.LESS_EQUAL; break;
+                    case var operation when operation == StringTable.GetString(1622784490): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.NOT_EMPTY; break;
+                    case var operation when operation == StringTable.GetString(1622784282): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.NOT_EQUAL; break;
+                    case var operation when operation == StringTable.GetString(1622784266): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.TOP_PERCENT; break;
+                    case var operation when operation == StringTable.GetString(1622784312): filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.TOP_VALUES; break;
                     default: filterArray[0].Operator = unoidl.com.sun.star.sheet.FilterOperator.EMPTY; break;
                 }
 

@@ -148,10 +148,10 @@ internal sealed class FindReplaceStep : PipeProcessStep
                 lib.LoadRowsOfRange();
 
                 int rowCount = 0;
-                foreach (Any[] rows in cellData.getDataArray())
+                foreach (Any[] row in cellData.getDataArray())
                 {
                     int colCount = 0;
-                    foreach (Any column in rows)
+                    foreach (Any cell in row)
                     {
                         if (rangeReadDataFilter == "READKEYNUMERIC")
                         {

@@ -265,7 +265,7 @@ internal sealed class OfficeSession
     public string CollectMatchingAddresses(XSpreadsheet oSheet, string range, string condition, string filterMode, char separator)
     {
         CellRangeAddress pRangeAddr;
-        string cellValue = string.Empty;
+        string cellRefs = string.Empty;
 
         pRangeAddr = ((XCellRangeAddressable)oSheet.getCellRangeByName(range)).getRangeAddress();
         XCellRangeData oCellRangeData = (XCellRangeData)oSheet.getCellRangeByPosition(pRangeAddr.StartColumn, pRangeAddr.StartRow, pRangeAddr.EndColumn, pRangeAddr.EndRow);
@@ -274,28 +274,28 @@ internal sealed class OfficeSession
         // absolute start to produce sheet references.
         int curRow = pRangeAddr.StartRow;
 
-        foreach (Any[] rows in oCellRangeData.getDataArray())
+        foreach (Any[] row in oCellRangeData.getDataArray())
         {
             int curCol = pRangeAddr.StartColumn;
-            foreach (Any column in rows)
+            foreach (Any cell in row)
             {
                 if (filterMode == "EXECUTE")
                 {
-                    if (column.Value.ToString() == condition)
+                    if (cell.Value.ToString() == condition)
                     {
-                        cellValue += GetCellRef(curCol, curRow) + ";";
+                        cellRefs += GetCellRef(curCol, curRow) + ";";
                     }
                 }
                 else
                 {
-                    cellValue += GetCellRef(curCol, curRow) + ";";
+                    cellRefs += GetCellRef(curCol, curRow) + ";";
                 }
                 curCol++;
             }
             curRow++;
         }
 
-        return cellValue;
+        return cellRefs;
     }
     public void SetCellFormula(XSpreadsheet oSheet, string range, string context)
     {

@@ -81,7 +81,7 @@ sealed class RangeValueWriteStep : PipeManager.PipeProcessStep
             _calc =SingletonHelper<OfficeSession>.Instance;           
             _calc.SelectOrCreateSheet(_filePath, _sheetName, true);
 
-            int numberOfRows;
+            int valueCount;
             string[] values;
 
             int rows;
@@ -106,7 +106,7 @@ sealed class RangeValueWriteStep : PipeManager.PipeProcessStep
             if (_lineType == "LINE")
             {
                 // Empty entries are dropped, so "1;;2" fills two cells, not three.
-                numberOfRows = CellValue.Split(new char[] { ';' }, StringSplitOptions.RemoveEmptyEntries).Count();
+                valueCount = CellValue.Split(new char[] { ';' }, StringSplitOptions.RemoveEmptyEntries).Count();
 
                 int current = 0;
 
@@ -120,7 +120,7 @@ sealed class RangeValueWriteStep : PipeManager.PipeProcessStep
 
                         // Once the values run out, the rest of the row stays unset in oArray; the
                         // next row also breaks at once, leaving its entries unset too.
-                        if (current >= numberOfRows){break;}
+                        if (current >= valueCount){break;}
 
                         switch (_dataType)
                         {

@@ -50,14 +50,14 @@ sealed class RunScriptStep : PipeManager.PipeProcessStep
             _calc = SingletonHelper<OfficeSession>.Instance;
             _calc.SelectOrCreateSheet(_filePath, _sheetName, true);
 
-            Any[] point, arrayValue;
+            Any[] scriptParams, arrayValue;
             // The URI takes the form
             // vnd.sun.star.script:{name_script}$Standard.{command}?language=Basic&location=document,
             // so only macros stored in the document are found.
             XScript xScript = (_calc.currentComponent as XScriptProviderSupplier).getScriptProvider().getScript(string.Format("vnd.sun.star.script:{0}$Standard.{1}?language=Basic&location=document", _name_script, _command));
 
 
-            point = null;
+            scriptParams = null;
 
             if (_flag_with_params == "true")
             {
@@ -67,7 +67,7 @@ sealed class RunScriptStep : PipeManager.PipeProcessStep
 
                 // All parameters are wrapped into a single array argument, so the macro receives
                 // one array parameter, not several.
-                point = new Any[] { new Any(arrayValue.GetType(), arrayValue) };
+                scriptParams = new Any[] { new Any(arrayValue.GetType(), arrayValue) };
 
             }
 
@@ -76,7 +76,7 @@ sealed class RunScriptStep : PipeManager.PipeProcessStep
             short[] rc = new short[0];
             Any[] args2Out = new Any[0];
 
-            xScript.invoke(point, out rc , out args2Out);
+            xScript.invoke(scriptParams, out rc , out args2Out);
 
             IsSuccess = true;
 

@@ -48,51 +48,51 @@ using System.Linq;
                 // that type's standard key. An empty Locale is passed for every case.
                 switch (this.formatType)
                 {
-                    case var @case when @case == StringTable.GetString(1622785248):
+                    case var format when format == StringTable.GetString(1622785248):
                         numberFormat = numberformats.getStandardFormat(0, new unoidl.com.sun.star.lang.Locale());
                         break;
 
-                    case var case1 when case1 == StringTable.GetString(1622785054):
+                    case var format when format == StringTable.GetString(1622785054):
                         numberFormat = numberformats.getStandardFormat(8, new unoidl.com.sun.star.lang.Locale());
                         break;
 
-                    case var case2 when case2 == StringTable.GetString(1622785033):
+                    case var format when format == StringTable.GetString(1622785033):
                         numberFormat = numberformats.getStandardFormat(2, new unoidl.com.sun.star.lang.Locale());
                         break;
 
-                    case var case3 when case3 == StringTable.GetString(1622785028):
+                    case var format when format == StringTable.GetString(1622785028):
                         numberFormat = numberformats.getStandardFormat(6, new unoidl.com.sun.star.lang.Locale());
                         break;
 
-                    case var case4 when case4 == StringTable.GetString(1622785079):
+                    case var format when format == StringTable.GetString(1622785079):
                         numberFormat = numberformats.getStandardFormat(1, new unoidl.com.sun.star.lang.Locale());
                         break;
 
-                    case var case5 when case5 == StringTable.GetString(1622785057):
+                    case var format when format == StringTable.GetString(1622785057):
                         numberFormat = numberformats.getStandardFormat(64, new unoidl.com.sun.star.lang.Locale());
                         break;
 
-                    case var case6 when case6 == StringTable.GetString(1622785104):
+                    case var format when format == StringTable.GetString(1622785104):
                         numberFormat = numberformats.getStandardFormat(1024, new unoidl.com.sun.star.lang.Locale());
                         break;
 
-                    case var case7 when case7 == StringTable.GetString(1622785090):
+                    case var format when format == StringTable.GetString(1622785090):
                         numberFormat = numberformats.getStandardFormat(16, new unoidl.com.sun.star.lang.Locale());
                         break;
 
-                    case var case8 when case8 == StringTable.GetString(1622785151):
+                    case var format when format == StringTable.GetString(1622785151):
                         numberFormat = numberformats.getStandardFormat(128, new unoidl.com.sun.star.lang.Locale());
                         break;
 
-                    case var case9 when case9 == StringTable.GetString(1622785129):
+                    case var format when format == StringTable.GetString(1622785129):
                         numberFormat = numberformats.getStandardFormat(32, new unoidl.com.sun.star.lang.Locale());
                         break;
 
-                    case var case10 when case10 == StringTable.GetString(1622785438):
+                    case var format when format == StringTable.GetString(1622785438):
                         numberFormat = numberformats.getStandardFormat(256, new unoidl.com.sun.star.lang.Locale());
                         break;
 
-                    case var case11 when case11 == StringTable.GetString(1622785429):
+                    case var format when format == StringTable.GetString(1622785429):
                         numberFormat = numberformats.getStandardFormat(4, new unoidl.com.sun.star.lang.Locale());
                         break;
 
