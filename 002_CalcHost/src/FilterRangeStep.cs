@@ -40,10 +40,10 @@ using System.Linq;
                 // The row number comes from the last filled row of the filter column. If that
                 // column is empty, GetLastRowText returns an empty suffix and the end cell is a
                 // bare column letter.
-                string sCalculatedRow = sCalculatedColumn + GetLastRowText(filterColumn).ToString();
+                string sEndCell = sCalculatedColumn + GetLastRowText(filterColumn).ToString();
                 // A bare column uses a different separator string than a column given with its row,
                 // so the range text is built two ways here.
-                string sRange = (sCalculatedColumn == filterColumn) ? filterColumn + StringTable.GetString(1622784114) + sCalculatedRow : filterColumn + StringTable.GetString(1622784998) + sCalculatedRow;
+                string sRange = (sCalculatedColumn == filterColumn) ? filterColumn + StringTable.GetString(1622784114) + sEndCell : filterColumn + StringTable.GetString(1622784998) + sEndCell;
 
                 this.session.currentRange = this.session.currentSheet.getCellRangeByName(sRange);
                 // The range is cast straight to the filter interface; a range that does not
