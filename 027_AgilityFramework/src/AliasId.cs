@@ -60,13 +60,13 @@ using System.Xml.Serialization;
                 if (obj == null)
                     return false;
 
-                var objAsIdAsAlias = obj as AliasId;
+                var other = obj as AliasId;
 
-                if (objAsIdAsAlias == null)
+                if (other == null)
                     return false;
 
                 else
-                    return Equals(objAsIdAsAlias);
+                    return Equals(other);
             }
 
             public override int GetHashCode()

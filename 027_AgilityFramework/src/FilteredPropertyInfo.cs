@@ -6,7 +6,7 @@ namespace AgilityFramework {
     public class FilteredPropertyInfo {
         [XmlIgnore] private Type propertyType;
 
-        [XmlIgnore]readonly object baseClass;
+        [XmlIgnore]readonly object owner;
         [XmlIgnore]readonly PropertyInfo propertyInfo;
 
         [XmlIgnore] private string propertyTypeAsString;
@@ -15,7 +15,7 @@ namespace AgilityFramework {
             : this(null, null) {
         }
 
-        public FilteredPropertyInfo(PropertyInfo propertyInfo, object sender) {
+        public FilteredPropertyInfo(PropertyInfo propertyInfo, object owner) {
             if (propertyInfo == null) return;
 
             this.propertyInfo = propertyInfo;
@@ -27,9 +27,9 @@ namespace AgilityFramework {
             PropertyAttributes = propertyInfo.Attributes;
             Value = null;
 
-            if (sender != null) {
-                baseClass = sender;
-                Value = propertyInfo.GetValue(sender, null);
+            if (owner != null) {
+                this.owner = owner;
+                Value = propertyInfo.GetValue(owner, null);
             }
 
             PropertyType = propertyInfo.PropertyType;
@@ -75,7 +75,7 @@ namespace AgilityFramework {
         public void SetValue(string value) {
             if (propertyInfo == null) return;
 
-            propertyInfo.SetValue(baseClass, value);
+            propertyInfo.SetValue(owner, value);
         }
     }
 }

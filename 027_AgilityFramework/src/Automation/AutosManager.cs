@@ -119,7 +119,7 @@ namespace AgilityFramework.Automation
             _groups = new List<Group>();
             _autos = new List<Auto>();
 
-            AutomaticUpdate = GetSettingsControlConnection();
+            AutomaticUpdate = GetAutomaticUpdateSetting();
 
             Connection = connection;
         }
@@ -928,7 +928,7 @@ namespace AgilityFramework.Automation
             UpdateAuto(auto);
         }
 
-        private static bool GetSettingsControlConnection()
+        private static bool GetAutomaticUpdateSetting()
         {
             var automaticUpdate = ConstantsUtility.DataManagement?.AgilityConfiguration?.MenuSettings.AutomaticUpdate.ToString();
 
@@ -1077,14 +1077,14 @@ namespace AgilityFramework.Automation
             return string.Empty;
         }
 
-        private bool GetAutomaticPath(string machineName, ref string pathToReturn)
+        private bool GetAutomaticPath(string automationName, ref string pathToReturn)
         {
-            var path = string.Format(@"{0}{1}", _localPath, machineName);
+            var path = string.Format(@"{0}{1}", _localPath, automationName);
 
             if (!Directory.Exists(path))
                 return false;
 
-            pathToReturn = FindFile(path, machineName);
+            pathToReturn = FindFile(path, automationName);
 
             return !string.IsNullOrEmpty(pathToReturn);
         }
