@@ -416,8 +416,7 @@ namespace AgilityFramework.Automation
         {
             if (auto.TypeAuto == TypeAuto.Default)
             {
-                var path = auto.Path;
-                var name = GetVersion(path).Replace(@".agt", @".exe");
+                var name = GetVersion(auto.Path).Replace(@".agt", @".exe");
                 var pathNew = GetPath(name);
 
                 var simulateAuto = (!FileCompare(name, pathNew));
@@ -1063,8 +1062,7 @@ namespace AgilityFramework.Automation
                 name = "AgilityWindowsLauncher";
             }
 
-            var dir = path;
-            if (Directory.Exists(dir))
+            if (Directory.Exists(path))
                 foreach (var ext in ConstantsUtility.ExtArray)
                 {
                     var files = Directory.EnumerateFiles(path, name + "." + ext, SearchOption.AllDirectories);

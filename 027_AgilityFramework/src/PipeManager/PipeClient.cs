@@ -55,9 +55,7 @@ namespace AgilityFramework.PipeManager
                 client.Args.Add(item.Item1, item.Item2);
             }
 
-            bool open = client.Send(pipeName + procesoId, timeOut);
-
-            if(!open)
+            if(!client.Send(pipeName + procesoId, timeOut))
             {
                 throw new Exception("El pipe no puede abrir la comunicación. " + serverProcessName);
             }
