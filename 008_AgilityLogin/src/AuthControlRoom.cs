@@ -86,8 +86,8 @@ namespace AgilityLogin
                     {
                         MessageBox.Show(LanguageManager.GetString("InformingTokenExpired"), LanguageManager.GetString("login"), System.Windows.MessageBoxButton.OK, System.Windows.MessageBoxImage.Information);
                         string visitorId = Guid.NewGuid().ToString();
-                        string serializeHash = HashGenerator.ComputeSha1Hash(username);
-                        result = await oauth2.LoginAsync(source, visitorId, serializeHash);
+                        string usernameHash = HashGenerator.ComputeSha1Hash(username);
+                        result = await oauth2.LoginAsync(source, visitorId, usernameHash);
                     }
 
                     _tokenSource?.Dispose();
@@ -337,10 +337,10 @@ namespace AgilityLogin
                     try
                     {
                         var response = pipeClient.GetResponseServer();
-                        var serializeUSerCredentials = ServiceEncryption.ConnectionEncryption.Decrypt(response.Replace("\r\n", string.Empty));
+                        var serializedUserCredentials = ServiceEncryption.ConnectionEncryption.Decrypt(response.Replace("\r\n", string.Empty));
 
                         // 2.2 Read credentials
-                        AuthUtility.UserAuthenticated = JsonConvert.DeserializeObject<User>(serializeUSerCredentials);
+                        AuthUtility.UserAuthenticated = JsonConvert.DeserializeObject<User>(serializedUserCredentials);
                         AgilityConnection.AgilityDataManagement.AgilityConfiguration.UserSettings = AuthUtility.UserAuthenticated;
                     }
                     catch (Exception e)
@@ -551,12 +551,12 @@ namespace AgilityLogin
             {
                 var credentials = File.ReadAllLines(AuthUtility.AgilityRememberPath);
 
-                var serializeUserName = credentials.Skip(0).Take(1).First();
-                var serializePass = credentials.Skip(1).Take(1).First();
+                var encryptedUserName = credentials.Skip(0).Take(1).First();
+                var encryptedPassword = credentials.Skip(1).Take(1).First();
                 Remember = Convert.ToBoolean(credentials.Skip(2).Take(1).First());
                 AutoLogin = Convert.ToBoolean(credentials.Skip(3).Take(1).First());
-                UserName = ServiceEncryption.InternalEncryption.Decrypt(serializeUserName);
-                Password = ServiceEncryption.InternalEncryption.Decrypt(serializePass);
+                UserName = ServiceEncryption.InternalEncryption.Decrypt(encryptedUserName);
+                Password = ServiceEncryption.InternalEncryption.Decrypt(encryptedPassword);
                 Language = credentials.Skip(4).Take(1).First();
             }
             catch (Exception e)
