@@ -2,12 +2,12 @@ using System;
 
 public sealed class MetricReading
 {
-	public MetricReading(MetricKind _type, AlertLevel _level, int _value, DateTime _stamp)
+	public MetricReading(MetricKind kind, AlertLevel level, int value, DateTime timestamp)
 	{
-		this.kind = _type;
-		this.level = _level;
-		this.value = _value;
-		this.SetTimestamp(_stamp);
+		this.kind = kind;
+		this.level = level;
+		this.value = value;
+		this.SetTimestamp(timestamp);
 	}
 
 	public MetricKind GetKind()
