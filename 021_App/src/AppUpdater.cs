@@ -45,15 +45,15 @@ public sealed class AppUpdater
     public void ResetAgility()
     {
         PipeManager.PipeClient pipeMenu;
-        string[] lstProcesses = { "AgilityClient", "AgilityClassInstaller", "AgilityClassManagerService", "AgilityClassManagerServicePrincipal" };
+        string[] processNames = { "AgilityClient", "AgilityClassInstaller", "AgilityClassManagerService", "AgilityClassManagerServicePrincipal" };
 
-        foreach (string szProcess in lstProcesses)
+        foreach (string processName in processNames)
         {
-            foreach (Process process in Process.GetProcessesByName(szProcess))
+            foreach (Process process in Process.GetProcessesByName(processName))
             {
                 try
                 {
-                    _log.LogInfo("Updater", "Preferences", $"The {szProcess} application is closing!");
+                    _log.LogInfo("Updater", "Preferences", $"The {processName} application is closing!");
                     process.Kill();
                 }
                 catch

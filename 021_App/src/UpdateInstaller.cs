@@ -74,11 +74,11 @@ public sealed partial class UpdateInstaller
         try
         {
             string[] files = Directory.GetFiles(_extractPath, "*", SearchOption.AllDirectories);
-            bool exists = File.Exists(_installPath + "AgilityUpdater.exe");
+            bool installationExists = File.Exists(_installPath + "AgilityUpdater.exe");
 
             foreach (string file in files)
             {
-                ApplyFile(file, exists);
+                ApplyFile(file, installationExists);
             }
         }
         catch (Exception exception)
@@ -150,11 +150,11 @@ public sealed partial class UpdateInstaller
     /// <summary>
     /// Copies one extracted file into the installation; with an installation present, the file it replaces is kept in the backup first.
     /// </summary>
-    private void ApplyFile(string file, bool exists)
+    private void ApplyFile(string file, bool installationExists)
     {
         string destination = file.Replace(_extractPath, _installPath);
 
-        if (exists && File.Exists(destination))
+        if (installationExists && File.Exists(destination))
         {
             BackupFile(destination);
         }
