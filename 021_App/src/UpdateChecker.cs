@@ -45,8 +45,7 @@ public sealed class UpdateChecker
                 _updateWindow.ExitApplication();
             }
 
-            string[] lastVersionArray = lastVersion.Split('\r', '\n');
-            string updateVersion = lastVersionArray.ToList()[0];
+            string updateVersion = lastVersion.Split('\r', '\n').ToList()[0];
 
             _updateWindow.versionLabel.Content = _updateWindow.versionLabel.Content?.ToString() + " " + updateVersion;
 
