@@ -78,13 +78,13 @@ public sealed class ImageSearchStep : PipeProcessStep
         return this.imageSearchMethodInfo.Invoke(this.assembly, args) as IntPtr?;
     }
 
-    public override void ExecuteProcess(Dictionary<string, string> aguments)
+    public override void ExecuteProcess(Dictionary<string, string> arguments)
     {
-        var result = (IntPtr)InvokeSearch(new object[] { int.Parse(aguments[Properties.Resources.x1]),
-                        int.Parse(aguments[Properties.Resources.y1]),
-                        int.Parse(aguments[Properties.Resources.x2]),
-                        int.Parse(aguments[Properties.Resources.y2]),
-                        aguments[Properties.Resources.ImageSearchPath] });
+        var result = (IntPtr)InvokeSearch(new object[] { int.Parse(arguments[Properties.Resources.x1]),
+                        int.Parse(arguments[Properties.Resources.y1]),
+                        int.Parse(arguments[Properties.Resources.x2]),
+                        int.Parse(arguments[Properties.Resources.y2]),
+                        arguments[Properties.Resources.ImageSearchPath] });
         // A zero pointer means no result. Marshal.PtrToStringAnsi then gives null, and
         // DataResponse becomes the JSON text null.
         IsSuccess = result != IntPtr.Zero;

@@ -38,7 +38,7 @@ public sealed class TerminalStep : AgilityFramework.PipeManager.PipeProcessStep,
         }
     }
 
-    public override void ExecuteProcess(Dictionary<string, string> aguments)
+    public override void ExecuteProcess(Dictionary<string, string> arguments)
     {
         // Set false first so any exception thrown below leaves the reply marked failed. It becomes
         // true only after the switch completes.
@@ -46,31 +46,31 @@ public sealed class TerminalStep : AgilityFramework.PipeManager.PipeProcessStep,
 
         // Launch connects on its own after starting the engine. Other actions reconnect only when
         // they name a different session, and actions without a session key reuse the current one.
-        if (aguments[Properties.Resources.HostAction] != Properties.Resources.launch && aguments.ContainsKey(Properties.Resources.session) && aguments[Properties.Resources.session] != CurrentSession)
+        if (arguments[Properties.Resources.HostAction] != Properties.Resources.launch && arguments.ContainsKey(Properties.Resources.session) && arguments[Properties.Resources.session] != CurrentSession)
         {
-            As400TerminalExecutor.ConnectToSession(aguments[Properties.Resources.session]);
+            As400TerminalExecutor.ConnectToSession(arguments[Properties.Resources.session]);
             // Recorded only after the connect returns, so a failed connect is tried again on the
             // next call.
-            CurrentSession = aguments[Properties.Resources.session];
+            CurrentSession = arguments[Properties.Resources.session];
         }
 
         // The request names this step under action and the terminal action under HostAction.
-        switch (aguments[Properties.Resources.HostAction])
+        switch (arguments[Properties.Resources.HostAction])
         {
             case Properties.Resources.launch:
                 {
-                    DataResponse = As400TerminalExecutor.StartEngine(aguments[Properties.Resources.session_name]);
+                    DataResponse = As400TerminalExecutor.StartEngine(arguments[Properties.Resources.session_name]);
                     // bool.Parse and int.Parse throw on malformed values, and the caller reports
                     // that as a failed reply.
-                    As400TerminalExecutor.DisposeOnExecuteAction = bool.Parse(aguments[Properties.Resources.dispose_on_execute_action]);
-                    As400TerminalExecutor.MaxColumnNumber = int.Parse(aguments[Properties.Resources.MaxColumnNumber]);
-                    As400TerminalExecutor.ConnectToSession(aguments[Properties.Resources.session]);
-                    CurrentSession = aguments[Properties.Resources.session];
+                    As400TerminalExecutor.DisposeOnExecuteAction = bool.Parse(arguments[Properties.Resources.dispose_on_execute_action]);
+                    As400TerminalExecutor.MaxColumnNumber = int.Parse(arguments[Properties.Resources.MaxColumnNumber]);
+                    As400TerminalExecutor.ConnectToSession(arguments[Properties.Resources.session]);
+                    CurrentSession = arguments[Properties.Resources.session];
                     break;
                 }
             case Properties.Resources.disconnect:
                 {
-                    As400TerminalExecutor.DisconnectToSession(aguments[Properties.Resources.session]);
+                    As400TerminalExecutor.DisconnectToSession(arguments[Properties.Resources.session]);
                     As400TerminalExecutor.DisposeObjects();
                     CurrentSession = string.Empty;
                     break;
@@ -83,19 +83,19 @@ public sealed class TerminalStep : AgilityFramework.PipeManager.PipeProcessStep,
                 }
             case Properties.Resources.GetScreen:
                 {
-                    DataResponse = As400TerminalExecutor.GetScreen(JsonConvert.DeserializeObject<IEnumerable<As400ScreenRecognition>>(aguments[Properties.Resources.screen_recognition]));
+                    DataResponse = As400TerminalExecutor.GetScreen(JsonConvert.DeserializeObject<IEnumerable<As400ScreenRecognition>>(arguments[Properties.Resources.screen_recognition]));
                     break;
                 }
             case Properties.Resources.GetScreenTextRange:
                 {
-                    DataResponse = As400TerminalExecutor.GetScreenTextRange(int.Parse(aguments[Properties.Resources.x1]), int.Parse(aguments[Properties.Resources.y1]), int.Parse(aguments[Properties.Resources.x2]));
+                    DataResponse = As400TerminalExecutor.GetScreenTextRange(int.Parse(arguments[Properties.Resources.x1]), int.Parse(arguments[Properties.Resources.y1]), int.Parse(arguments[Properties.Resources.x2]));
                     break;
                 }
             case Properties.Resources.GetText:
                 {
                     // DataResponse starts empty because the caller resets it before each call.
                     // Each area line is appended with a newline.
-                    foreach (var text in As400TerminalExecutor.GetAreaText(int.Parse(aguments[Properties.Resources.x1]), int.Parse(aguments[Properties.Resources.y1]), int.Parse(aguments[Properties.Resources.x2]), int.Parse(aguments[Properties.Resources.y2])))
+                    foreach (var text in As400TerminalExecutor.GetAreaText(int.Parse(arguments[Properties.Resources.x1]), int.Parse(arguments[Properties.Resources.y1]), int.Parse(arguments[Properties.Resources.x2]), int.Parse(arguments[Properties.Resources.y2])))
                     {
                         DataResponse += text + Environment.NewLine;
                     }
@@ -106,13 +106,13 @@ public sealed class TerminalStep : AgilityFramework.PipeManager.PipeProcessStep,
                 }
             case Properties.Resources.SearchText:
                 {
-                    var cursor = As400TerminalExecutor.SearchText(aguments[Properties.Resources.text]);
+                    var cursor = As400TerminalExecutor.SearchText(arguments[Properties.Resources.text]);
                     DataResponse = string.Format(Properties.Resources.Point, cursor.Item1, cursor.Item2);
                     break;
                 }
             case Properties.Resources.FindText:
                 {
-                    var result = As400TerminalExecutor.FindWordInRange(int.Parse(aguments[Properties.Resources.x1]), int.Parse(aguments[Properties.Resources.y1]), int.Parse(aguments[Properties.Resources.x2]), int.Parse(aguments[Properties.Resources.y2]), aguments[Properties.Resources.text]);
+                    var result = As400TerminalExecutor.FindWordInRange(int.Parse(arguments[Properties.Resources.x1]), int.Parse(arguments[Properties.Resources.y1]), int.Parse(arguments[Properties.Resources.x2]), int.Parse(arguments[Properties.Resources.y2]), arguments[Properties.Resources.text]);
                     DataResponse = result.ToString();
                     // A not-found result is turned into an exception so the reply carries
                     // IsSuccess false and the message in Log.
@@ -124,17 +124,17 @@ public sealed class TerminalStep : AgilityFramework.PipeManager.PipeProcessStep,
                 }
             case Properties.Resources.SendKeys:
                 {
-                    As400TerminalExecutor.SendKeys(aguments[Properties.Resources.keys], int.Parse(aguments[Properties.Resources.x1]), int.Parse(aguments[Properties.Resources.y1]));
+                    As400TerminalExecutor.SendKeys(arguments[Properties.Resources.keys], int.Parse(arguments[Properties.Resources.x1]), int.Parse(arguments[Properties.Resources.y1]));
                     break;
                 }
             case Properties.Resources.SetCursorPosition:
                 {
-                    As400TerminalExecutor.SetCursorPosition(int.Parse(aguments[Properties.Resources.x1]), int.Parse(aguments[Properties.Resources.y1]));
+                    As400TerminalExecutor.SetCursorPosition(int.Parse(arguments[Properties.Resources.x1]), int.Parse(arguments[Properties.Resources.y1]));
                     break;
                 }
             case Properties.Resources.WaitScreen:
                 {
-                    DataResponse = As400TerminalExecutor.WaitScreen(JsonConvert.DeserializeObject<As400ScreenRecognition>(aguments[Properties.Resources.screen_recognition]), int.Parse(aguments[Properties.Resources.PollingIntervalInSeconds]) * 1000, int.Parse(aguments[Properties.Resources.TimeoutInSeconds]) / int.Parse(aguments[Properties.Resources.PollingIntervalInSeconds])).ToString();
+                    DataResponse = As400TerminalExecutor.WaitScreen(JsonConvert.DeserializeObject<As400ScreenRecognition>(arguments[Properties.Resources.screen_recognition]), int.Parse(arguments[Properties.Resources.PollingIntervalInSeconds]) * 1000, int.Parse(arguments[Properties.Resources.TimeoutInSeconds]) / int.Parse(arguments[Properties.Resources.PollingIntervalInSeconds])).ToString();
                     break;
                 }
 

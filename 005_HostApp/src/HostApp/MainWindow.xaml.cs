@@ -38,12 +38,12 @@ namespace HostApp
             serverBot.PipeAction += ServerBot_PipeAction;
             serverBot.Listen();
         }
-        private void ServerBot_PipeAction(Dictionary<string, string> aguments)
+        private void ServerBot_PipeAction(Dictionary<string, string> arguments)
         {
             PipeProcessStep pipe = null;
             try
             {
-                pipe = StepRegistration.Registry.FirstOrDefault(x => x.Name == aguments[Properties.Resources.action])?.Step;
+                pipe = StepRegistration.Registry.FirstOrDefault(x => x.Name == arguments[Properties.Resources.action])?.Step;
 
                 if (pipe == null)
                     return;
@@ -55,7 +55,7 @@ namespace HostApp
                 // Steps run on the UI thread, one request at a time.
                 this.Dispatcher.Invoke(() =>
                 {
-                    pipe.ExecuteProcess(aguments);
+                    pipe.ExecuteProcess(arguments);
                 });
             }
             catch (Exception ex)
