@@ -23,7 +23,7 @@ public sealed partial class UpdateInstaller
 
     AgilityConnection _requestServer = new AgilityConnection(AgilityConnection.GetProxyConfiguration(), AgilityConnection.GetConnectionAddresses());
     readonly AppUpdater _appUpdater = new AppUpdater();
-    AutoResetEvent _downloader => _mainWindow._downloader;
+    AutoResetEvent _downloadFinished => _mainWindow._downloadFinished;
 
     public UpdateInstaller(MainWindow mainWindow)
     {
@@ -106,7 +106,7 @@ public sealed partial class UpdateInstaller
     /// <summary>
     /// Downloads the latest update from the server
     /// </summary>
-    private async Task DownloaderAsync(string destinationPath, string sourceFile, WebProxy proxy)
+    private async Task DownloaderAsync(string destinationPath, string sourceUrl, WebProxy proxy)
     {
         ServicePointManager.Expect100Continue = true;
         ServicePointManager.DefaultConnectionLimit = 9999;
@@ -121,9 +121,9 @@ public sealed partial class UpdateInstaller
             client.DownloadProgressChanged += _mainWindow.OnDownloadProgressChanged;
             client.DownloadFileCompleted += _mainWindow.OnDownloadCompleted;
 
-            client.DownloadFileAsync(new Uri(sourceFile), destinationPath);
+            client.DownloadFileAsync(new Uri(sourceUrl), destinationPath);
 
-            if (!_downloader.WaitOne(new TimeSpan(0, 30, 0), false))
+            if (!_downloadFinished.WaitOne(new TimeSpan(0, 30, 0), false))
             {
                 MessageBox.Show(LanguageManager.GetString(StringRes.Message_Update_Connection_Problem), "Agility Updater", MessageBoxButton.OK, MessageBoxImage.Hand);
 

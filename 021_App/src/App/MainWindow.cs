@@ -53,7 +53,7 @@ namespace App
 
         readonly Log _updateLog = new Log(Log.AgilityApplication.StandaloneUpdater, false, ConstantsUtility.BaseDirectoryLocation, "Updater");
         readonly AppUpdater _appUpdater;
-        internal readonly AutoResetEvent _downloader = new AutoResetEvent(false);
+        internal readonly AutoResetEvent _downloadFinished = new AutoResetEvent(false);
         private readonly UpdateInstaller _updateInstaller;
 
         private string ShortcutLanguage { get; set; }
@@ -116,7 +116,7 @@ namespace App
             }
             finally
             {
-                _downloader.Set();
+                _downloadFinished.Set();
             }
         }
 
@@ -163,7 +163,7 @@ namespace App
             }
             finally
             {
-                _downloader.Set();
+                _downloadFinished.Set();
             }
         }
         #endregion //Downloader
