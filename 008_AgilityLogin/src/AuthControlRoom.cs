@@ -24,7 +24,7 @@ namespace AgilityLogin
     public class AuthControlRoom
     {
         private PipeServer _pipeServer;
-        public delegate void ControlStatusLogin(string sender);
+        public delegate void ControlStatusLogin(string status);
         public event EventHandler<string> OnLogout;
         public event EventHandler<Tuple<int, string>> OnSessionChange;
 

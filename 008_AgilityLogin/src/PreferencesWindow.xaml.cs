@@ -14,9 +14,9 @@ public partial class PreferencesWindow
     public readonly DataManagement DataManagement;
     public bool AnyItemChanged;
 
-    public PreferencesWindow(DataManagement preferences)
+    public PreferencesWindow(DataManagement dataManagement)
     {
-        DataManagement = preferences ?? new DataManagement(string.Empty);
+        DataManagement = dataManagement ?? new DataManagement(string.Empty);
         InitializeComponent();
         Loaded += (sender, e) => { Activate(); };
         fillContent();
