@@ -112,8 +112,7 @@ public sealed class TerminalStep : AgilityFramework.PipeManager.PipeProcessStep,
                 }
             case Properties.Resources.FindText:
                 {
-                    var result = As400TerminalExecutor.FindWordInRange(int.Parse(arguments[Properties.Resources.x1]), int.Parse(arguments[Properties.Resources.y1]), int.Parse(arguments[Properties.Resources.x2]), int.Parse(arguments[Properties.Resources.y2]), arguments[Properties.Resources.text]);
-                    DataResponse = result.ToString();
+                    DataResponse = As400TerminalExecutor.FindWordInRange(int.Parse(arguments[Properties.Resources.x1]), int.Parse(arguments[Properties.Resources.y1]), int.Parse(arguments[Properties.Resources.x2]), int.Parse(arguments[Properties.Resources.y2]), arguments[Properties.Resources.text]).ToString();
                     // A not-found result is turned into an exception so the reply carries
                     // IsSuccess false and the message in Log.
                     if (DataResponse == Properties.Resources.NotFound)
