@@ -1,5 +1,5 @@
 /// <summary>
-/// The obfuscator's string table of this assembly, which the build lacks: each hidden string is named by its number.
+/// The obfuscator's string table of this assembly: each hidden string is named by its number.
 /// </summary>
 internal static class StringTable
 {
