@@ -40,8 +40,7 @@ namespace Agility.Desktop
                 return;
             }
 
-            var window = Window.GetWindow(this);
-            window?.Close();
+            Window.GetWindow(this)?.Close();
         }
 
 
@@ -49,8 +48,7 @@ namespace Agility.Desktop
         {
             var action = new Action(() =>
             {
-                var window = Window.GetWindow(this);
-                window?.Close();
+                Window.GetWindow(this)?.Close();
 
             });
             Dispatcher.BeginInvoke(action);

@@ -44,9 +44,8 @@ namespace Menu_Agility.CallRemote
                     //Generamos un string con los argumentos que espera el método para ejectuar la automatizacion
                     args += $" \"{x.Value?.Replace("\"", "\\\"")}\"";
                 });
-                var result = OnRun(request.auto, args);
 
-                if (!result) SendFailure(httpProcessor);
+                if (!OnRun(request.auto, args)) SendFailure(httpProcessor);
                 else SendOkay(httpProcessor);
             }
              catch (Exception e)
@@ -106,8 +105,7 @@ namespace Menu_Agility.CallRemote
         /// <returns>Base64 encoded equal to param plainText</returns>
         private static string Base64Encode(string plainText)
         {
-            var plainTextBytes = Encoding.UTF8.GetBytes(plainText);
-            return Convert.ToBase64String(plainTextBytes);
+            return Convert.ToBase64String(Encoding.UTF8.GetBytes(plainText));
         }
 
         public void StartASync()

@@ -15,7 +15,7 @@ namespace Menu_Agility.Forms
             lblName.Content = message;
             Topmost = true;
             FixWindowWidth();
-            Timer t = new Timer(TimerComplete, null, 2000, Timeout.Infinite);
+            new Timer(TimerComplete, null, 2000, Timeout.Infinite);
         }
 
         public void FixWindowWidth()
