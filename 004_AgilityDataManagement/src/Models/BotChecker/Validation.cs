@@ -53,8 +53,8 @@ namespace AgilityDataManagement.Models.BotChecker
             set
             {
                 _type = value;
-                if (Enum.TryParse(value, true, out BotCheckerValidation action))
-                    ValidationType = action;
+                if (Enum.TryParse(value, true, out BotCheckerValidation validationType))
+                    ValidationType = validationType;
             }
         }
 

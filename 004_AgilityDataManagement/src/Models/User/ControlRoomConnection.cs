@@ -79,23 +79,23 @@ namespace AgilityDataManagement.Models.User
 
             try
             {
-                var security = JsonConvert.DeserializeObject<ControlRoomPayload>(decrypted, new JsonSerializerSettings { CheckAdditionalContent = false });
-                var obj = new JObject { { "_ENTERPRISE_MASTER_KEY", security.Master_Key } };
-                var arr = new JArray();
+                var payload = JsonConvert.DeserializeObject<ControlRoomPayload>(decrypted, new JsonSerializerSettings { CheckAdditionalContent = false });
+                var credentials = new JObject { { "_ENTERPRISE_MASTER_KEY", payload.Master_Key } };
+                var credentialEntries = new JArray();
 
-                foreach (var value in security.Secure_Automation)
+                foreach (var value in payload.Secure_Automation)
                 {
-                    arr.Add(new JObject { { "Name", value.Key }, { "Value", value.Value } });
+                    credentialEntries.Add(new JObject { { "Name", value.Key }, { "Value", value.Value } });
                 }
 
-                obj.Add("Credential", arr);
+                credentials.Add("Credential", credentialEntries);
 
                 result = addSecureParam
                     ? "%Secure" +
-                             obj
+                             credentials
                                 .ToString(Formatting.None)
                                 .Replace("/", @"\/") + "%"
-                    : obj.ToString(Formatting.None);
+                    : credentials.ToString(Formatting.None);
             }
             catch (Exception e)
             {
