@@ -28,11 +28,11 @@ namespace Desktop.Shell
             // folder the process was launched from.
             Directory.SetCurrentDirectory(AppDomain.CurrentDomain.BaseDirectory);
 
-            // The proxy configuration is only produced while the connection is built, so
+            // The proxy URL is only produced while the connection is built, so
             // InitializeConnection must run before StartCoordinator.
-            string proxyConfiguration;
-            if (InitializeConnection(out proxyConfiguration))
-                StartCoordinator(proxyConfiguration);
+            string proxyUrl;
+            if (InitializeConnection(out proxyUrl))
+                StartCoordinator(proxyUrl);
         }
         
         private AgilityConnection GetConnection()
@@ -55,9 +55,9 @@ namespace Desktop.Shell
             _coordinator = value;
         }
         
-        private bool InitializeConnection(out string proxyConfiguration)
+        private bool InitializeConnection(out string proxyUrl)
         {
-            SetConnection(new AgilityConnection(AgilityConnection.GetProxyConfiguration(out proxyConfiguration),
+            SetConnection(new AgilityConnection(AgilityConnection.GetProxyConfiguration(out proxyUrl),
                 AgilityConnection.GetConnectionAddresses(), false));
 
             // A false result means the machine configuration did not load, and the window is asked
@@ -70,14 +70,14 @@ namespace Desktop.Shell
             return true;
         }
         
-        private void StartCoordinator(string proxyConfiguration)
+        private void StartCoordinator(string proxyUrl)
         {
             // The automation list is read from the machine settings that GetMachineConfiguration
             // loaded onto the connection.
             SetCoordinator(new MenuAgilityCoordinator(_log,
                 new AgilityFramework.Automation.AutosManager(string.Empty,
                     GetConnection().AgilityDataManagement.AgilityConfiguration.MachineSettings.GetAllAutomations(), GetConnection()),
-                proxyConfiguration, GetConnection()));
+                proxyUrl, GetConnection()));
 
             GetCoordinator().Start();
         }
