@@ -22,7 +22,7 @@ public sealed class PipeCommandHandler : IDisposable
         Server = server;
         Log = log;
         this.ddeServer = ddeServer;
-        Server.PipeAction += new DelegateAction(OnPipeAction);
+        Server.PipeAction += OnPipeAction;
         Server.Listen();
     }
 
