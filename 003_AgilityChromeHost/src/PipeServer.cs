@@ -106,7 +106,7 @@ internal sealed class PipeServer
 			// while the old one is open. That is why the old stream is closed first.
 			_pipestream = new NamedPipeServerStream(_pipename, PipeDirection.InOut, 1,
 							PipeTransmissionMode.Byte, PipeOptions.Asynchronous, 1024, 1024, _pipesecurity);
-			_pipestream.BeginWaitForConnection(new AsyncCallback(OnClientConnected), _pipestream);
+			_pipestream.BeginWaitForConnection(OnClientConnected, _pipestream);
 		}
 	}
 
