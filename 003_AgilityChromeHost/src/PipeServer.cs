@@ -112,7 +112,7 @@ internal sealed class PipeServer
 
 	private void OnClientConnected(IAsyncResult result)
 	{
-		var read = string.Empty;
+		var message = string.Empty;
 		try
 		{
 			_pipestream = (NamedPipeServerStream)result.AsyncState;
@@ -132,11 +132,11 @@ internal sealed class PipeServer
 				}
 				while (numBytesRead != 0 && numBytesRead >= (buffer.Length));
 				
-				read = Encoding.UTF8.GetString(ms.ToArray(), 0, (int)ms.Length);
+				message = Encoding.UTF8.GetString(ms.ToArray(), 0, (int)ms.Length);
 			}
 
 			// Handlers run on the thread-pool thread that completed the connection wait.
-			_readcallback?.Invoke(read);
+			_readcallback?.Invoke(message);
 			GC.Collect();
 		}
 		catch (Exception ex)

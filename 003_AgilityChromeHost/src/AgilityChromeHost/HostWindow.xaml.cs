@@ -90,23 +90,23 @@ namespace AgilityChromeHost
             strJsonRequest = Regex.Replace(strJsonRequest, @"[^0-9a-zA-Z:,{}\\/<>:._@\[\] -]+", string.Empty);
 
             // Add browser compatibility in all case
-            JObject nmhRequestMessage = new JObject();
+            JObject serverRequest = new JObject();
 
             if (this.nmhRequestMessage?["CommandLineArgs"] != null)
             {
-                nmhRequestMessage["CommandLineArgs"] = this.nmhRequestMessage["CommandLineArgs"];
+                serverRequest["CommandLineArgs"] = this.nmhRequestMessage["CommandLineArgs"];
             }
 
             if (this.nmhRequestMessage?["Browser"] != null)
             {
-                nmhRequestMessage["Browser"] = this.nmhRequestMessage["Browser"];
+                serverRequest["Browser"] = this.nmhRequestMessage["Browser"];
             }
 
-            nmhRequestMessage["OriginalRequest"] = this.nmhRequestMessage;
+            serverRequest["OriginalRequest"] = this.nmhRequestMessage;
 
-            nmhRequestMessage["MessageDirection"] = "NewRequestFromServer";
+            serverRequest["MessageDirection"] = "NewRequestFromServer";
 
-            nmhRequestMessage["Message"] = strJsonRequest;
+            serverRequest["Message"] = strJsonRequest;
             SecureLogger.LogTraceSafe(_log, nameof(HostWindow),
                 nameof(PipeServerCallback), "Received Request from Server: " + strJsonRequest);
 
@@ -123,7 +123,7 @@ namespace AgilityChromeHost
 
             });
 
-            _nmh?.SendMessage(nmhRequestMessage);
+            _nmh?.SendMessage(serverRequest);
 
             Task.Run(async () =>
             {
