@@ -183,14 +183,14 @@ namespace Agility.Desktop
                 UsersGrid.ItemsSource = null;
                 var list = new List<StoredLogin>();
                 if (File.Exists(_baseDirectory + @"\User.dll"))
-                    foreach (var item in File.ReadAllLines(_baseDirectory + @"\User.dll"))
+                    foreach (var line in File.ReadAllLines(_baseDirectory + @"\User.dll"))
                     {
-                        if (string.IsNullOrWhiteSpace(item))
+                        if (string.IsNullOrWhiteSpace(line))
                             continue;
-                        var arrayData = LoginEncryption.Decrypt(item).Split(';');
-                        var key = arrayData.Last();
-                        var userName = arrayData.First();
-                        list.Add(new StoredLogin { Name = key, Username = userName });
+                        var fields = LoginEncryption.Decrypt(line).Split(';');
+                        var name = fields.Last();
+                        var userName = fields.First();
+                        list.Add(new StoredLogin { Name = name, Username = userName });
 
                     }
                 UsersGrid.ItemsSource = list;
