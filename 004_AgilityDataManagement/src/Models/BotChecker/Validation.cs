@@ -33,7 +33,7 @@ namespace AgilityDataManagement.Models.BotChecker
             set
             {
                 _value = value;
-                Switch(value, string.Empty, false);
+                StoreForValidationType(value, string.Empty, false);
             }
         }
 
@@ -43,7 +43,7 @@ namespace AgilityDataManagement.Models.BotChecker
             set
             {
                 _value2 = value;
-                Switch(string.Empty, value, true);
+                StoreForValidationType(string.Empty, value, true);
             }
         }
 
@@ -79,7 +79,7 @@ namespace AgilityDataManagement.Models.BotChecker
 
         private string _value, _type, _value2;
 
-        private void Switch(string value, string value2, bool isSecondValue)
+        private void StoreForValidationType(string value, string value2, bool isSecondValue)
         {
             switch (ValidationType)
             {
