@@ -32,16 +32,16 @@ namespace AgilityMQTTService
             if (useSSL)
             {
                 //Called for TLS and SSL protocols, it has to be initialized
-                var RootCA = Assembly.GetExecutingAssembly().GetManifestResourceStream("AgilityMQTTService.Security.ca.crt");
-                var P12 = Assembly.GetExecutingAssembly().GetManifestResourceStream("AgilityMQTTService.Security.Client.pfx");
-                byte[] _RootCA = new byte[RootCA.Length];
-                byte[] _P12 = new byte[P12.Length];
-                RootCA.Read(_RootCA, 0, _RootCA.Length);
-                P12.Read(_P12, 0, _P12.Length);
-                var caCert = new X509Certificate(_RootCA);
-                var ClientCert = new X509Certificate2(_P12);
+                var caStream = Assembly.GetExecutingAssembly().GetManifestResourceStream("AgilityMQTTService.Security.ca.crt");
+                var clientCertStream = Assembly.GetExecutingAssembly().GetManifestResourceStream("AgilityMQTTService.Security.Client.pfx");
+                byte[] caBytes = new byte[caStream.Length];
+                byte[] clientCertBytes = new byte[clientCertStream.Length];
+                caStream.Read(caBytes, 0, caBytes.Length);
+                clientCertStream.Read(clientCertBytes, 0, clientCertBytes.Length);
+                var caCert = new X509Certificate(caBytes);
+                var clientCert = new X509Certificate2(clientCertBytes);
                 MqttClient = new MqttClient(ipAddress, 8883, true
-                    , caCert, ClientCert, MqttSslProtocols.TLSv1_2);
+                    , caCert, clientCert, MqttSslProtocols.TLSv1_2);
             }
             else
             {
