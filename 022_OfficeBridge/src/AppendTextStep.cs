@@ -39,7 +39,7 @@ internal sealed class AppendTextStep : AgilityFramework.PipeManager.PipeProcessS
         }
         catch (Exception ex)
         {
-            this.Log += ex.Message.ToString();
+            this.Log += ex.Message;
         }
     }
 

@@ -61,7 +61,7 @@ internal sealed class CloseDocumentStep : AgilityFramework.PipeManager.PipeProce
         }
         catch (Exception ex)
         {
-            this.Log += ex.Message.ToString();
+            this.Log += ex.Message;
         }
     }
 

@@ -181,7 +181,7 @@ public sealed class OfficeSession
         }
         catch (unoidl.com.sun.star.uno.Exception ex)
         {
-            throw new System.Exception("Fallo al tratar de cerrar la aplicación.\n" + ex.Message.ToString());
+            throw new System.Exception("Fallo al tratar de cerrar la aplicación.\n" + ex.Message);
         }
     }
 

@@ -35,7 +35,7 @@ internal sealed class OpenDocumentStep : AgilityFramework.PipeManager.PipeProces
         }
         catch (Exception ex)
         {
-            this.Log += ex.Message.ToString();
+            this.Log += ex.Message;
         }
     }
 

@@ -37,7 +37,7 @@ internal sealed class PasteClipboardStep : AgilityFramework.PipeManager.PipeProc
         }
         catch (Exception ex)
         {
-            this.Log += ex.Message.ToString();
+            this.Log += ex.Message;
         }
     }
 

@@ -42,7 +42,7 @@ internal sealed class SaveDocumentStep : AgilityFramework.PipeManager.PipeProces
         }
         catch (Exception ex)
         {
-            this.Log += ex.Message.ToString();
+            this.Log += ex.Message;
         }
     }
 

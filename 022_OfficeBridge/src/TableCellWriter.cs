@@ -77,7 +77,7 @@ internal sealed class TableCellWriter : PipeProcessStep
         }
         catch (System.Exception ex)
         {
-            base.Log = base.Log + ex.Message.ToString();
+            base.Log = base.Log + ex.Message;
         }
     }
 }

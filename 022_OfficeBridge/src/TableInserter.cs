@@ -58,7 +58,7 @@ internal sealed class TableInserter : PipeProcessStep
         }
         catch (System.Exception ex)
         {
-            base.Log = base.Log + ex.Message.ToString();
+            base.Log = base.Log + ex.Message;
         }
     }
 }

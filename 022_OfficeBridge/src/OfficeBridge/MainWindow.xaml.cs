@@ -50,7 +50,7 @@ namespace OfficeBridge
             catch (Exception ex)
             {
                 pipe?.IsSuccess = false;
-                pipe?.Log += ex.Message.ToString();
+                pipe?.Log += ex.Message;
             }
             finally
             {
