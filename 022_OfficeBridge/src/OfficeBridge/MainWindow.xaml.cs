@@ -24,7 +24,7 @@ namespace OfficeBridge
             InitializeComponent();
             _acciones = AgilityFramework.SingletonHelper<PipeCommand>.Instance;
             server = new AgilityFramework.PipeManager.PipeServer(AgilityFramework.PipeManager.PipeServerName.ServerOpenOfficeWriter + Process.GetCurrentProcess().Id);
-            server.PipeAction += new AgilityFramework.PipeManager.DelegateAction(AsyncCallbackAction);
+            server.PipeAction += AsyncCallbackAction;
             server.Listen();
         }
         #endregion
