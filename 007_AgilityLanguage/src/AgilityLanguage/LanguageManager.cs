@@ -33,8 +33,8 @@ namespace AgilityLanguage
 
 		#region Events management
 
-		private static readonly object _objetoLaguageChangeEventHandlerLock = new object();
-		private static EventHandler _objetoLaguageChangeEventHandler;
+		private static readonly object _languageChangeEventHandlerLock = new object();
+		private static EventHandler _languageChangeEventHandler;
 		/// <summary>
 		/// Occurs when [on update languege].
 		/// </summary>
@@ -43,16 +43,16 @@ namespace AgilityLanguage
 			add
 			{
 				// The lock keeps concurrent add and remove from losing handlers.
-				lock (_objetoLaguageChangeEventHandlerLock)
+				lock (_languageChangeEventHandlerLock)
 				{
-					_objetoLaguageChangeEventHandler = (EventHandler)Delegate.Combine(_objetoLaguageChangeEventHandler, value);
+					_languageChangeEventHandler = (EventHandler)Delegate.Combine(_languageChangeEventHandler, value);
 				}
 			}
 			remove
 			{
-				lock (_objetoLaguageChangeEventHandlerLock)
+				lock (_languageChangeEventHandlerLock)
 				{
-					_objetoLaguageChangeEventHandler = (EventHandler)Delegate.Remove(_objetoLaguageChangeEventHandler, value);
+					_languageChangeEventHandler = (EventHandler)Delegate.Remove(_languageChangeEventHandler, value);
 				}
 			}
 		}
@@ -67,14 +67,14 @@ namespace AgilityLanguage
 			return _actualResourceDictionaries;
 		}
 
-		private static AgilityMode _objetoApplication;
+		private static AgilityMode _application;
 		private static AgilityMode GetApplication()
 		{
-			return _objetoApplication;
+			return _application;
 		}
 		private static void SetApplication(AgilityMode value)
 		{
-			_objetoApplication = value;
+			_application = value;
 		}
 
 		/// <summary>
@@ -115,7 +115,7 @@ namespace AgilityLanguage
 
 			// Raised after the dictionaries are swapped so handlers read new texts; the sender is
 			// the Language value.
-			_objetoLaguageChangeEventHandler?.Invoke(Language, EventArgs.Empty);
+			_languageChangeEventHandler?.Invoke(Language, EventArgs.Empty);
 		}
 
 		private static void UpdateLanguageDictionaries(string dictName)
