@@ -24,11 +24,11 @@ namespace AgilityMenuUpdater
         public MainWindow()
         {
             InitializeComponent();
-            ServicePointManager.ServerCertificateValidationCallback += AlwaysGoodCertificate;
+            ServicePointManager.ServerCertificateValidationCallback += IsCertificateValid;
             Task.Run(async () => { await Update(); });
         }
 
-        private static bool AlwaysGoodCertificate(object sender, System.Security.Cryptography.X509Certificates.X509Certificate certificate, System.Security.Cryptography.X509Certificates.X509Chain chain, System.Net.Security.SslPolicyErrors policyErrors) => policyErrors == System.Net.Security.SslPolicyErrors.None;
+        private static bool IsCertificateValid(object sender, System.Security.Cryptography.X509Certificates.X509Certificate certificate, System.Security.Cryptography.X509Certificates.X509Chain chain, System.Net.Security.SslPolicyErrors policyErrors) => policyErrors == System.Net.Security.SslPolicyErrors.None;
 
         private Task Update()
         {
