@@ -56,8 +56,7 @@ namespace AgilityLogViewer
             LanguageManager.LoadLanguageFiles(AgilityMode.Client);
             LanguageSettings();
             InitializeComponent();
-            var arguments = Environment.GetCommandLineArgs();
-            OpenLogArg(arguments);
+            OpenLogArg(Environment.GetCommandLineArgs());
         }
 
         /// <summary>
@@ -135,8 +134,7 @@ namespace AgilityLogViewer
                 Filter = "Log Files|*.log|Text Files|*.txt|All Files|*.*",
                 DefaultExt = ".log"
             };
-            var result = browseFile.ShowDialog();
-            if (result != true)
+            if (browseFile.ShowDialog() != true)
                 return;
             PathLogOpenFile = browseFile.FileName;
             AddNewTabItem(Path.GetFileName(PathLogOpenFile));
