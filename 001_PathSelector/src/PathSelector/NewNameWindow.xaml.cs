@@ -161,8 +161,7 @@ namespace PathSelector
             dialog.EnsureValidNames = false;
             dialog.InitialDirectory = PathTextBox.Text;
             dialog.EnsureValidNames = false;
-            CommonFileDialogResult result = dialog.ShowDialog();
-            if (result == CommonFileDialogResult.Ok)
+            if (dialog.ShowDialog() == CommonFileDialogResult.Ok)
             {
                 PathTextBox.Text = System.IO.Path.GetDirectoryName(dialog.FileName);
                 Search();
