@@ -182,9 +182,9 @@ namespace Shell {
         private void ObtainPifPayload(string[] commandLineArgs) {
             try {
                 var indexOfTag = commandLineArgs.ToList().IndexOf("-p") + 1;
-                var valueNeedle = commandLineArgs[indexOfTag];
-                Log.LogEvent(StringsUtility.MainViewModel, StringsUtility.ObtainPifPayload, valueNeedle, Log.LogSeverity.Trace);
-                RecorderConstants.Arguments = JsonConvert.DeserializeObject<List<Argument>>(valueNeedle);
+                var payload = commandLineArgs[indexOfTag];
+                Log.LogEvent(StringsUtility.MainViewModel, StringsUtility.ObtainPifPayload, payload, Log.LogSeverity.Trace);
+                RecorderConstants.Arguments = JsonConvert.DeserializeObject<List<Argument>>(payload);
             } catch (Exception ex) {
                 Log.LogEvent(StringsUtility.MainViewModel, StringsUtility.ObtainPifPayload, ex, Log.LogSeverity.Error);
             }
