@@ -84,7 +84,7 @@ namespace OfficeBridge
 
         private async void Watch()
         {
-            await Task.Run(new Func<Task>(WatchProcessOwner));
+            await Task.Run(WatchProcessOwner);
         }
 
         private Task WatchProcessOwner()
