@@ -40,12 +40,12 @@ namespace AgilityLogViewer
         /// <summary>
         ///     Get or Set User Control UcFiltersLog
         /// </summary>
-        private UcFiltersLog taskFiltersLog;
+        private UcFiltersLog filtersLog;
 
         /// <summary>
         ///     Get or Set ActionTabItem
         /// </summary>
-        private ActionTabItem taskActionTabItem;
+        private ActionTabItem actionTabItem;
 
         /// <summary>
         ///     Main Windows Constructor
@@ -71,10 +71,10 @@ namespace AgilityLogViewer
                 if (!File.Exists(PathLogArg ?? ""))
                     return;
                 AddNewTabItem(Path.GetFileName(PathLogArg));
-                taskFiltersLog.PathLogArgument = pathOpenFile;
-                var logLines = taskFiltersLog.LoadedLogViewer(PathLogArg);
+                filtersLog.PathLogArgument = pathOpenFile;
+                var logLines = filtersLog.LoadedLogViewer(PathLogArg);
                 if (logLines != null)
-                    taskFiltersLog.lbLogviewer.ItemsSource = logLines;
+                    filtersLog.lbLogviewer.ItemsSource = logLines;
             }
             catch (Exception ex)
             {
@@ -110,14 +110,14 @@ namespace AgilityLogViewer
         /// <param name="fileName">Name file</param>
         private void AddNewTabItem(string fileName)
         {
-            taskFiltersLog = new UcFiltersLog();
-            taskActionTabItem = new ActionTabItem
+            filtersLog = new UcFiltersLog();
+            actionTabItem = new ActionTabItem
             {
                 Header = fileName,
-                Content = taskFiltersLog
+                Content = filtersLog
             };
-            FilterTabControl.Items.Add(taskActionTabItem);
-            taskFiltersLog.TabControl = FilterTabControl;
+            FilterTabControl.Items.Add(actionTabItem);
+            filtersLog.TabControl = FilterTabControl;
         }
 
 
@@ -139,12 +139,12 @@ namespace AgilityLogViewer
             PathLogOpenFile = browseFile.FileName;
             AddNewTabItem(Path.GetFileName(PathLogOpenFile));
 
-            taskFiltersLog.NewTabItem = true;
-            taskFiltersLog.PathLogOpenFile = PathLogOpenFile;
-            var logLines = taskFiltersLog.LoadedLogViewer(browseFile.FileName);
+            filtersLog.NewTabItem = true;
+            filtersLog.PathLogOpenFile = PathLogOpenFile;
+            var logLines = filtersLog.LoadedLogViewer(browseFile.FileName);
 
             if (logLines != null)
-                taskFiltersLog.lbLogviewer.ItemsSource = logLines;
+                filtersLog.lbLogviewer.ItemsSource = logLines;
         }
 
         /// <summary>
@@ -174,8 +174,8 @@ namespace AgilityLogViewer
                     MessageBoxResult.Yes)
                 {
                     e.Cancel = true;
-                    if (taskFiltersLog != null)
-                        GC.SuppressFinalize(taskFiltersLog);
+                    if (filtersLog != null)
+                        GC.SuppressFinalize(filtersLog);
                     return;
                 }
             }
@@ -209,8 +209,8 @@ namespace AgilityLogViewer
                 MessageBoxResult.Yes)
                 return;
 
-            if (taskFiltersLog != null)
-                GC.SuppressFinalize(taskFiltersLog);
+            if (filtersLog != null)
+                GC.SuppressFinalize(filtersLog);
             Environment.Exit(0);
         }
 
