@@ -1,10 +1,10 @@
 Public NotInheritable Class OptionsDialog
 
-    Private Sub SecondButton_Click(sender As Object, e As EventArgs) Handles AjsToUiaButton.Click
+    Private Sub AjsToUiaButton_Click(sender As Object, e As EventArgs) Handles AjsToUiaButton.Click
 
     End Sub
 
-    Private Sub ConfigureButton_Click(sender As Object, e As EventArgs) Handles CaptureButton.Click
+    Private Sub CaptureButton_Click(sender As Object, e As EventArgs) Handles CaptureButton.Click
 
         My.Forms.MainWindow.CaptureMode = 1
         My.Forms.MainWindow.AnimationMode = 1
@@ -23,7 +23,7 @@ Public NotInheritable Class OptionsDialog
         Me.Close()
     End Sub
 
-    Private Sub FirstButton_Click(sender As Object, e As EventArgs) Handles PasteUiaButton.Click
+    Private Sub PasteUiaButton_Click(sender As Object, e As EventArgs) Handles PasteUiaButton.Click
 
     End Sub
 
@@ -31,7 +31,7 @@ Public NotInheritable Class OptionsDialog
     ''' Also runs when the designer checks the box, so building this form already sets the flag to
     ''' True.
     ''' </summary>
-    Private Sub EnableCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles CheckSnippetCheckBox.CheckedChanged
+    Private Sub CheckSnippetCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles CheckSnippetCheckBox.CheckedChanged
         My.Forms.MainWindow.CheckSnippetBeforeProceed = Me.CheckSnippetCheckBox.Checked
     End Sub
 End Class
