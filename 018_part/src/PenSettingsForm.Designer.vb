@@ -31,8 +31,8 @@ Partial Class PenSettingsForm
         Me.ColorLabel = New System.Windows.Forms.Label()
         Me.ColorSwatch = New System.Windows.Forms.Panel()
         Me.PenColorDialog = New System.Windows.Forms.ColorDialog()
-        Me.InsertButton = New System.Windows.Forms.Button()
-        Me.HintLabel = New System.Windows.Forms.Label()
+        Me.OkButton = New System.Windows.Forms.Button()
+        Me.SeparatorLabel = New System.Windows.Forms.Label()
         Me.FreePenRadio = New System.Windows.Forms.RadioButton()
         Me.TextRadio = New System.Windows.Forms.RadioButton()
         Me.TextFontDialog = New System.Windows.Forms.FontDialog()
@@ -129,22 +129,22 @@ Partial Class PenSettingsForm
         '
         'buttonOK
         '
-        Me.InsertButton.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.InsertButton.Location = New System.Drawing.Point(160, 189)
-        Me.InsertButton.Name = "buttonOK"
-        Me.InsertButton.Size = New System.Drawing.Size(105, 24)
-        Me.InsertButton.TabIndex = 12
-        Me.InsertButton.Text = "Tamam"
-        Me.InsertButton.UseVisualStyleBackColor = True
+        Me.OkButton.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.OkButton.Location = New System.Drawing.Point(160, 189)
+        Me.OkButton.Name = "buttonOK"
+        Me.OkButton.Size = New System.Drawing.Size(105, 24)
+        Me.OkButton.TabIndex = 12
+        Me.OkButton.Text = "Tamam"
+        Me.OkButton.UseVisualStyleBackColor = True
         '
         'Label4
         '
-        Me.HintLabel.AutoSize = True
-        Me.HintLabel.Location = New System.Drawing.Point(-3, 122)
-        Me.HintLabel.Name = "Label4"
-        Me.HintLabel.Size = New System.Drawing.Size(415, 13)
-        Me.HintLabel.TabIndex = 8
-        Me.HintLabel.Text = "------------------------------------------------------------------------------------" &
+        Me.SeparatorLabel.AutoSize = True
+        Me.SeparatorLabel.Location = New System.Drawing.Point(-3, 122)
+        Me.SeparatorLabel.Name = "Label4"
+        Me.SeparatorLabel.Size = New System.Drawing.Size(415, 13)
+        Me.SeparatorLabel.TabIndex = 8
+        Me.SeparatorLabel.Text = "------------------------------------------------------------------------------------" &
     "---------------------------"
         '
         'radio1
@@ -315,7 +315,7 @@ Partial Class PenSettingsForm
         '
         'AyarPenekil
         '
-        Me.AcceptButton = Me.InsertButton
+        Me.AcceptButton = Me.OkButton
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(277, 222)
@@ -326,8 +326,8 @@ Partial Class PenSettingsForm
         Me.Controls.Add(Me.FontButton)
         Me.Controls.Add(Me.TextRadio)
         Me.Controls.Add(Me.FreePenRadio)
-        Me.Controls.Add(Me.HintLabel)
-        Me.Controls.Add(Me.InsertButton)
+        Me.Controls.Add(Me.SeparatorLabel)
+        Me.Controls.Add(Me.OkButton)
         Me.Controls.Add(Me.ColorSwatch)
         Me.Controls.Add(Me.ColorLabel)
         Me.Controls.Add(Me.PercentLabel)
@@ -363,8 +363,8 @@ Partial Class PenSettingsForm
     Friend WithEvents ColorLabel As System.Windows.Forms.Label
     Friend WithEvents ColorSwatch As System.Windows.Forms.Panel
     Friend WithEvents PenColorDialog As System.Windows.Forms.ColorDialog
-    Friend WithEvents InsertButton As System.Windows.Forms.Button
-    Friend WithEvents HintLabel As System.Windows.Forms.Label
+    Friend WithEvents OkButton As System.Windows.Forms.Button
+    Friend WithEvents SeparatorLabel As System.Windows.Forms.Label
     Friend WithEvents FreePenRadio As System.Windows.Forms.RadioButton
     Friend WithEvents TextRadio As System.Windows.Forms.RadioButton
     Friend WithEvents TextFontDialog As System.Windows.Forms.FontDialog

@@ -58,7 +58,7 @@ Public Class PenSettingsForm
         My.Settings.transp = TransparencyInput.Value
     End Sub
 
-    Private Sub CloseButtonPress(sender As Object, e As EventArgs) Handles InsertButton.Click
+    Private Sub OkButton_Click(sender As Object, e As EventArgs) Handles OkButton.Click
         If NoteTextBox.Focused Then
             NoteTextBox.Text += Environment.NewLine
             Height += NoteTextBox.Font.Height
@@ -100,7 +100,7 @@ Public Class PenSettingsForm
     End Sub
 
     Private Sub NoteTextBox_Click(ByVal sender As TextBox, ByVal e As EventArgs) Handles NoteTextBox.Click
-        InsertButton.Focus()
+        OkButton.Focus()
         sender.Focus()
 
         If sender.Text = "Yazı Metni" Then
