@@ -30,7 +30,7 @@ Partial NotInheritable Class SettingsForm2
         Me.DisplayPage = New System.Windows.Forms.TabPage()
         Me.ExtrasCheckBox = New System.Windows.Forms.CheckBox()
         Me.EnableExtrasCheckBox = New System.Windows.Forms.CheckBox()
-        Me.SelectAllButton = New System.Windows.Forms.Button()
+        Me.UncheckAllButton = New System.Windows.Forms.Button()
         Me.CheckAllButton = New System.Windows.Forms.Button()
         Me.ExportButton = New System.Windows.Forms.Button()
         Me.DescriptionLabel = New System.Windows.Forms.Label()
@@ -129,7 +129,7 @@ Partial NotInheritable Class SettingsForm2
         Me.DisplayPage.AutoScroll = True
         Me.DisplayPage.Controls.Add(Me.ExtrasCheckBox)
         Me.DisplayPage.Controls.Add(Me.EnableExtrasCheckBox)
-        Me.DisplayPage.Controls.Add(Me.SelectAllButton)
+        Me.DisplayPage.Controls.Add(Me.UncheckAllButton)
         Me.DisplayPage.Controls.Add(Me.CheckAllButton)
         Me.DisplayPage.Controls.Add(Me.ExportButton)
         Me.DisplayPage.Controls.Add(Me.DescriptionLabel)
@@ -167,14 +167,14 @@ Partial NotInheritable Class SettingsForm2
         Me.HelpToolTip.SetToolTip(Me.EnableExtrasCheckBox, "")
         Me.EnableExtrasCheckBox.UseVisualStyleBackColor = True
         '
-        'SelectAllButton
+        'UncheckAllButton
         '
-        Me.SelectAllButton.Location = New System.Drawing.Point(112, 74)
-        Me.SelectAllButton.Name = "SelectAllButton"
-        Me.SelectAllButton.Size = New System.Drawing.Size(100, 23)
-        Me.SelectAllButton.TabIndex = 3
-        Me.SelectAllButton.Text = ""
-        Me.SelectAllButton.UseVisualStyleBackColor = True
+        Me.UncheckAllButton.Location = New System.Drawing.Point(112, 74)
+        Me.UncheckAllButton.Name = "SelectAllButton"
+        Me.UncheckAllButton.Size = New System.Drawing.Size(100, 23)
+        Me.UncheckAllButton.TabIndex = 3
+        Me.UncheckAllButton.Text = ""
+        Me.UncheckAllButton.UseVisualStyleBackColor = True
         '
         'CheckAllButton
         '
@@ -320,7 +320,7 @@ Partial NotInheritable Class SettingsForm2
     Friend WithEvents HelpToolTip As ToolTip
     Friend WithEvents ExportButton As Button
     Friend WithEvents DescriptionLabel As Label
-    Friend WithEvents SelectAllButton As Button
+    Friend WithEvents UncheckAllButton As Button
     Friend WithEvents CheckAllButton As Button
     Friend WithEvents SaveDialog As SaveFileDialog
     Friend WithEvents EnableExtrasCheckBox As CheckBox

@@ -179,7 +179,7 @@ Public Class SettingsForm2
         End Try
     End Sub
 
-    Private Sub CheckAllButtons_Click(sender As Button, e As EventArgs) Handles SelectAllButton.Click, CheckAllButton.Click
+    Private Sub CheckAllButtons_Click(sender As Button, e As EventArgs) Handles UncheckAllButton.Click, CheckAllButton.Click
         SetAllChecked(sender.Tag = "1")
     End Sub
 
