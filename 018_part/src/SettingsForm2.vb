@@ -50,12 +50,12 @@ Public Class SettingsForm2
                     Me.DisplayPage.Controls.Add(ctrl)
                     HelpToolTip.SetToolTip(ctrl, "Default value: " + sp.Property.DefaultValue.ToString() + ".")
                 ElseIf myType.Equals(GetType(Integer)) Then
-                    Dim osetinrange As Boolean = False
+                    Dim isListRule As Boolean = False
                     If ConfigFormLoader.RangeRules.ContainsKey(prop) AndAlso ConfigFormLoader.RangeRules(prop)(1).GetType().Equals(GetType(String)) Then
-                        osetinrange = True
+                        isListRule = True
                     End If
 
-                    If osetinrange Then
+                    If isListRule Then
                         Dim ctrl As New System.Windows.Forms.ComboBox
                         ctrl.Name = "Control_" + prop
                         ctrl.Location = New System.Drawing.Point(206, y)
