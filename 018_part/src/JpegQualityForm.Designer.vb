@@ -21,7 +21,7 @@ Partial Public NotInheritable Class JpegQualityForm
         Me.QualityLabel = New System.Windows.Forms.Label()
         Me.ValueLabel = New System.Windows.Forms.Label()
         Me.QualityTrack = New System.Windows.Forms.TrackBar()
-        Me.HintLabel = New System.Windows.Forms.Label()
+        Me.SmallerSizeLabel = New System.Windows.Forms.Label()
         Me.HigherQualityLabel = New System.Windows.Forms.Label()
         Me.OkButton = New System.Windows.Forms.Button()
         Me.CancelButton = New System.Windows.Forms.Button()
@@ -34,7 +34,7 @@ Partial Public NotInheritable Class JpegQualityForm
         Me.SettingsGroup.Anchor = CType(((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Left) _
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.SettingsGroup.Controls.Add(Me.HigherQualityLabel)
-        Me.SettingsGroup.Controls.Add(Me.HintLabel)
+        Me.SettingsGroup.Controls.Add(Me.SmallerSizeLabel)
         Me.SettingsGroup.Controls.Add(Me.QualityTrack)
         Me.SettingsGroup.Controls.Add(Me.ValueLabel)
         Me.SettingsGroup.Controls.Add(Me.QualityLabel)
@@ -75,14 +75,14 @@ Partial Public NotInheritable Class JpegQualityForm
         Me.QualityTrack.TickFrequency = 10
         Me.QualityTrack.Value = 75
         '
-        'HintLabel
+        'SmallerSizeLabel
         '
-        Me.HintLabel.AutoSize = True
-        Me.HintLabel.Location = New System.Drawing.Point(6, 64)
-        Me.HintLabel.Name = "Label4"
-        Me.HintLabel.Size = New System.Drawing.Size(97, 26)
-        Me.HintLabel.TabIndex = 3
-        Me.HintLabel.Text = "Smaller file Size"
+        Me.SmallerSizeLabel.AutoSize = True
+        Me.SmallerSizeLabel.Location = New System.Drawing.Point(6, 64)
+        Me.SmallerSizeLabel.Name = "Label4"
+        Me.SmallerSizeLabel.Size = New System.Drawing.Size(97, 26)
+        Me.SmallerSizeLabel.TabIndex = 3
+        Me.SmallerSizeLabel.Text = "Smaller file Size"
         '
         'HigherQualityLabel
         '
@@ -139,7 +139,7 @@ Partial Public NotInheritable Class JpegQualityForm
     Friend WithEvents QualityLabel As System.Windows.Forms.Label
     Friend WithEvents ValueLabel As System.Windows.Forms.Label
     Friend WithEvents QualityTrack As System.Windows.Forms.TrackBar
-    Friend WithEvents HintLabel As System.Windows.Forms.Label
+    Friend WithEvents SmallerSizeLabel As System.Windows.Forms.Label
     Friend WithEvents HigherQualityLabel As System.Windows.Forms.Label
     Friend WithEvents OkButton As System.Windows.Forms.Button
     Friend Shadows WithEvents CancelButton As System.Windows.Forms.Button
