@@ -294,7 +294,7 @@ Partial Public NotInheritable Class OptionsForm
         AddHandler Me.OkButton.Click, AddressOf OnOkButtonClick
         AddHandler Me.CancelButton.Click, AddressOf OnCancelButtonClick
         AddHandler Me.ApplyButton.Click, AddressOf OnApplyButtonClick
-        AddHandler Me.HelpLinkLabel.LinkClicked, AddressOf OnHelpButtonClick
+        AddHandler Me.HelpLinkLabel.LinkClicked, AddressOf OnHelpLinkClicked
         AddHandler Me._resetLink.LinkClicked, AddressOf OnResetLinkClicked
         AddHandler Me._aboutLink.LinkClicked, AddressOf OnShowAboutClick
         AddHandler Me.FileLinkLabel.LinkClicked, AddressOf OnFileRenameLinkClicked

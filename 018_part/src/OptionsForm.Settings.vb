@@ -209,7 +209,7 @@ Partial Public Class OptionsForm
         Me.Close()
     End Sub
 
-    Private Sub OnHelpButtonClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnHelpLinkClicked(ByVal sender As Object, ByVal e As EventArgs)
         Help.ShowHelp(Me, MainHelpProvider.HelpNamespace)
     End Sub
 
