@@ -58,10 +58,8 @@ Public NotInheritable Class SnipOverlayForm
         Opacity = 0.65F '(1 nicht ganz durchsichtig 0 ganz durchsichtig)
 
         'Focus setzen
-        Dim i As IntPtr
         ' Reading Handle forces the window handle to be created before it is passed on.
-        i = Handle
-        SetForegroundWindow(i)
+        SetForegroundWindow(Handle)
         SetForegroundWindow(My.Forms.MainWindow.Handle)
         My.Forms.MainWindow.WindowState = FormWindowState.Normal
         StartEndPoint = My.Forms.MainWindow.Location
