@@ -149,7 +149,7 @@ Public NotInheritable Class ImageResizeForm
 	Private Sub Cancel(ByVal sender As Object, ByVal e As EventArgs) Handles CancelButton.Click
 		Me.Close()
 	End Sub
-	Private Sub Stretchcheckbox(ByVal sender As Object, ByVal e As EventArgs) Handles KeepAspectCheck.CheckedChanged
+	Private Sub KeepAspectCheck_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles KeepAspectCheck.CheckedChanged
 		MaintainAspectRatio = KeepAspectCheck.Checked
 	End Sub
 	Private Sub Groupenable(ByVal sender As Object, e As EventArgs) Handles PercentRadio.CheckedChanged, PixelRadio.CheckedChanged, InchRadio.CheckedChanged
