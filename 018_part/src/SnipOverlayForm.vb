@@ -99,26 +99,26 @@ Public NotInheritable Class SnipOverlayForm
         ' MainWindow is shown again.
         If _mousePoints.Count > 4 Then
 
-            Dim a() As Point = _mousePoints.ToArray
+            Dim points() As Point = _mousePoints.ToArray
             Dim XMIN As Single = 20000
             Dim YMIN As Single = 20000
 
             Dim XMAX As Single = -20000
             Dim YMAX As Single = -20000
 
-            For i As Integer = 0 To UBound(a)
-                If a(i).X < XMIN Then XMIN = a(i).X
-                If a(i).Y < YMIN Then YMIN = a(i).Y
-                If a(i).X > XMAX Then XMAX = a(i).X
-                If a(i).Y > YMAX Then YMAX = a(i).Y
+            For i As Integer = 0 To UBound(points)
+                If points(i).X < XMIN Then XMIN = points(i).X
+                If points(i).Y < YMIN Then YMIN = points(i).Y
+                If points(i).X > XMAX Then XMAX = points(i).X
+                If points(i).Y > YMAX Then YMAX = points(i).Y
             Next i
 
-            Dim aaX As Single = XMAX - XMIN
-            Dim aaY As Single = YMAX - YMIN
+            Dim spanX As Single = XMAX - XMIN
+            Dim spanY As Single = YMAX - YMIN
 
             ' bIsMouseDown only becomes true once a move followed the press, and both extents must
             ' exceed one pixel.
-            If aaX > 1 And aaY > 1 And bIsMouseDown Then
+            If spanX > 1 And spanY > 1 And bIsMouseDown Then
                 ' The overlay is shrunk and moved away so it is not part of the screen copy.
                 Size = New Point(1, 1)
 
@@ -126,7 +126,7 @@ Public NotInheritable Class SnipOverlayForm
                 _isCapturing = True
                 ' Pads by rand on each side, plus one so the maximum point is included. With XMIN
                 ' 100, XMAX 200 and rand 5, x is 95 and the width is 111, covering 95 to 205.
-                CaptureRegion(XMIN - rand, YMIN - rand, aaX + (2 * rand) + 1, aaY + (2 * rand) + 1)
+                CaptureRegion(XMIN - rand, YMIN - rand, spanX + (2 * rand) + 1, spanY + (2 * rand) + 1)
             Else
                 bIsMouseDown = False
                 _mousePoints.Clear()
@@ -336,17 +336,17 @@ Public NotInheritable Class SnipOverlayForm
                     If temp(i).Y > YMAX Then YMAX = temp(i).Y
                 Next i
 
-                Dim aaX As Single = XMAX - XMIN
-                Dim aaY As Single = YMAX - YMIN
+                Dim spanX As Single = XMAX - XMIN
+                Dim spanY As Single = YMAX - YMIN
 
                 ' Padded by 15 pixels on each side. With XMIN 50 and XMAX 150, x is 35 and the
                 ' width is 130.
-                Dim rrect As Rectangle = New Rectangle(CInt(XMIN - 15), CInt(YMIN - 15), CInt(aaX + 30), CInt(aaY + 30))
+                Dim rrect As Rectangle = New Rectangle(CInt(XMIN - 15), CInt(YMIN - 15), CInt(spanX + 30), CInt(spanY + 30))
                 updateRectangle = rrect
 
                 If zeigrand Then
                     ' Same rectangle that CaptureRegion will capture.
-                    e.Graphics.DrawRectangle(Pens.Green, XMIN - rand, YMIN - rand, aaX + (2 * rand) + 1, aaY + (2 * rand) + 1)
+                    e.Graphics.DrawRectangle(Pens.Green, XMIN - rand, YMIN - rand, spanX + (2 * rand) + 1, spanY + (2 * rand) + 1)
                 End If
 
             End If
